@@ -1,0 +1,29 @@
+Partial Class FlatTabHeader2
+    Inherits System.Windows.Forms.TabControl
+
+    Private components As System.ComponentModel.IContainer
+
+    'UserControl 重写 Dispose，以清理组件列表。
+    Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then
+            If Not (components Is Nothing) Then
+                components.Dispose()
+            End If
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Windows 窗体设计器所必需的
+    '注意: 以下过程是 Windows 窗体设计器所必需的
+    '可以使用 Windows 窗体设计器修改它。   
+    '不要使用代码编辑器修改它。
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        '
+        'FlatTabHeader
+        '
+        MyBase.DrawMode = System.Windows.Forms.TabDrawMode.OwnerDrawFixed
+
+    End Sub
+
+End Class

@@ -1,0 +1,57 @@
+Partial Public Class frmSettings
+
+    Public Sub New()
+        MyBase.New()
+
+        'この呼び出しは Windows フォーム デザイナで必要です。
+        InitializeComponent()
+        TextBox1.Text = Application.ProductName & vbCrLf & TextBox1.Text
+
+    End Sub
+
+    Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
+        Me.Close()
+    End Sub
+
+    Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
+        Dim fmyPlayer As frmPlayer
+        fmyPlayer = Me.Owner
+        fmyPlayer.TitleFormatString = txtTitleFormat.Text
+        fmyPlayer.waveOutBufferCount = Convert.ToInt32(upBufferCount.Value)
+        fmyPlayer.waveOutBufferLengthMS = Convert.ToInt32(upBufferLength.Value)
+        fmyPlayer.AutoShutdownMinute = Convert.ToInt32(udAutoShutdown.Value)
+        fmyPlayer.ShutdownAfterAllTrackPlayed = chkShutdownAfterAllPlayed.Checked
+        fmyPlayer.TopMost = chkTopMost.Checked
+        fmyPlayer.SetPriorityHigher = chkPriority.Checked
+        fmyPlayer.EnableSettings()
+        Me.Close()
+    End Sub
+
+    Private Sub frmSettings_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Dim fmyPlayer As frmPlayer
+        ' The dialog must be shown with a frmPlayer as its Owner.
+        fmyPlayer = Me.Owner
+        txtTitleFormat.Text = fmyPlayer.TitleFormatString
+        ' Setting Value outside the designer ranges (count 1–10, length 100–1000, shutdown 0–9999)
+        ' throws, so the stored settings must stay inside them.
+        upBufferCount.Value = fmyPlayer.waveOutBufferCount
+        upBufferLength.Value = fmyPlayer.waveOutBufferLengthMS
+        udAutoShutdown.Value = fmyPlayer.AutoShutdownMinute
+        chkTopMost.Checked = fmyPlayer.TopMost
+        chkPriority.Checked = fmyPlayer.SetPriorityHigher
+        chkShutdownAfterAllPlayed.Checked = fmyPlayer.ShutdownAfterAllTrackPlayed
+    End Sub
+
+    Private Sub Updown_KeyPress(ByVal sender As Object, _
+        ByVal e As System.Windows.Forms.KeyPressEventArgs) _
+        Handles upBufferCount.KeyPress, upBufferLength.KeyPress, _
+        udAutoShutdown.KeyPress
+        ' Judges the key as if appended to the current Value, not to the edited text; with Maximum
+        ' 10 and Value 1, typing 5 gives 15 and is dropped. Control keys such as Backspace always
+        ' pass.
+        If Not Char.IsControl(e.KeyChar) AndAlso (Not Char.IsNumber(e.KeyChar) _
+            OrElse Not CType(sender, NumericUpDown).Maximum >= CType(Convert.ToInt32(CType(sender, NumericUpDown).Value) & e.KeyChar, Integer)) Then
+            e.Handled = True
+        End If
+    End Sub
+End Class
