@@ -82,6 +82,7 @@ Public Class AudioBlockEncoder
                     If Ret <> 0 Then Return LangReaderRead("Err.InitVorbisEncoder")
                 Case AudioFormatType.Wave
                     PcmWriter = New WaveReadWriter()
+                    PcmWriter.LangReaderRead = AddressOf PublicModule.LangReaderRead
                     ' The WAV writer's own result string is returned as the Init result.
                     Return PcmWriter.WriteOpen(OutPath, EncRate, EncBitDepth, EncChannels)
                 Case AudioFormatType.TwinVQ

@@ -474,6 +474,14 @@ Public Module ConverterModule
     Public Declare Function kzFLAC_DecoderGetTimeLength Lib "kzFLAC.dll" (ByRef handle As IntPtr) As Integer
     Public Declare Function kzFLAC_DecoderClose Lib "kzFLAC.dll" (ByRef handle As IntPtr) As Integer
     Public Declare Function kzFLAC_DecoderSetPosition Lib "kzFLAC.dll" (ByRef handle As IntPtr, ByVal NewPos As Integer) As Integer
+
+    Public Declare Function kzFLAC_TagMgrOpen Lib "kzFLAC.dll" (ByRef handle As IntPtr, ByVal FilePath As String) As Integer
+    Public Declare Function kzFLAC_TagMgrRead Lib "kzFLAC.dll" (ByRef handle As IntPtr, ByVal FieldName As String, ByVal Buffer() As Byte) As Integer
+    Public Declare Function kzFLAC_TagMgrDeleteAll Lib "kzFLAC.dll" (ByRef handle As IntPtr) As Integer
+    Public Declare Function kzFLAC_TagMgrCreate Lib "kzFLAC.dll" (ByRef handle As IntPtr) As Integer
+    Public Declare Function kzFLAC_TagMgrAddField Lib "kzFLAC.dll" (ByRef handle As IntPtr, ByVal Field() As Byte) As Integer
+    Public Declare Function kzFLAC_TagMgrSave Lib "kzFLAC.dll" (ByRef handle As IntPtr) As Integer
+    Public Declare Function kzFLAC_TagMgrClose Lib "kzFLAC.dll" (ByRef handle As IntPtr) As Integer
 #End Region
 
 #Region "KzTLA"

@@ -8,6 +8,7 @@ Public Class WaveReadWriter
     Public mBitDepth As Integer
     Public mSamplingRate As Integer
     Public mChannels As Integer
+    Public LangReaderRead As ConverterModule.LangReaderReadDelegate
     ''' <summary>
     ''' Returns Nothing on success. Otherwise it returns the LangReaderRead text for the error. The
     ''' format fields are assigned even when it fails.
