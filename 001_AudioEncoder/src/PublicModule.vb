@@ -24,10 +24,10 @@ Public Module PublicModule
 
 #Region "Public String"
   ''' <summary>
-  ''' Takes the third character of the executable path, e.g. "C:\App\x.exe" gives "\". It must stay
-  ''' above IniManager, because module fields initialise in order and GetFolderName reads it.
+  ''' The platform's folder separator. It must stay above IniManager, because module fields
+  ''' initialise in order and GetFolderName reads it.
   ''' </summary>
-  Public PathSepString As String = Application.ExecutablePath.Substring(2, 1)
+  Public PathSepString As String = Path.DirectorySeparatorChar
   Public IniManager As New INIReader(GetFolderName(Application.ExecutablePath) + "AudioEncoderSetting.ini")
 #End Region
 
