@@ -51,11 +51,11 @@ Public Class AudioPlayerCore
         Dim cbSize As Short
     End Structure
     ''' <summary>
-    ''' lpData is an IntPtr, so it holds a 64-bit address; the other pointer-sized fields are
+    ''' lpData is a Long, so it holds a 64-bit address; the other pointer-sized fields are
     ''' declared as Integer, a layout that stubs/winmm.c takes as it is.
     ''' </summary>
     Private Structure WAVEHDR
-        Dim lpData As IntPtr
+        Dim lpData As Long
         Dim dwBufferLength As Integer
         Dim dwBytesRecorded As Integer
         Dim dwUser As Integer
@@ -254,7 +254,7 @@ Public Class AudioPlayerCore
         If Paused Then
             Return PlayerStatus.Paused
         Else
-            If Playing Then
+            If isPlaying Then
                 Return PlayerStatus.Playing
             Else
                 Return PlayerStatus.Stopped
@@ -405,7 +405,7 @@ Public Class AudioPlayerCore
             ' Each buffer holds m_BufferSize bytes. The callback never writes more, because it
             ' fetches m_BufferSize \ 2 Shorts.
             pmem(i) = Marshal.AllocHGlobal(m_BufferSize)
-            hdr(i).lpData = pmem(i)
+            hdr(i).lpData = pmem(i).ToInt64
             hdr(i).dwBufferLength = m_BufferSize
             hdr(i).dwFlags = 0
             hdr(i).dwLoops = 0
@@ -495,7 +495,7 @@ Public Class AudioPlayerCore
 
                         ' The last buffer at end of stream can be shorter than requested.
                         BufSpool.GetBuffer(sngSpooler, (m_BufferSize) \ 2)
-                        Marshal.Copy(sngSpooler, 0, wavhdr.lpData, (sngSpooler.Length))
+                        Marshal.Copy(sngSpooler, 0, New System.IntPtr(wavhdr.lpData), (sngSpooler.Length))
                         ' The length is set to the actual byte count (Shorts * 2), so a short
                         ' final buffer plays without stale data.
                         wavhdr.dwBufferLength = sngSpooler.Length * 2

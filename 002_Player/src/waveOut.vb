@@ -118,7 +118,7 @@ Public Class waveOut
     End Structure
 
     Private Structure WAVEHDR
-        Friend lpData As IntPtr
+        Friend lpData As Long
         Friend dwBufferLength As Integer
         Friend dwBytesRecorded As Integer
         Friend dwUser As Integer
@@ -429,7 +429,7 @@ Public Class waveOut
         For X = 0 To (NUM_BUFFERS - 1)
             m_pmem(X) = Marshal.AllocHGlobal(m_BufferSize)
 
-            m_hdr(X).lpData = m_pmem(X)
+            m_hdr(X).lpData = m_pmem(X).ToInt64()
             m_hdr(X).dwBufferLength = m_BufferSize
             m_hdr(X).dwFlags = 0
             m_hdr(X).dwLoops = 0
@@ -544,7 +544,7 @@ Public Class waveOut
                         ' Asks for m_BufferSize \ 2 Shorts, which is m_BufferSize bytes, the size
                         ' allocated for each header's memory.
                         BufSpool.GetBuffer(curBuffer, (m_BufferSize \ 2))
-                        Marshal.Copy(curBuffer, 0, wavhdr.lpData, curBuffer.Length)
+                        Marshal.Copy(curBuffer, 0, New IntPtr(wavhdr.lpData), curBuffer.Length)
                         ' The header length is in bytes, so the Short count is doubled.
                         wavhdr.dwBufferLength = curBuffer.Length * 2
                         Result = waveOutWrite(m_DeviceHandle, wavhdr, Marshal.SizeOf(wavhdr))
