@@ -24,6 +24,8 @@ Public Module AppSetup
         IniManager.Write("DATA", "LangFile", "English.xml")
         IniManager.Write("DATA", "VERSION", GetVersionNumber())
         IniManager.Write("DATA", "Action", 0)
+        IniManager.Write("MainWindow", "Width", 700)
+        IniManager.Write("MainWindow", "ListColums0", 150)
         LangReaderInit(LangDir & "English.xml")
         Ready = True
     End Sub
@@ -36,14 +38,9 @@ Public Module AppSetup
         Init()
         If Form Is Nothing Then
             Form = New frmMain()
-            Try
-                Form.Show()
-            Catch ex As NullReferenceException
-                ' Under the test host's thread, Mono's X11 driver may fail to attach the main menu
-                ' on the first showing; the window itself is up, and a second call shows it.
-                Form.Show()
-            End Try
-            Application.DoEvents()
+            ' Showing it from the test host's threads fails inside Mono's X11 driver (attaching the
+            ' main menu), so its Load handler runs as the Load event would run it.
+            CallPrivate(Form, "frmMain_Load", Form, EventArgs.Empty)
         End If
         Form.lvwList.Items.Clear()
         Return Form

@@ -20,6 +20,17 @@ Public Class MainWindowTests
         Assert.Equal("Format", f.FlatTab.Buttons(0))
         Assert.Equal("AudioEncoder 1.00", f.Text)
         Assert.True(f.cbGenre.Items.Contains("Rock"))
+        Assert.Equal(700, f.Width)
+        Assert.Equal(150, f.lvwList.Columns(0).Width)
+    End Sub
+
+    <Fact>
+    Public Sub SavedOptionsAreAppliedToTheList()
+        Dim f As frmMain = AppSetup.MainForm()
+        IniManager.Write("DATA", "ListBgColor", Color.Yellow.ToArgb())
+        f.IniDataRoad()
+        Assert.Equal(Color.Yellow.ToArgb(), f.lvwList.BackColor.ToArgb())
+        IniManager.Write("DATA", "ListBgColor", Color.White.ToArgb())
     End Sub
 
     <Fact>
