@@ -972,7 +972,7 @@ ReturnError:
                 Return "mid"
             Case AudioFormatType.MonkeysAudio
                 Return "ape"
-            Case AudioFormatType.MpegAudio
+            Case AudioFormatType.MpegAudio, AudioFormatType.MpegAudioGOGO
                 Return "mp3"
             Case AudioFormatType.OggVorbis
                 Return "ogg"
