@@ -1,6 +1,6 @@
 Public Module GenreList
   Public Function GetGenreArray() As String()
-    GetGenreArray = New String() _
+    Dim Genres() As String = New String() _
     {"Blues", "Classicrock", "Country", "Dance", "Disco", "Funk", _
     "Grunge", "Hip-hop", "Jazz", "Metal", "Newage", "Oldies", _
     "Other", "Pop", "R&b", "Rap", "Reggae", "Rock", "Techno", _
@@ -32,19 +32,19 @@ Public Module GenreList
     "Merengue", "Salsa", "Trash metal", "Anime", "Jpop", "Synthpop"}
     ' Grows the array to 256 entries (0-255) while keeping the names above. Each position is the
     ' genre number, so the order must not change.
-    ReDim Preserve GetGenreArray(255)
+    ReDim Preserve Genres(255)
     ' Unused numbers stay as empty strings rather than Nothing.
     For Count As Integer = 148 To 247
-      GetGenreArray(Count) = ""
+      Genres(Count) = ""
     Next
-    GetGenreArray(248) = "Heavy rock(J)"
-    GetGenreArray(249) = "Doom rock(J)"
-    GetGenreArray(250) = "J-pop(J)"
-    GetGenreArray(251) = "Seiyu(J)"
-    GetGenreArray(252) = "Tecno ambient(J)"
-    GetGenreArray(253) = "Moemoe(J)"
-    GetGenreArray(254) = "Tokusatsu"
-    GetGenreArray(255) = "Anime(J)"
-    Return GetGenreArray
+    Genres(248) = "Heavy rock(J)"
+    Genres(249) = "Doom rock(J)"
+    Genres(250) = "J-pop(J)"
+    Genres(251) = "Seiyu(J)"
+    Genres(252) = "Tecno ambient(J)"
+    Genres(253) = "Moemoe(J)"
+    Genres(254) = "Tokusatsu"
+    Genres(255) = "Anime(J)"
+    Return Genres
   End Function
 End Module
