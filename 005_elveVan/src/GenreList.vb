@@ -1,6 +1,6 @@
 Public Module GenreList
   Public Function GetGenreArray() As String()
-    Dim Genres() As String = New String() _
+    Dim Genres As String() = New String() _
     {"Blues", "Classicrock", "Country", "Dance", "Disco", "Funk", _
     "Grunge", "Hip-hop", "Jazz", "Metal", "Newage", "Oldies", _
     "Other", "Pop", "R&b", "Rap", "Reggae", "Rock", "Techno", _
