@@ -1,17 +1,10 @@
-''' <summary>WAV to MP3 and back through AudioConverterCore, MP3 decoding and seeking through AudioBlockDecoder.</summary>
+''' <summary>WAV to MP3 and back through AudioConverterCore; MP3 length and seeking through AudioBlockDecoder.</summary>
 Public Class Mp3ConvertTests
-    Shared Sub New()
-        Dim lang As String = TestWav.TempPath(".xml")
-        File.WriteAllText(lang, "<lang name=""t""><section name=""Msg.Comp"" value=""Completed""/>" & _
-            "<section name=""Err.GetMp3Info"" value=""No MPEG audio""/><section name=""efct.Mixdown"" value=""Mixdown""/>" & _
-            "<section name=""efct.Normalize"" value=""Normalize""/></lang>")
-        PublicModule.LangReaderInit(lang)
-    End Sub
-
-    Private Shared Function Convert(ByVal src As String, ByVal quality As String) As String
-        Dim conv As New AudioConverterCore
-        Assert.Equal("Completed", conv.AudioConvert(src, TestWav.TempPath(""), quality, ""))
-        Return conv.OutputFileName
+    Private Shared Function Convert(ByVal src As String, ByVal quality As String, ByVal ext As String) As String
+        AppSetup.Init()
+        Dim outNoExt As String = TestWav.TempPath("")
+        Assert.Equal(LangReaderRead("Msg.Comp"), AppSetup.Convert(src, outNoExt, quality))
+        Return outNoExt & ext
     End Function
 
     <Theory>
@@ -19,23 +12,23 @@ Public Class Mp3ConvertTests
     <InlineData("Mp3 (LAME) [ABR:96-128-192]", 2)>
     <InlineData("Mp3 (GOGO) []", 2)>
     Public Sub WaveToMp3AndBackKeepsRateChannelsAndLength(ByVal quality As String, ByVal channels As Integer)
-        Dim mp3 As String = Convert(TestWav.Write(TestWav.TempPath(".wav"), TestWav.Tone(44100, channels), 44100, channels), quality)
-        Assert.EndsWith(".mp3", mp3)
-        Dim wav As New BinaryReader(File.OpenRead(Convert(mp3, "Wave [16bit]")))
+        Dim mp3 As String = Convert(TestWav.Write(TestWav.TempPath(".wav"), TestWav.Tone(44100, channels), 44100, channels), quality, ".mp3")
+        Dim wav As New BinaryReader(File.OpenRead(Convert(mp3, "Wave [16bit]", ".wav")))
         wav.BaseStream.Seek(22, SeekOrigin.Begin)
         Assert.Equal(channels, wav.ReadInt16()) : Assert.Equal(44100, wav.ReadInt32())
         wav.BaseStream.Seek(40, SeekOrigin.Begin)
+        ' CBR without a VBR header keeps the encoder's delay and padding: up to two frames more.
         Assert.InRange(wav.ReadInt32() \ (2 * channels), 44100, 44100 + 2304)
         wav.Close()
     End Sub
 
     <Fact>
     Public Sub Mp3SeeksAndReportsItsLength()
-        Dim mp3 As String = Convert(TestWav.Write(TestWav.TempPath(".wav"), TestWav.Tone(44100)), "Mp3 (LAME) [CBR:128]")
-        Dim d As New kzDecoderCore.AudioBlockDecoder
-        d.LangReaderRead = AddressOf PublicModule.LangReaderRead
+        Dim mp3 As String = Convert(TestWav.Write(TestWav.TempPath(".wav"), TestWav.Tone(44100)), "Mp3 (LAME) [CBR:128]", ".mp3")
+        Dim d As New AudioBlockDecoder
+        d.LangReaderRead = AddressOf LangReaderRead
         Dim rate, ch, bits, block, para, max As Integer
-        Assert.Equal("", d.Init(kzDecoderCore.ConverterModule.AudioFormatType.MpegAudio, mp3, rate, ch, bits, block, para, max) & "")
+        Assert.True(String.IsNullOrEmpty(d.Init(ConverterModule.AudioFormatType.MpegAudio, mp3, rate, ch, bits, block, para, max)))
         Assert.InRange(d.GetTimeLength(), 1000, 1060)
         d.Seek(500)
         Dim buf() As Short = Nothing, n As Integer
@@ -48,7 +41,8 @@ Public Class Mp3ConvertTests
 
     <Fact>
     Public Sub NonMpegFileNamedMp3EndsInAnError()
+        AppSetup.Init()
         Dim src As String = TestWav.Write(TestWav.TempPath(".mp3"), TestWav.Tone(4410))
-        Assert.Equal("No MPEG audio", New AudioConverterCore().AudioConvert(src, TestWav.TempPath(""), "Wave [16bit]", ""))
+        Assert.Equal(LangReaderRead("Err.GetMp3Info"), AppSetup.Convert(src, TestWav.TempPath(""), "Wave [16bit]"))
     End Sub
 End Class
