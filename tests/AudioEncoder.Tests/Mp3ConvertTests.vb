@@ -12,13 +12,13 @@ Public Class Mp3ConvertTests
     <InlineData("Mp3 (LAME) [ABR:96-128-192]", 2)>
     <InlineData("Mp3 (GOGO) []", 2)>
     Public Sub WaveToMp3AndBackKeepsRateChannelsAndLength(ByVal quality As String, ByVal channels As Integer)
-        Dim mp3 As String = Convert(TestWav.Write(TestWav.TempPath(".wav"), TestWav.Tone(44100, channels), 44100, channels), quality, ".mp3")
+        Dim mp3 As String = Convert(TestWav.Write(TestWav.TempPath(".wav"), TestWav.Tone(22050, channels), 44100, channels), quality, ".mp3")
         Dim wav As New BinaryReader(File.OpenRead(Convert(mp3, "Wave [16bit]", ".wav")))
         wav.BaseStream.Seek(22, SeekOrigin.Begin)
         Assert.Equal(channels, wav.ReadInt16()) : Assert.Equal(44100, wav.ReadInt32())
         wav.BaseStream.Seek(40, SeekOrigin.Begin)
         ' CBR without a VBR header keeps the encoder's delay and padding: up to two frames more.
-        Assert.InRange(wav.ReadInt32() \ (2 * channels), 44100, 44100 + 2304)
+        Assert.InRange(wav.ReadInt32() \ (2 * channels), 22050, 22050 + 2304)
         wav.Close()
     End Sub
 
