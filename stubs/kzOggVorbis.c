@@ -16,6 +16,7 @@
 #include <string.h>
 #include <strings.h>
 #include <limits.h>
+#include <time.h>
 #include <vorbis/codec.h>
 #include <vorbis/vorbisenc.h>
 #include <vorbis/vorbisfile.h>
@@ -109,7 +110,7 @@ int kzOgg_Vorbis_EncoderInit(void **Handle, encode_info *ei, in_wave_info *iwi)
     vorbis_comment_init(&e->vc);
     vorbis_analysis_init(&e->vd, &e->vi);
     vorbis_block_init(&e->vd, &e->vb);
-    ogg_stream_init(&e->os, rand());
+    ogg_stream_init(&e->os, rand() ^ (int)time(NULL));
     vorbis_analysis_headerout(&e->vd, &e->vc, &h1, &h2, &h3);
     ogg_stream_packetin(&e->os, &h1);
     ogg_stream_packetin(&e->os, &h2);
