@@ -103,7 +103,7 @@ Public Class AudioBlockEncoder
                         End Select
                     End If
                 Case AudioFormatType.WindowsMedia
-                    Ret = WMAEncoderInit(p_ClassHandle, EncRate, EncChannels, EncPara1, EncPara2, EncPara3, System.Text.Encoding.Unicode.GetBytes(OutPath))
+                    Ret = WMAEncoderInit(p_ClassHandle, EncRate, EncChannels, EncPara1, EncPara2, EncPara3, System.Text.Encoding.Unicode.GetBytes(OutPath & vbNullChar))
                     If Ret = 0 Then
                         Call WMAEncoderBeginWrite(p_ClassHandle)
                         ' With two passes, preprocessing is started here; ClosePreprocess ends it

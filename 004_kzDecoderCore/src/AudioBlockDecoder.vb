@@ -118,7 +118,7 @@ Public Class AudioBlockDecoder
                 Case ConverterModule.AudioFormatType.WindowsMedia
                     Dim ret As Integer
                     Try
-                        ret = WMADecoderInit(p_ClassHandle, System.Text.Encoding.Unicode.GetBytes(InPath), DecRate, DecChannels, DecPara1)
+                        ret = WMADecoderInit(p_ClassHandle, System.Text.Encoding.Unicode.GetBytes(InPath & vbNullChar), DecRate, DecChannels, DecPara1)
                         If ret < 0 Then
                             errStr = LangReaderRead.Invoke("Err.InitWmaDecoder") & " Type:" & ret
                             Exit Try
