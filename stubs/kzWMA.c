@@ -96,6 +96,7 @@ int WMAEncoderInit(void **h, int rate, int ch, int mode, int para1, int para2, c
     int kbps = para1;
     (void)para2;
     *h = NULL;
+    av_log_set_level(AV_LOG_FATAL);
     if (mode < 0 || mode > 4) return 5;
     if (mode == 2 || mode == 3) {
         int best = served[0];
@@ -146,7 +147,9 @@ int WMAEncoderBeginWrite(void **h)
     if (e->started) return 0;
     if (avformat_write_header(e->fmt, NULL) < 0) return 120;
     e->started = 1;
-    return 0;
+    /* The decoder's first output starts one frame into the coded samples: a silent frame goes
+     * first, so the samples handed in are decoded from their very start. */
+    return enc_padded(e) < 0 ? -1 : 0;
 }
 
 /* The first pass of the two-pass modes: the served encoder needs none, so the samples are taken
@@ -179,10 +182,8 @@ int WMAEncoderEndWrite(void **h)
     if (!e || !e->started) return -1;
     if (e->ended) return 0;
     e->ended = 1;
-    /* The last frame is filled up with silence, and one silent frame follows: each coded frame
-     * overlaps the next, so without it the decoder would lose the end of the samples. */
+    /* The last frame is filled up with silence. */
     if (e->filled && enc_padded(e) < 0) return -1;
-    if (enc_padded(e) < 0) return -1;
     if (enc_send(e, NULL) < 0) return -1;
     return av_write_trailer(e->fmt) < 0 ? -1 : 0;
 }
@@ -201,7 +202,9 @@ typedef struct {
     SwrContext *swr;
     AVPacket *pkt;
     AVFrame *frame;
-    int index, channels;
+    int index, channels, pending;
+    int64_t first;   /* timestamp (ms) of the first decoded sample: positions count from it */
+    int64_t target;  /* after a seek, the wanted timestamp (ms); samples before it are dropped */
     int16_t *buf;
     int cap;
 } WmaDec;
@@ -218,10 +221,47 @@ static void dec_free(WmaDec *d)
     free(d);
 }
 
-/* Answers the length in ms (at least 1), or -1 not opened, -2 no audio stream, -3 no decoder. */
+static int64_t frame_ms(WmaDec *d)
+{
+    return av_rescale_q(d->frame->best_effort_timestamp, d->fmt->streams[d->index]->time_base, (AVRational){1, 1000});
+}
+
+/* Decodes packets until some samples come out; answers their count per channel in d->buf. */
+static int dec_more(WmaDec *d)
+{
+    int out = 0;
+    while (!out) {
+        int r = av_read_frame(d->fmt, d->pkt);
+        if (r < 0) avcodec_send_packet(d->cc, NULL);
+        else if (d->pkt->stream_index != d->index) { av_packet_unref(d->pkt); continue; }
+        else { avcodec_send_packet(d->cc, d->pkt); av_packet_unref(d->pkt); }
+        while (avcodec_receive_frame(d->cc, d->frame) == 0) {
+            int need = (out + d->frame->nb_samples) * d->channels;
+            if (need > d->cap) { d->cap = need * 2; d->buf = realloc(d->buf, d->cap * sizeof(int16_t)); }
+            uint8_t *dst = (uint8_t *)(d->buf + out * d->channels);
+            int n = swr_convert(d->swr, &dst, d->frame->nb_samples, (const uint8_t **)d->frame->extended_data, d->frame->nb_samples);
+            int64_t at = d->frame->best_effort_timestamp;
+            if (d->first == AV_NOPTS_VALUE) d->first = at != AV_NOPTS_VALUE ? frame_ms(d) : 0;
+            if (n > 0 && d->target != AV_NOPTS_VALUE && at != AV_NOPTS_VALUE) {
+                int64_t drop = (d->target - frame_ms(d)) * d->cc->sample_rate / 1000;
+                if (drop >= n) continue;
+                if (drop > 0) { memmove(dst, dst + drop * d->channels * 2, (n - drop) * d->channels * 2); n -= drop; }
+                d->target = AV_NOPTS_VALUE;
+            }
+            if (n > 0) out += n;
+        }
+        if (r < 0) break;
+    }
+    return out;
+}
+
+/* Answers the length in ms (at least 1), or -1 not opened, -2 no audio stream, -3 no decoder.
+ * The first samples are decoded here, to learn where they start, and handed out by the first
+ * WMADecoderDecode. */
 int WMADecoderInit(void **h, const uint8_t *wmaFile, int *rate, int *ch, int *streamNumber)
 {
     *h = NULL;
+    av_log_set_level(AV_LOG_FATAL);
     WmaDec *d = calloc(1, sizeof *d);
     char *path = utf16_path(wmaFile);
     int r = avformat_open_input(&d->fmt, path, NULL, NULL);
@@ -240,6 +280,8 @@ int WMADecoderInit(void **h, const uint8_t *wmaFile, int *rate, int *ch, int *st
         || swr_init(d->swr) < 0) { dec_free(d); return -3; }
     d->pkt = av_packet_alloc();
     d->frame = av_frame_alloc();
+    d->first = d->target = AV_NOPTS_VALUE;
+    d->pending = dec_more(d);
     *rate = d->cc->sample_rate;
     *ch = d->channels;
     *streamNumber = st->id;
@@ -248,28 +290,15 @@ int WMADecoderInit(void **h, const uint8_t *wmaFile, int *rate, int *ch, int *st
     return ms > 0 ? (int)ms : 1;
 }
 
-/* Decodes the next packet of the stream Init opened (its number was handed out there); answers the bytes of 16-bit PCM at *pBuffer (valid until
- * the next call or close), 0 at the end. */
+/* Decodes the next packets of the stream Init opened (its number was handed out there);
+ * answers the bytes of 16-bit PCM at *pBuffer (valid until the next call or close), 0 at the end. */
 int WMADecoderDecode(void **h, int streamNumber, void **pBuffer)
 {
     WmaDec *d = *h;
-    if (!d) return 0;
     (void)streamNumber;
-    int out = 0;
-    while (!out) {
-        int r = av_read_frame(d->fmt, d->pkt);
-        if (r < 0) avcodec_send_packet(d->cc, NULL);
-        else if (d->pkt->stream_index != d->index) { av_packet_unref(d->pkt); continue; }
-        else { avcodec_send_packet(d->cc, d->pkt); av_packet_unref(d->pkt); }
-        while (avcodec_receive_frame(d->cc, d->frame) == 0) {
-            int need = (out + d->frame->nb_samples) * d->channels;
-            if (need > d->cap) { d->cap = need * 2; d->buf = realloc(d->buf, d->cap * sizeof(int16_t)); }
-            uint8_t *dst = (uint8_t *)(d->buf + out * d->channels);
-            int n = swr_convert(d->swr, &dst, d->frame->nb_samples, (const uint8_t **)d->frame->extended_data, d->frame->nb_samples);
-            if (n > 0) out += n;
-        }
-        if (r < 0) break;
-    }
+    if (!d) return 0;
+    int out = d->pending ? d->pending : dec_more(d);
+    d->pending = 0;
     *pBuffer = d->buf;
     return out * d->channels * 2;
 }
@@ -280,13 +309,18 @@ int WMADecoderGetTimeLength(void **h)
     return d && d->fmt->duration != AV_NOPTS_VALUE ? (int)(d->fmt->duration / 1000) : 0;
 }
 
+/* Moves to newMSec counted from the first sample; the decoding goes on from exactly there. */
 int WMADecoderSetTimePosition(void **h, int newMSec)
 {
     WmaDec *d = *h;
     if (!d) return -1;
-    int64_t ts = av_rescale_q((int64_t)newMSec, (AVRational){1, 1000}, d->fmt->streams[d->index]->time_base);
-    if (av_seek_frame(d->fmt, d->index, ts, AVSEEK_FLAG_BACKWARD) < 0) return -1;
+    int64_t ms = newMSec + d->first;
+    /* A little before: after a flush the decoder's first output again starts a frame in. */
+    int64_t at = (ms - 200 > d->first ? ms - 200 : d->first) * 1000;
+    if (avformat_seek_file(d->fmt, -1, INT64_MIN, at, at, 0) < 0) return -1;
     avcodec_flush_buffers(d->cc);
+    d->pending = 0;
+    d->target = ms;
     return 0;
 }
 
