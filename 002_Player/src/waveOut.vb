@@ -118,7 +118,7 @@ Public Class waveOut
     End Structure
 
     Private Structure WAVEHDR
-        Friend lpData As Integer
+        Friend lpData As Long
         Friend dwBufferLength As Integer
         Friend dwBytesRecorded As Integer
         Friend dwUser As Integer
@@ -429,7 +429,7 @@ Public Class waveOut
         For X = 0 To (NUM_BUFFERS - 1)
             m_pmem(X) = Marshal.AllocHGlobal(m_BufferSize)
 
-            m_hdr(X).lpData = m_pmem(X).ToInt32()
+            m_hdr(X).lpData = m_pmem(X).ToInt64()
             m_hdr(X).dwBufferLength = m_BufferSize
             m_hdr(X).dwFlags = 0
             m_hdr(X).dwLoops = 0
