@@ -153,11 +153,13 @@ Namespace WMMEditor
         End Function
 
         ' Names match in any case, so one value stands for "Title" and a "title" beside it (as
-        ' ffmpeg writes both).
+        ' ffmpeg writes both); it stays in the Content Description Object when either name is
+        ' one of its fields.
         Private Sub Store(ByVal name As String, ByVal type As WMT_ATTR_DATATYPE, ByVal value() As Byte)
             For Each a As Attr In p_Attrs
                 If String.Equals(a.Name, name, StringComparison.OrdinalIgnoreCase) Then
-                    a.Name = name : a.Type = type : a.Value = value
+                    If Array.IndexOf(DescNames, name) >= 0 Then a.Name = name
+                    a.Type = type : a.Value = value
                     Return
                 End If
             Next
