@@ -53,7 +53,7 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
-    Public Sub ConvertSelectedWritesAn8BitWaveWithTheRowsTags()
+    Public Sub StartWritesAn8BitWaveWithTheRowsTags()
         Dim f As frmMain = AppSetup.MainForm()
         Dim dir As String = Directory.CreateDirectory(TestWav.TempPath("")).FullName
         AppSetup.CallPrivate(f, "AddListItemFromFile", TaggedWave(dir, "c.wav"), Nothing)
@@ -62,8 +62,7 @@ Public Class MainWindowTests
         item.SubItems(3).Text = Path.Combine(dir, "out")
         item.SubItems(4).Text = "New Title"
         item.SubItems(11).Text = "Normalize:90% Mixdown"
-        item.Selected = True
-        f.mnuEncodeOneItem.PerformClick()
+        f.mnuEncodeStart.PerformClick()
         Assert.Equal(LangReaderRead("Msg.Comp"), Row(f, 0, 1))
         Dim outFile As String = Path.Combine(dir, "out", "c.wav")
         Dim tag As TagInfoManager.TagInfo = New TagInfoManager(outFile).ReadTagInfo()
@@ -82,8 +81,7 @@ Public Class MainWindowTests
         Dim f As frmMain = AppSetup.MainForm()
         AppSetup.CallPrivate(f, "AddListItemFromFile", TaggedWave(Directory.CreateDirectory(TestWav.TempPath("")).FullName, "d.wav"), Nothing)
         f.lvwList.Items(0).SubItems(3).Text = ""
-        f.lvwList.Items(0).Selected = True
-        f.mnuEncodeOneItem.PerformClick()
+        f.mnuEncodeStart.PerformClick()
         Assert.NotEqual(LangReaderRead("Msg.Comp"), Row(f, 0, 1))
         Assert.NotEqual(LangReaderRead("Msg.Standby"), Row(f, 0, 1))
     End Sub
