@@ -209,8 +209,12 @@ Public Class Options
 
     End Sub
 
-    Private Sub nupMidiStartWait_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nupMidiStartWait.TextChanged, nupMidiStartWait.ValueChanged, nupNormalize.ValueChanged, nupNormalize.TextChanged, nupMidiEndWait.ValueChanged, nupMidiEndWait.TextChanged, _
-                                            nupAlignment.ValueChanged, nupAlignment.TextChanged, nupFrames.ValueChanged, nupFrames.TextChanged
+    ''' <summary>
+    ''' Not joined to TextChanged: under Mono, reading Value while digits are typed re-validates the
+    ''' box and scrambles the typing.
+    ''' </summary>
+    Private Sub nupMidiStartWait_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nupMidiStartWait.ValueChanged, nupNormalize.ValueChanged, nupMidiEndWait.ValueChanged, _
+                                            nupAlignment.ValueChanged, nupFrames.ValueChanged
         Dim nup As NumericUpDown = CType(sender, NumericUpDown)
 
         If nup.Value > nup.Maximum Then

@@ -524,7 +524,8 @@ Partial Public Class frmMain
         SetControlEnabled(True)
         If DelItem Or DelFile Then
             Dim LVI As ListViewItem
-            For Each LVI In lvwList.Items
+            ' A copy of the rows: Mono's Items enumerator skips the row after one removed.
+            For Each LVI In New ArrayList(lvwList.Items)
                 ' Only an exact "completed" status matches, so items whose tag write failed carry
                 ' a suffix and stay in the list.
                 If LVI.SubItems(1).Text = LangReaderRead("Msg.Comp") Then

@@ -203,8 +203,9 @@ Partial Public Class frmMain
         End If
         If chkNormalize.Checked Then
             ' This produces e.g. "Normalize:80% ". The label:value% form is what Effect_Set parses
-            ' back.
-            text &= LangReaderRead("efct.Normalize") & ":" & udNormalize.Value.ToString & "% "
+            ' back. Text, not Value: under Mono, reading Value while digits are typed re-validates
+            ' the box and scrambles the typing.
+            text &= LangReaderRead("efct.Normalize") & ":" & udNormalize.Text & "% "
         End If
         ' text starts as Nothing, which VB compares equal to "". With no box checked, the column
         ' gets Msg.Nothing.

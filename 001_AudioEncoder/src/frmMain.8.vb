@@ -438,7 +438,8 @@ Final:
 
     Private Sub mnuDelConvertedItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDelConvertedItem.Click
         Dim item As ListViewItem
-        For Each item In lvwList.Items
+        ' A copy of the rows: Mono's Items enumerator skips the row after one removed.
+        For Each item In New ArrayList(lvwList.Items)
             If item.SubItems(1).Text = LangReaderRead("Msg.Comp") Then
                 item.Remove()
             End If
