@@ -406,15 +406,19 @@ Final:
     Private Sub mnuPlay_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuPlay.Click
         If lvwList.SelectedItems.Count = 0 Then Return
         ' Column 12 holds the full path. Process.Start opens it with the program the shell
-        ' associates with it.
+        ' associates with it. Under Mono, with no such program, Process.Start throws and the
+        ' exception would end the program; so here and in the web links it is passed over.
+        On Error Resume Next
         Process.Start(lvwList.SelectedItems(0).SubItems(12).Text)
     End Sub
 
     Private Sub mnuBugReport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuBugReport.Click
+        On Error Resume Next
         Process.Start("http://bbs.example/Board01?user=samplesoft")
     End Sub
 
     Private Sub mnuGetNewer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuGetNewer.Click
+        On Error Resume Next
         Process.Start("http://www.samplesoft.example/")
     End Sub
 
@@ -486,18 +490,22 @@ Final:
         EncodeEnded()
     End Sub
     Private Sub mnuSupportForum_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSupportForum.Click
+        On Error Resume Next
         Process.Start("http://forum.example/bbs2/cf.cgi?id=sampleforum")
     End Sub
 
     Private Sub mnuPostFunction_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuPostFunction.Click
+        On Error Resume Next
         Process.Start("http://bbs.example/samplesoft/bbs")
     End Sub
 
     Private Sub mnuXreaHomepage_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuXreaHomepage.Click
+        On Error Resume Next
         Process.Start("http://samplesoft.example/")
     End Sub
 
     Private Sub mnuEnglishHomepage_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEnglishHomepage.Click
+        On Error Resume Next
         Process.Start("http://samplesoft.example/en/")
     End Sub
 
