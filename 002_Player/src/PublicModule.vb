@@ -18,7 +18,7 @@ Public Module PublicModule
             Case "mid", "midi"
                 Return AudioFormatType.Midi
             Case "cda"
-                Return AudioFormatType.AudioCD
+                Return AudioFormatType.CDAudio
             Case "ogg"
                 Return AudioFormatType.OggVorbis
             Case "avi"
@@ -26,11 +26,11 @@ Public Module PublicModule
             Case "vqf"
                 Return AudioFormatType.TwinVQ
             Case "wma", "asf", "wmv", "wm"
-                Return AudioFormatType.WMA
+                Return AudioFormatType.WindowsMedia
             Case "flac"
                 Return AudioFormatType.FLAC
             Case "kzt"
-                Return AudioFormatType.KZT
+                Return AudioFormatType.KzTLA
             Case Else
                 ' A plain Exception with no message is thrown for unknown extensions. The
                 ' constructor lets it propagate.
@@ -44,7 +44,7 @@ Public Module PublicModule
         Select Case FormatType
             Case AudioFormatType.AVI
                 AudioformatToFormatName = "AVI"
-            Case AudioFormatType.AudioCD
+            Case AudioFormatType.CDAudio
                 AudioformatToFormatName = "AudioCD"
             Case AudioFormatType.Midi
                 AudioformatToFormatName = "Midi"
@@ -58,12 +58,12 @@ Public Module PublicModule
                 AudioformatToFormatName = "TwinVQ"
             Case AudioFormatType.Wave
                 AudioformatToFormatName = "Wave"
-            Case AudioFormatType.WMA
+            Case AudioFormatType.WindowsMedia
                 AudioformatToFormatName = "WMA"
 
             Case AudioFormatType.FLAC
                 AudioformatToFormatName = "FLAC"
-            Case AudioFormatType.KZT
+            Case AudioFormatType.KzTLA
                 AudioformatToFormatName = "KzT LosslessAudio"
         End Select
     End Function
