@@ -13,7 +13,7 @@ Public Class BufferSpooler
     ''' </summary>
     Public Sub AddBuffer(ByVal Buffer() As Short)
 
-        System.Array.Reverse(Buffer)
+        ReverseShorts(Buffer)
         If AllBuffer IsNot Nothing Then
             Dim tmp() As Short = AllBuffer.Clone
             ReDim AllBuffer(AllBuffer.GetUpperBound(0) + Buffer.Length)
@@ -44,9 +44,20 @@ Public Class BufferSpooler
             Array.Clear(AllBuffer, 0, AllBuffer.Length)
             AllBuffer = Nothing
         End If
-        System.Array.Reverse(Buffer)
+        ReverseShorts(Buffer)
         Return Length
     End Function
+
+    ''' <summary>
+    ''' Does what System.Array.Reverse does; that one boxes every element under Mono, about half a
+    ''' second for one second of stereo audio.
+    ''' </summary>
+    Private Shared Sub ReverseShorts(ByVal Buffer() As Short)
+        Dim Last As Integer = Buffer.Length - 1
+        For i As Integer = 0 To Buffer.Length \ 2 - 1
+            Dim t As Short = Buffer(i) : Buffer(i) = Buffer(Last - i) : Buffer(Last - i) = t
+        Next
+    End Sub
 
     ''' <summary>
     ''' Zeroes the samples before dropping the array.
