@@ -132,6 +132,7 @@ Partial Public Class frmPlayer
         Me.ClientSize = New System.Drawing.Size(320, 232)
         Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.btnOpen, Me.btnPlay, Me.btnPause, Me.btnStop, Me.btnNext, Me.btnSettings, Me.Seeker, Me.lblTime, Me.lstTracks})
         Me.Name = "frmPlayer"
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.Text = "Player"
         Me.ResumeLayout(False)
 
