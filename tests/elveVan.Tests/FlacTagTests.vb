@@ -1,0 +1,38 @@
+Public Class FlacTagTests
+    ''' <summary>A short FLAC file made through kzDecoderCore's kzFLAC encoder Declares.</summary>
+    Private Shared Function MakeFlac() As String
+        Dim path As String = TestWav.TempPath(".flac")
+        Dim h As IntPtr = IntPtr.Zero
+        Assert.Equal(0, ConverterModule.kzFLAC_EncoderInit(h, path, 44100, 16, 1, 8, 4608, 1, 0, 3))
+        Assert.Equal(0, ConverterModule.kzFLAC_EncoderProcess(h, TestWav.Tone(4410), 4410))
+        Assert.Equal(0, ConverterModule.kzFLAC_EncoderClose(h))
+        Return path
+    End Function
+
+    <Fact>
+    Public Sub WritesReadsAndReplacesTags()
+        Dim path As String = MakeFlac()
+        Dim t As New TagInfoManager.TagInfo
+        t.Title = "Tëst = Titel" : t.Artist = "Artist" : t.Album = "Album" : t.Year = "2024"
+        t.TrackNo = "3" : t.Genre = "Rock" : t.Comment = "Comment"
+        Call New TagInfoManager(path).WriteTagInfo(t)
+        Dim r As TagInfoManager.TagInfo = New TagInfoManager(path).ReadTagInfo()
+        Assert.Equal("Tëst - Titel", r.Title) : Assert.Equal("Artist", r.Artist) : Assert.Equal("Album", r.Album)
+        Assert.Equal("2024", r.Year) : Assert.Equal("3", r.TrackNo) : Assert.Equal("Rock", r.Genre) : Assert.Equal("Comment", r.Comment)
+        ' Writing again replaces the whole block: fields left empty are gone.
+        Dim t2 As New TagInfoManager.TagInfo
+        t2.Title = "New"
+        Call New TagInfoManager(path).WriteTagInfo(t2)
+        r = New TagInfoManager(path).ReadTagInfo()
+        Assert.Equal("New", r.Title) : Assert.Equal("", r.Artist) : Assert.Equal("", r.Comment)
+        File.Delete(path)
+    End Sub
+
+    <Fact>
+    Public Sub AFileThatIsNoFlacGivesEmptyTags()
+        Dim path As String = TestWav.Write(TestWav.TempPath(".flac"), TestWav.Tone(100))
+        Dim r As TagInfoManager.TagInfo = New TagInfoManager(path).ReadTagInfo()
+        Assert.Equal("", r.Title) : Assert.Equal("", r.Album)
+        File.Delete(path)
+    End Sub
+End Class
