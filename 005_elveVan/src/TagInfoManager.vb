@@ -738,6 +738,8 @@ EndRead:
                     End If
                 Next
                 kzFLAC_TagMgrClose(FLACHandle)
+            Else
+                ReDim vcn(6)
             End If
         Finally
             With ReadFLACTag
@@ -768,7 +770,7 @@ EndRead:
             If vcd(i) <> "" Then
                 ' '=' in a value becomes '-', so each entry keeps a single name separator.
                 vcd(i) = vcd(i).Replace("=", "-")
-                TempByteArray = System.Text.Encoding.UTF8.GetBytes(vcn(i) & "=" & vcd(i))
+                TempByteArray = System.Text.Encoding.UTF8.GetBytes(vcn(i) & "=" & vcd(i) & vbNullChar)
                 Console.WriteLine("Add:(" & i & "/" & vcn.Length - 1 & ")" & CStr(kzFLAC_TagMgrAddField(FLACHandle, TempByteArray)))
             End If
         Next

@@ -13,11 +13,12 @@ Public Class FlacTagTests
     Public Sub WritesReadsAndReplacesTags()
         Dim path As String = MakeFlac()
         Dim t As New TagInfoManager.TagInfo
-        t.Title = "Tëst = Titel" : t.Artist = "Artist" : t.Album = "Album" : t.Year = "2024"
+        ' "ALBUM=Album 1234" is 16 bytes: no padding after the array ends the field by chance.
+        t.Title = "Tëst = Titel" : t.Artist = "Artist" : t.Album = "Album 1234" : t.Year = "2024"
         t.TrackNo = "3" : t.Genre = "Rock" : t.Comment = "Comment"
         Call New TagInfoManager(path).WriteTagInfo(t)
         Dim r As TagInfoManager.TagInfo = New TagInfoManager(path).ReadTagInfo()
-        Assert.Equal("Tëst - Titel", r.Title) : Assert.Equal("Artist", r.Artist) : Assert.Equal("Album", r.Album)
+        Assert.Equal("Tëst - Titel", r.Title) : Assert.Equal("Artist", r.Artist) : Assert.Equal("Album 1234", r.Album)
         Assert.Equal("2024", r.Year) : Assert.Equal("3", r.TrackNo) : Assert.Equal("Rock", r.Genre) : Assert.Equal("Comment", r.Comment)
         ' Writing again replaces the whole block: fields left empty are gone.
         Dim t2 As New TagInfoManager.TagInfo
