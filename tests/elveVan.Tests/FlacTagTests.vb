@@ -1,17 +1,7 @@
 Public Class FlacTagTests
-    ''' <summary>A short FLAC file made through kzDecoderCore's kzFLAC encoder Declares.</summary>
-    Private Shared Function MakeFlac() As String
-        Dim path As String = TestWav.TempPath(".flac")
-        Dim h As IntPtr = IntPtr.Zero
-        Assert.Equal(0, ConverterModule.kzFLAC_EncoderInit(h, path, 44100, 16, 1, 8, 4608, 1, 0, 3))
-        Assert.Equal(0, ConverterModule.kzFLAC_EncoderProcess(h, TestWav.Tone(4410), 4410))
-        Assert.Equal(0, ConverterModule.kzFLAC_EncoderClose(h))
-        Return path
-    End Function
-
     <Fact>
     Public Sub WritesReadsAndReplacesTags()
-        Dim path As String = MakeFlac()
+        Dim path As String = TestFlac.Write(TestWav.TempPath(".flac"), TestWav.Tone(4410))
         Dim t As New TagInfoManager.TagInfo
         ' "ALBUM=Album 1234" is 16 bytes: no padding after the array ends the field by chance.
         t.Title = "Tëst = Titel" : t.Artist = "Artist" : t.Album = "Album 1234" : t.Year = "2024"
