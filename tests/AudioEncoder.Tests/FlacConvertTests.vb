@@ -1,14 +1,8 @@
 Public Class FlacConvertTests
-    Shared Sub New()
-        Dim lang As String = TestWav.TempPath(".xml")
-        File.WriteAllText(lang, "<lang name=""t""><section name=""Msg.Comp"" value=""Completed""/>" & _
-            "<section name=""efct.Mixdown"" value=""Mixdown""/><section name=""efct.Normalize"" value=""Normalize""/></lang>")
-        PublicModule.LangReaderInit(lang)
-    End Sub
-
     Private Shared Function Convert(ByVal src As String, ByVal quality As String) As String
         Dim conv As New AudioConverterCore
-        Assert.Equal("Completed", conv.AudioConvert(src, TestWav.TempPath(""), quality, ""))
+        AppSetup.Init()
+        Assert.Equal(LangReaderRead("Msg.Comp"), conv.AudioConvert(src, TestWav.TempPath(""), quality, ""))
         Return conv.OutputFileName
     End Function
 
