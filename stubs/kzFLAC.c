@@ -95,7 +95,7 @@ int kzFLAC_EncoderClose(void **handle)
 typedef struct {
     FLAC__StreamDecoder *dec;
     FLAC__uint64 total, end;   /* total samples (0: unknown); sample after the last decoded */
-    unsigned rate, bits, channels;
+    unsigned rate, channels;
     short *buf;
     int bufsize, count;        /* count: samples per channel waiting in buf */
     int pending, eof;          /* pending: buf holds the frame a seek decoded */
@@ -130,7 +130,6 @@ static void dec_meta(const FLAC__StreamDecoder *d, const FLAC__StreamMetadata *m
     if (m->type != FLAC__METADATA_TYPE_STREAMINFO) return;
     p->total = m->data.stream_info.total_samples;
     p->rate = m->data.stream_info.sample_rate;
-    p->bits = m->data.stream_info.bits_per_sample;
     p->channels = m->data.stream_info.channels;
 }
 
