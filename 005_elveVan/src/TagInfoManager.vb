@@ -312,7 +312,7 @@ EndRead:
                 ' only the text between the first and second '=', so any '=' in a value is
                 ' turned into '-'.
                 vcd(a) = vcd(a).Replace("=", "-")
-                kzOgg_Vorbis_CommentAdd(vc, System.Text.Encoding.UTF8.GetBytes(vcn(a) & "=" & vcd(a)))
+                kzOgg_Vorbis_CommentAdd(vc, System.Text.Encoding.UTF8.GetBytes(vcn(a) & "=" & vcd(a) & vbNullChar))
             End If
         Next
         tbt = TmpName
