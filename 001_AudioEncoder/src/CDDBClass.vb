@@ -142,7 +142,7 @@ Public Class CDDBClass
 
         Try
             RaiseEvent ChangeStatus("Connecting...")
-            p_Tcp.Connect("cddb.intnl.com", 8880)
+            p_Tcp.Connect(IniManager.ReadString("DATA", "CDDBServer", "cddb.intnl.com"), IniManager.ReadInteger("DATA", "CDDBPort", 8880))
             p_Stream = p_Tcp.GetStream()
         Catch ex As Exception
             Return -2
@@ -291,7 +291,7 @@ Public Class CDDBClass
             Select Case MSG
                 Case "200"
                     ReDim p_CDInfo.QueryLists(0)
-                    p_CDInfo.QueryLists(0) = CStr(newDATA.Split(Chr(&HD)).GetValue(1)).Substring(1)
+                    p_CDInfo.QueryLists(0) = CStr(newDATA.Split(Chr(&HD)).GetValue(0)).Substring(4)
                 Case "202"
 
                     Return -4

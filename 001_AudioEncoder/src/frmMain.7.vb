@@ -79,7 +79,7 @@ Partial Public Class frmMain
             If OutFolder = "" Then
                 ' With no folder given and no default, this uses the first three characters of the
                 ' executable path, e.g. "C:\".
-                OutFolder = Application.ExecutablePath.Substring(0, 3)
+                OutFolder = IO.Path.GetPathRoot(Application.ExecutablePath)
             End If
         End If
         x.SubItems(3).Text = OutFolder
