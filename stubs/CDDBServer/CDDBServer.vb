@@ -9,7 +9,7 @@ Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
 
-Module CDDBServer
+Public Module CDDBServer
     Private Root As String
     Private Const CrLf As String = vbCr & vbLf
 

@@ -1,0 +1,93 @@
+Imports System.Net
+Imports System.Net.Sockets
+
+''' <summary>CD tracks (the kzAkRip drive, the CD dialog, CDDB), AVI and MIDI sources.</summary>
+Public Class AvCdTests
+    Private Function Convert(ByVal inPath As String) As String
+        Dim core As New AudioConverterCore
+        Dim msg As String = core.AudioConvert(inPath, TestWav.TempPath(""), "Wave [16bit]", "")
+        Return If(core.OutputFileName, msg)
+    End Function
+
+    <Fact>
+    Public Sub CdDialogListsTracksAndDiscId()
+        MakeDisc(75, 150, 225)
+        Using dlg As New CD(New Form)
+            dlg.Show()
+            Application.DoEvents()
+            Dim list As ListView = CType(dlg.Controls.Find("TrackList", True)(0), ListView)
+            Assert.Equal({"0:01", "0:02", "0:03"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text))
+        End Using
+        Dim cddb As New CDDBClass("tester")
+        Assert.Equal(0, cddb.GetCDInfo(0))
+        ' CDDB: digit sums of 2, 3 and 5 s = 0x0a; 8 s - 2 s = 6 s; 3 tracks.
+        Assert.Equal("a000603", cddb.CDInfo.DiscID)
+        Assert.Equal({150, 225, 375}, cddb.CDInfo.OffsetOfTracks)
+    End Sub
+
+    <Fact>
+    Public Sub CddbQueriesAndReadsTheServer()
+        MakeDisc(75, 150, 225)
+        Dim db As String = Path.Combine(TestWav.TempPath(""), "rock")
+        Directory.CreateDirectory(db)
+        File.WriteAllLines(Path.Combine(db, "0a000603"), {"# xmcd", "DISCID=0a000603", "DTITLE=Someone / An Album", "TTITLE0=One", "TTITLE1=Two", "TTITLE2=Three"})
+        Dim free As New TcpListener(IPAddress.Loopback, 0)
+        free.Start()
+        Dim port As Integer = CType(free.LocalEndpoint, IPEndPoint).Port
+        free.Stop()
+        Dim server As New Threading.Thread(Sub() CDDBServer.Main({Path.GetDirectoryName(db), CStr(port)}))
+        server.IsBackground = True
+        server.Start()
+        IniManager.Write("DATA", "CDDBServer", "127.0.0.1")
+        IniManager.Write("DATA", "CDDBPort", port)
+        Dim cddb As New CDDBClass("tester")
+        Assert.Equal(0, cddb.GetCDInfo(0))
+        Dim connected As Integer = -2
+        For i As Integer = 1 To 20
+            connected = cddb.ConnectServer()
+            If connected <> -2 Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.Equal(0, connected)
+        Assert.Equal(0, cddb.GetDataQuery())
+        Assert.Equal(0, cddb.ReadData(0))
+        cddb.ConnectionClose()
+        Assert.Equal("rock", cddb.CDInfo.Category)
+        Assert.Equal("Someone", cddb.CDInfo.DiscAuther)
+        Assert.Equal("An Album", cddb.CDInfo.DiscTitle)
+        Assert.Equal({"One", "Two", "Three"}, cddb.CDInfo.TrackTitles)
+    End Sub
+
+    <Fact>
+    Public Sub CdTrackConvertsToWave()
+        Dim disc As String = MakeDisc(30, 45)
+        Dim outPath As String = Convert("CD0:" & PathSepString & "Track2.cda")
+        Assert.Equal(ReadWavData(Path.Combine(disc, "02.wav")), ReadWavData(outPath))
+    End Sub
+
+    <Fact>
+    Public Sub AviAudioConvertsToWave()
+        Dim tone As Short() = TestWav.Tone(11025, 2)
+        Assert.Equal(tone, ReadWavData(Convert(MakeAvi(TestWav.TempPath(".avi"), tone))))
+    End Sub
+
+    <Fact>
+    Public Sub AviWithoutAudioIsReported()
+        Dim lang As String = TestWav.TempPath(".xml")
+        File.WriteAllText(lang, "<file><lang name=""t""><section name=""Err.Avi.ReadStream"" value=""no audio"" /></lang></file>")
+        LangReaderInit(lang)
+        Try
+            Assert.Equal("Avi Reader (no audio)", Convert(MakeAvi(TestWav.TempPath(".avi"), Nothing)))
+        Finally
+            LangReaderClear()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MidiConvertsToItsLength()
+        Dim data As Short() = ReadWavData(Convert(MakeMidi(TestWav.TempPath(".mid"))))
+        ' Recorded: the start wait, the file's 500 ms, the end wait (44.1 kHz stereo).
+        Dim expected As Integer = IniManager.ReadInteger("DATA", "MidiStartWait", 500) + 500 + IniManager.ReadInteger("DATA", "MidiEndWait", 500)
+        Assert.InRange(data.Length / 88.2, expected - 20, expected + 250)
+    End Sub
+End Class
