@@ -3,14 +3,16 @@ Imports System.Net.Sockets
 
 ''' <summary>CD tracks (the kzAkRip drive, the CD dialog, CDDB), AVI and MIDI sources.</summary>
 Public Class AvCdTests
+    ''' <summary>Converts to Wave; gives the output's path, or the message of a failure.</summary>
     Private Function Convert(ByVal inPath As String) As String
-        Dim core As New AudioConverterCore
-        Dim msg As String = core.AudioConvert(inPath, TestWav.TempPath(""), "Wave [16bit]", "")
-        Return If(core.OutputFileName, msg)
+        Dim outPath As String = TestWav.TempPath("")
+        Dim msg As String = AppSetup.Convert(inPath, outPath, "Wave [16bit]")
+        Return If(msg = LangReaderRead("Msg.Comp"), outPath & ".wav", msg)
     End Function
 
     <Fact>
     Public Sub CdDialogListsTracksAndDiscId()
+        AppSetup.Init()
         MakeDisc(75, 150, 225)
         Using dlg As New CD(New Form)
             dlg.Show()
@@ -27,6 +29,7 @@ Public Class AvCdTests
 
     <Fact>
     Public Sub CddbQueriesAndReadsTheServer()
+        AppSetup.Init()
         MakeDisc(75, 150, 225)
         Dim db As String = Path.Combine(TestWav.TempPath(""), "rock")
         Directory.CreateDirectory(db)
@@ -73,14 +76,8 @@ Public Class AvCdTests
 
     <Fact>
     Public Sub AviWithoutAudioIsReported()
-        Dim lang As String = TestWav.TempPath(".xml")
-        File.WriteAllText(lang, "<file><lang name=""t""><section name=""Err.Avi.ReadStream"" value=""no audio"" /></lang></file>")
-        LangReaderInit(lang)
-        Try
-            Assert.Equal("Avi Reader (no audio)", Convert(MakeAvi(TestWav.TempPath(".avi"), Nothing)))
-        Finally
-            LangReaderClear()
-        End Try
+        Dim msg As String = Convert(MakeAvi(TestWav.TempPath(".avi"), Nothing))
+        Assert.Equal("Avi Reader (" & LangReaderRead("Err.Avi.ReadStream") & ")", msg)
     End Sub
 
     <Fact>
