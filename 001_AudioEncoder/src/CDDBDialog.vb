@@ -28,10 +28,6 @@ Public Class CDDBDialog
         Me.Show()
         Application.DoEvents()
 
-        ' Starts as No so every early exit ends the dialog as No; only a successful ReadData sets
-        ' OK.
-        Me.DialogResult = System.Windows.Forms.DialogResult.No
-
         Thrd = New Threading.Thread(AddressOf CDDBThread)
         Thrd.Start()
 
@@ -90,6 +86,8 @@ Public Class CDDBDialog
                 p_CDDB.ConnectionClose()
             Catch
             End Try
+            ' Every early exit ends the dialog as No; only a successful ReadData sets OK.
+            If Me.DialogResult <> Windows.Forms.DialogResult.OK Then Me.DialogResult = Windows.Forms.DialogResult.No
             Me.Close()
         End Try
     End Sub
