@@ -3,7 +3,8 @@
  * A file is "played" by the clock: the position runs from where it was started until the
  * length, then the player stops. The length of a MIDI file comes from its own events and tempo
  * changes; that of any other file (AVI) is its audio stream's duration, read with Debian's
- * libavformat. Volume (0-100) is only kept. Status: 0 stopped, 1 playing, 2 paused. */
+ * libavformat; a file with nothing to play (no audio, no length) does not open. Volume (0-100) is
+ * only kept. Status: 0 stopped, 1 playing, 2 paused. Without an open file, the position is -1. */
 #include <libavformat/avformat.h>
 #include <stdint.h>
 #include <stdio.h>
@@ -173,7 +174,7 @@ int kzDxPlayer_FileOpen(void **handle, const uint16_t *bytWFilePath)
         fclose(f);
     }
     free(path);
-    if (len < 0) return -1;
+    if (len <= 0) return -1;       /* nothing to play */
     Player *pl = calloc(1, sizeof *pl);
     pl->length = len;
     pl->volume = 100;
@@ -235,7 +236,7 @@ int kzDxPlayer_SetPosition(void **handle, int NewPos)
 int kzDxPlayer_GetPosition(void **handle)
 {
     Player *pl = tick(handle);
-    return pl ? (int)pl->base : 0;
+    return pl ? (int)pl->base : -1;
 }
 
 int kzDxPlayer_GetPlayStatus(void **handle)
