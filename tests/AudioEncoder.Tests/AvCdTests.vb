@@ -16,7 +16,6 @@ Public Class AvCdTests
         MakeDisc(75, 150, 225)
         Using dlg As New CD(New Form)
             dlg.Show()
-            Application.DoEvents()
             Dim list As ListView = CType(dlg.Controls.Find("TrackList", True)(0), ListView)
             Assert.Equal({"0:01", "0:02", "0:03"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text))
         End Using
