@@ -6,6 +6,7 @@
  * libavformat; a file with nothing to play (no audio, no length) does not open. Volume (0-100) is
  * only kept. Status: 0 stopped, 1 playing, 2 paused. Without an open file, the position is -1. */
 #include <libavformat/avformat.h>
+#include <iconv.h>
 #include <stdint.h>
 #include <stdio.h>
 #include <stdlib.h>
@@ -27,20 +28,15 @@ static double now_ms(void)
 /* The path arrives as UTF-16LE code units ending with a 0 unit. */
 static char *utf8_path(const uint16_t *w)
 {
-    size_t n = 0, o = 0;
-    char *s;
+    size_t n = 0, out;
+    char *s, *o, *in = (char *)w;
+    iconv_t cd = iconv_open("UTF-8", "UTF-16LE");
     while (w[n]) n++;
-    s = malloc(n * 3 + 1);
-    for (size_t i = 0; i < n; i++) {
-        uint32_t c = w[i];
-        if (c >= 0xD800 && c < 0xDC00 && i + 1 < n && w[i + 1] >= 0xDC00 && w[i + 1] < 0xE000)
-            c = 0x10000 + ((c - 0xD800) << 10) + (w[++i] - 0xDC00);
-        if (c < 0x80) s[o++] = c;
-        else if (c < 0x800) { s[o++] = 0xC0 | c >> 6; s[o++] = 0x80 | (c & 63); }
-        else if (c < 0x10000) { s[o++] = 0xE0 | c >> 12; s[o++] = 0x80 | (c >> 6 & 63); s[o++] = 0x80 | (c & 63); }
-        else { s[o++] = 0xF0 | c >> 18; s[o++] = 0x80 | (c >> 12 & 63); s[o++] = 0x80 | (c >> 6 & 63); s[o++] = 0x80 | (c & 63); }
-    }
-    s[o] = 0;
+    n *= 2;
+    out = n * 2;
+    s = o = calloc(1, out + 1);
+    iconv(cd, &in, &n, &o, &out);
+    iconv_close(cd);
     return s;
 }
 
