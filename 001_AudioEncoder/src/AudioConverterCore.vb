@@ -721,7 +721,7 @@ ErrorHandling:
 
         ChangeStatusMsg(LangReaderRead("Msg.RecordingMIDI"))
         Try
-            returnValue = kzDxPlayer_FileOpen(HPLAYER, System.Text.Encoding.Unicode.GetBytes(strInFile))
+            returnValue = kzDxPlayer_FileOpen(HPLAYER, System.Text.Encoding.Unicode.GetBytes(strInFile & vbNullChar))
             If returnValue <> 0 Then Throw New Exception
             nLen = kzDxPlayer_GetLength(HPLAYER)
             If nLen <= 0 Then Throw New Exception

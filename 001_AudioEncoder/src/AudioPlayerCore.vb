@@ -274,7 +274,7 @@ Public Class AudioPlayerCore
                 Return Nothing
             End If
             If m_PlayerType = PlayerType.DirectXPlayer Then
-                If ConverterModule.kzDxPlayer_FileOpen(p_Handle, System.Text.Encoding.Unicode.GetBytes(PlayerParam.AudioFilePath)) = 0 Then
+                If ConverterModule.kzDxPlayer_FileOpen(p_Handle, System.Text.Encoding.Unicode.GetBytes(PlayerParam.AudioFilePath & vbNullChar)) = 0 Then
                     PlayerParam.TimeLength = ConverterModule.kzDxPlayer_GetLength(p_Handle)
                     ' A length of zero or less is reported as an error, and playback is not
                     ' started.

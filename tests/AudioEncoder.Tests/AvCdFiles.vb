@@ -44,10 +44,10 @@ Public Module AvCdFiles
         Return path
     End Function
 
-    ''' <summary>A one-track MIDI file, 96 ticks a quarter: tempo 250000 us, after one quarter
-    ''' 125000 us, a note lasting three quarters in all: 250 + 2 * 125 = 500 ms.</summary>
+    ''' <summary>A one-track MIDI file, 96 ticks a quarter: tempo 500000 us, after one quarter
+    ''' 62500 us, a note lasting three quarters in all: 500 + 2 * 62.5 = 625 ms.</summary>
     Public Function MakeMidi(ByVal path As String) As String
-        Dim trk As Byte() = {0, &HFF, &H51, 3, &H3, &HD0, &H90, 0, &H90, 60, 100, &H60, &HFF, &H51, 3, &H1, &HE8, &H48, &H81, &H40, &H80, 60, 0, 0, &HFF, &H2F, 0}
+        Dim trk As Byte() = {0, &HFF, &H51, 3, &H7, &HA1, &H20, 0, &H90, 60, 100, &H60, &HFF, &H51, 3, &H0, &HF4, &H24, &H81, &H40, &H80, 60, 0, 0, &HFF, &H2F, 0}
         Dim head As Byte() = {Asc("M"), Asc("T"), Asc("h"), Asc("d"), 0, 0, 0, 6, 0, 0, 0, 1, 0, 96, Asc("M"), Asc("T"), Asc("r"), Asc("k"), 0, 0, 0, CByte(trk.Length)}
         File.WriteAllBytes(path, head.Concat(trk).ToArray())
         Return path

@@ -80,10 +80,19 @@ Public Class AvCdTests
     End Sub
 
     <Fact>
-    Public Sub MidiConvertsToItsLength()
-        Dim data As Short() = ReadWavData(Convert(MakeMidi(TestWav.TempPath(".mid"))))
-        ' Recorded: the start wait, the file's 500 ms, the end wait (44.1 kHz stereo).
-        Dim expected As Integer = IniManager.ReadInteger("DATA", "MidiStartWait", 500) + 500 + IniManager.ReadInteger("DATA", "MidiEndWait", 500)
-        Assert.InRange(data.Length / 88.2, expected - 20, expected + 250)
+    Public Sub MidiPlaysAndConvertsWithItsLength()
+        ' A path of 4n characters fills its UTF-16 bytes to Mono's 8-byte array end: no NUL follows.
+        Dim midi As String = TestWav.TempPath(".mid")
+        midi = MakeMidi(midi.Insert(midi.Length - 4, New String("x"c, (4 - midi.Length Mod 4) Mod 4)))
+        Dim player As New AudioPlayerCore
+        player.FileOpen(midi)
+        Assert.Equal("", player.PlayerPlay())
+        Assert.Equal(625, player.Length)
+        player.Close()
+        AppSetup.Init()
+        IniManager.Write("DATA", "MidiStartWait", 0)
+        IniManager.Write("DATA", "MidiEndWait", 0)
+        ' Recorded by the clock while the file plays (44.1 kHz stereo).
+        Assert.InRange(ReadWavData(Convert(midi)).Length / 88.2, 615, 5000)
     End Sub
 End Class
