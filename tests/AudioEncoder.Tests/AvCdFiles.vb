@@ -58,8 +58,9 @@ Public Module AvCdFiles
     Public Function MakeDisc(ByVal ParamArray frames() As Integer) As String
         Dim dir As String = TestWav.TempPath("")
         Directory.CreateDirectory(dir)
-        For i As Integer = 0 To frames.Length - 1
-            TestWav.Write(Path.Combine(dir, String.Format("{0:00}.wav", i + 1)), TestWav.Tone(frames(i) * 588, 2).Select(Function(v) CShort(v \ (i + 1))).ToArray(), 44100, 2)
+        For i As Integer = 1 To frames.Length
+            Dim n As Integer = i
+            TestWav.Write(Path.Combine(dir, String.Format("{0:00}.wav", n)), TestWav.Tone(frames(n - 1) * 588, 2).Select(Function(v) CShort(v \ n)).ToArray(), 44100, 2)
         Next
         Environment.SetEnvironmentVariable("KZAKRIP_DISC", dir)
         Return dir
