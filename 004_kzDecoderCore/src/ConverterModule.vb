@@ -152,7 +152,7 @@ Public Module ConverterModule
     Public Declare Function kzAPE_TagReaderInit Lib "kzAPE.dll" (ByRef Handle As IntPtr, ByVal ApeFile As String) As Integer
     Public Declare Function kzAPE_TagReaderReadTag Lib "kzAPE.dll" _
     (ByRef Handle As IntPtr, ByVal FieldName As String, ByRef FieldValue As IntPtr, ByRef FieldSize As Integer) As Integer
-    Public Declare Sub kzAPE_TagReaderAddField Lib "kzAPE.dll" (ByRef Handle As IntPtr, ByVal FieldName As String, ByVal FieldValue As String)
+    Public Declare Sub kzAPE_TagReaderAddField Lib "kzAPE.dll" (ByRef Handle As IntPtr, ByVal FieldName As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal FieldValue As String)
     Public Declare Sub kzAPE_TagReaderSave Lib "kzAPE.dll" (ByRef Handle As IntPtr)
     Public Declare Sub kzAPE_TagReaderClearTag Lib "kzAPE.dll" (ByRef Handle As IntPtr)
     Public Declare Sub kzAPE_TagReaderClose Lib "kzAPE.dll" (ByRef Handle As IntPtr)
