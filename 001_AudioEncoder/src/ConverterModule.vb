@@ -10,7 +10,7 @@ Public Module ConverterModule
     ''' The handle is passed ByRef on every call, so Init can write it back into the caller's
     ''' variable.
     ''' </summary>
-    Declare Function kzAPE_InitComp Lib "kzAPE.dll" (ByRef Handle As IntPtr, ByVal FilePath As String, ByVal SamplingRate As Integer, ByVal BitDepth As Integer, ByVal Channels As Integer, ByVal MaxBufferSize As Integer, ByVal CompLevel As Integer) As Integer
+    Declare Function kzAPE_InitComp Lib "kzAPE.dll" (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal FilePath As String, ByVal SamplingRate As Integer, ByVal BitDepth As Integer, ByVal Channels As Integer, ByVal MaxBufferSize As Integer, ByVal CompLevel As Integer) As Integer
     ''' <summary>
     ''' A Short array is passed as a pointer to its first element, so BufferSize must describe no
     ''' more data than the array holds.
@@ -222,7 +222,7 @@ Public Module ConverterModule
 #End Region
 
 #Region "kzTvq API"
-    Declare Function tvqEncoderInit Lib "kzTvq.dll" (ByRef Handle As IntPtr, ByVal OutTvqPath As String, ByVal Channels As Integer, ByVal SamplingRate As Integer, ByVal Bitrate As Integer, ByVal N_CAN As Integer) As Integer
+    Declare Function tvqEncoderInit Lib "kzTvq.dll" (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal OutTvqPath As String, ByVal Channels As Integer, ByVal SamplingRate As Integer, ByVal Bitrate As Integer, ByVal N_CAN As Integer) As Integer
     Declare Function tvqEncoderEncode Lib "kzTvq.dll" (ByRef Handle As IntPtr, ByVal Buffer() As Short) As Integer
     Declare Function tvqEncoderClose Lib "kzTvq.dll" (ByRef Handle As IntPtr) As Integer
 

@@ -133,13 +133,13 @@ Public Module ConverterModule
     ''' goes through ANSI conversion, so characters outside the system code page do not survive.
     ''' </summary>
     Public Declare Function kzAPE_InitComp Lib "kzAPE.dll" _
-    (ByRef Handle As IntPtr, ByVal FilePath As String, ByVal SamplingRate As Integer, ByVal BitDepth As Integer, ByVal Channels As Integer, _
+    (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal FilePath As String, ByVal SamplingRate As Integer, ByVal BitDepth As Integer, ByVal Channels As Integer, _
     ByVal MaxBufferSize As Integer, ByVal CompLevel As Integer) As Integer
     Public Declare Function kzAPE_Compress Lib "kzAPE.dll" (ByRef Handle As IntPtr, ByVal Buffer() As Short, ByVal BufferSize As Integer) As Integer
     Public Declare Sub kzAPE_FreeComp Lib "kzAPE.dll" (ByRef Handle As IntPtr)
 
     Public Declare Function kzAPE_InitDecomp Lib "kzAPE.dll" _
-    (ByRef Handle As IntPtr, ByVal FilePath As String, ByRef SamplingRate As Integer, ByRef BitDepth As Integer, ByRef Channels As Integer, ByRef BlockSize As Integer) As Integer
+    (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal FilePath As String, ByRef SamplingRate As Integer, ByRef BitDepth As Integer, ByRef Channels As Integer, ByRef BlockSize As Integer) As Integer
     ''' <summary>
     ''' Pointer comes back as native memory and is later handed to kzAPE_FreeDecomp along with the
     ''' handle, so keep it until then.
@@ -149,7 +149,7 @@ Public Module ConverterModule
     Public Declare Function kzAPE_SetTimePosition Lib "kzAPE.dll" (ByRef Handle As IntPtr, ByVal NewMSec As Integer) As Integer
     Public Declare Sub kzAPE_FreeDecomp Lib "kzAPE.dll" (ByRef Handle As IntPtr, ByRef Pointer As IntPtr)
 
-    Public Declare Function kzAPE_TagReaderInit Lib "kzAPE.dll" (ByRef Handle As IntPtr, ByVal ApeFile As String) As Integer
+    Public Declare Function kzAPE_TagReaderInit Lib "kzAPE.dll" (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal ApeFile As String) As Integer
     Public Declare Function kzAPE_TagReaderReadTag Lib "kzAPE.dll" _
     (ByRef Handle As IntPtr, ByVal FieldName As String, ByRef FieldValue As IntPtr, ByRef FieldSize As Integer) As Integer
     Public Declare Sub kzAPE_TagReaderAddField Lib "kzAPE.dll" (ByRef Handle As IntPtr, ByVal FieldName As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal FieldValue As String)
@@ -313,11 +313,11 @@ Public Module ConverterModule
 #End Region
 
 #Region "TwinVQコーデック関連"
-    Public Declare Function tvqEncoderInit Lib "kzTvq.dll" (ByRef Handle As IntPtr, ByVal OutTvqPath As String, ByVal Channels As Integer, ByVal SamplingRate As Integer, ByVal Bitrate As Integer, ByVal N_CAN As Integer) As Integer
+    Public Declare Function tvqEncoderInit Lib "kzTvq.dll" (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal OutTvqPath As String, ByVal Channels As Integer, ByVal SamplingRate As Integer, ByVal Bitrate As Integer, ByVal N_CAN As Integer) As Integer
     Public Declare Function tvqEncoderEncode Lib "kzTvq.dll" (ByRef Handle As IntPtr, ByVal Buffer() As Short) As Integer
     Public Declare Function tvqEncoderClose Lib "kzTvq.dll" (ByRef Handle As IntPtr) As Integer
 
-    Public Declare Function tvqDecoderInit Lib "kzTvq.dll" (ByRef Handle As IntPtr, ByVal TvqPath As String, ByRef SamplingRate As Integer, ByRef Channels As Integer, ByRef BufSize As Integer) As Integer
+    Public Declare Function tvqDecoderInit Lib "kzTvq.dll" (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal TvqPath As String, ByRef SamplingRate As Integer, ByRef Channels As Integer, ByRef BufSize As Integer) As Integer
     Public Declare Function tvqDecoderDecode Lib "kzTvq.dll" (ByRef Handle As IntPtr, ByRef pBuffer As IntPtr) As Integer
     Public Declare Function tvqDecoderSetTimePosition Lib "kzTvq.dll" (ByRef Handle As IntPtr, ByVal NewPos As Integer) As Integer
     Public Declare Function tvqDecoderGetTimeLength Lib "kzTvq.dll" (ByRef Handle As IntPtr) As Integer
@@ -489,7 +489,7 @@ Public Module ConverterModule
     ''' Only KzTLA_Init takes the handle by reference so it can fill it. The other KzTLA calls take
     ''' it by value, so pass them the IntPtr this call wrote.
     ''' </summary>
-    Public Declare Function KzTLA_Init Lib "KzTLADLL.dll" (ByRef handle As IntPtr, ByVal inpath As String) As Integer
+    Public Declare Function KzTLA_Init Lib "KzTLADLL.dll" (ByRef handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal inpath As String) As Integer
     ''' <summary>
     ''' Long is 64-bit in Visual Basic .NET, so length here and newPos in KzTLA_Seek are 64-bit,
     ''' unlike the Integer times used by the other decoders.

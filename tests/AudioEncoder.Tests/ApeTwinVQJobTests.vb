@@ -2,8 +2,9 @@ Imports System.Linq
 
 ''' <summary>Monkey'sAudio and TwinVQ jobs through AudioConverterCore, with their tags through TagInfoManager.</summary>
 Public Class ApeTwinVQJobTests
+    ' Names and tags end in Japanese: each native call must hand them over whole (LPStr).
     Private Shared Function Convert(ByVal inPath As String, ByVal quality As String, ByVal ext As String) As String
-        Dim outPath As String = TestWav.TempPath("")
+        Dim outPath As String = TestWav.TempPath("日本の曲")
         AppSetup.Init()
         Assert.Equal(LangReaderRead("Msg.Comp"), AppSetup.Convert(inPath, outPath, quality))
         Return outPath & ext
@@ -20,7 +21,7 @@ Public Class ApeTwinVQJobTests
     End Function
 
     Private Shared Sub TagRoundTrip(ByVal path As String)
-        Dim tag As New elveVan.TagInfoManager.TagInfo("Título", "Artist", "Album", "Comment", "2003", "7", "")
+        Dim tag As New elveVan.TagInfoManager.TagInfo("タイトル", "Artist", "Album", "Comment", "2003", "7", "")
         Call New elveVan.TagInfoManager(path).WriteTagInfo(tag)
         Dim got As elveVan.TagInfoManager.TagInfo = New elveVan.TagInfoManager(path).ReadTagInfo()
         Assert.Equal(tag.Title, got.Title) : Assert.Equal(tag.Artist, got.Artist) : Assert.Equal(tag.Album, got.Album)
