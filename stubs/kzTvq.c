@@ -155,6 +155,7 @@ int tvqDecoderSetTimePosition(void **handle, int newPos)
     if (!t) return -1;
     frame = (int64_t)(newPos < 0 ? 0 : newPos) * t->rate / 1000;
     if (frame > t->totalFrames) frame = t->totalFrames;
+    frame -= frame % (t->chunk / t->channels);     /* to the start of its chunk, as encoded */
     if (fseek(t->f, t->dataStart + (long)(frame * 2 * t->channels), SEEK_SET) != 0) return -1;
     t->frame = frame;
     return 0;
