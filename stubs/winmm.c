@@ -300,7 +300,7 @@ int waveOutClose(void *hwo)
     return MMSYSERR_NOERROR;
 }
 
-/* Bytes played since open or reset: the finished buffers and the part of the playing one. */
+/* Bytes played since open or reset: the finished buffers and what has played of the queued ones. */
 int waveOutGetPosition(void *hwo, MMTIME *t, uint32_t cb)
 {
     Device *d = find(hwo);
@@ -310,8 +310,10 @@ int waveOutGetPosition(void *hwo, MMTIME *t, uint32_t cb)
     pthread_mutex_lock(&d->mu);
     uint64_t pos = d->played;
     if (d->nqueue > 0 && d->head_started) {
-        double played = ((d->paused ? d->paused_at : now()) - d->head_start) * d->fmt.nAvgBytesPerSec;
-        if (played > d->queue[0]->dwBufferLength) played = d->queue[0]->dwBufferLength;
+        /* counted from the clock over the whole queue, so a late wake of the thread holds nothing up */
+        double queued = 0, played = ((d->paused ? d->paused_at : now()) - d->head_start) * d->fmt.nAvgBytesPerSec;
+        for (int i = 0; i < d->nqueue; i++) queued += d->queue[i]->dwBufferLength;
+        if (played > queued) played = queued;
         if (played > 0) pos += (uint64_t)played - (uint64_t)played % d->fmt.nBlockAlign;
     }
     pthread_mutex_unlock(&d->mu);
