@@ -66,9 +66,10 @@ Partial Public Class frmMain
     Public Declare Function AdjustTokenPrivileges Lib "advapi32.dll" (ByVal TokenHandle As Integer, ByVal DisableAllPrivileges As Integer, ByRef NewState As TOKEN_PRIVILEGES, ByVal BufferLength As Integer, ByRef PreviousState As TOKEN_PRIVILEGES, ByRef ReturnLength As Integer) As Integer
     ''' <summary>
     ''' Because of the A alias, the privilege name is passed as an ANSI string. Declare without a
-    ''' charset modifier marshals strings as ANSI, which matches it.
+    ''' charset modifier marshals strings as ANSI, which matches it. The system name is passed in
+    ''' only, so Nothing reaches it as a null pointer under Mono too.
     ''' </summary>
-    Public Declare Function LookupPrivilegeValue Lib "advapi32.dll" Alias "LookupPrivilegeValueA" (ByVal lpSystemName As String, ByVal lpName As String, ByRef lpLuid As tagLUID) As Integer
+    Public Declare Function LookupPrivilegeValue Lib "advapi32.dll" Alias "LookupPrivilegeValueA" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpSystemName As String, ByVal lpName As String, ByRef lpLuid As tagLUID) As Integer
 
     ''' <summary>
     ''' These are bit flags and are combined with Or. For example, EWX_SHUTDOWN Or EWX_FORCE = 1 Or

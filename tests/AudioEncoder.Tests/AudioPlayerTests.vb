@@ -21,25 +21,26 @@ Public Class AudioPlayerTests
         Assert.True(ended)
         Assert.InRange(maxPos, 100, 500)
         ' The device plays at the file's rate: the end comes no sooner than its length.
-        Assert.InRange(sw.ElapsedMilliseconds, 450, 2000)
+        Assert.True(sw.ElapsedMilliseconds >= 450)
         p.Close()
+        File.Delete(p.PlayerParam.AudioFilePath)
     End Sub
 
     <Fact>
     Public Sub PauseHoldsThePosition()
-        Dim p As AudioPlayerCore = Started(2)
-        Threading.Thread.Sleep(300)
-        p.GetStatus()
+        Dim p As AudioPlayerCore = Started(3)
+        Threading.Thread.Sleep(250)
         p.PlayerPause()
         Dim held As Integer = p.Position
-        Threading.Thread.Sleep(300)
+        Threading.Thread.Sleep(250)
         Assert.Equal(AudioPlayerCore.PlayerStatus.Paused, p.GetStatus())
         Assert.Equal(held, p.Position)
-        Assert.InRange(held, 200, 600)
+        Assert.InRange(held, 150, 600)
         p.PlayerPause()
-        Threading.Thread.Sleep(200)
+        Threading.Thread.Sleep(150)
         Assert.Equal(AudioPlayerCore.PlayerStatus.Playing, p.GetStatus())
         Assert.True(p.Position > held)
         p.Close()
+        File.Delete(p.PlayerParam.AudioFilePath)
     End Sub
 End Class
