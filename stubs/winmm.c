@@ -76,7 +76,7 @@ typedef struct Device {
     pthread_mutex_t mu;
     pthread_cond_t wake, idle;
     pthread_t thread;
-    int quit, paused, in_callback;
+    int quit, detached, paused, in_callback;
     WAVEFORMAT fmt;
     WAVECALLBACK callback;
     uintptr_t instance;
@@ -150,6 +150,11 @@ static void *play_thread(void *arg)
         deliver(d, h);
     }
     pthread_mutex_unlock(&d->mu);
+    if (d->detached) {   /* closed from its own callback: the thread frees the device last */
+        free(d->queue);
+        free(d->returned);
+        free(d);
+    }
     return NULL;
 }
 
@@ -221,7 +226,6 @@ int waveOutWrite(void *hwo, WAVEHDR *h, uint32_t cb)
         d->cap = cap;
     }
     h->dwFlags = (h->dwFlags & ~WHDR_DONE) | WHDR_INQUEUE;
-    h->dwBufferLength -= h->dwBufferLength % d->fmt.nBlockAlign;
     d->queue[d->nqueue++] = h;
     pthread_cond_signal(&d->wake);
     pthread_mutex_unlock(&d->mu);
@@ -289,11 +293,17 @@ int waveOutClose(void *hwo)
     pthread_mutex_unlock(&devices_mu);
     pthread_mutex_lock(&d->mu);
     d->quit = 1;
-    pthread_cond_signal(&d->wake);
-    pthread_mutex_unlock(&d->mu);
-    if (!pthread_equal(pthread_self(), d->thread)) pthread_join(d->thread, NULL);
-    else pthread_detach(d->thread);
     for (int i = 0; i < d->nqueue; i++) d->queue[i]->dwFlags = (d->queue[i]->dwFlags & ~WHDR_INQUEUE) | WHDR_DONE;
+    d->nqueue = 0;
+    pthread_cond_signal(&d->wake);
+    if (pthread_equal(pthread_self(), d->thread)) {
+        d->detached = 1;
+        pthread_detach(d->thread);
+        pthread_mutex_unlock(&d->mu);
+        return MMSYSERR_NOERROR;
+    }
+    pthread_mutex_unlock(&d->mu);
+    pthread_join(d->thread, NULL);
     free(d->queue);
     free(d->returned);
     free(d);
@@ -342,10 +352,10 @@ int waveOutGetVolume(void *hwo, uint32_t *pdwVolume)
 
 uint32_t waveOutGetNumDevs(void) { return 1; }
 
-int waveOutGetDevCapsA(uintptr_t uDeviceID, WAVEOUTCAPS *caps, uint32_t cb)
+int waveOutGetDevCapsA(uint32_t uDeviceID, WAVEOUTCAPS *caps, uint32_t cb)
 {
     (void)cb;
-    if (uDeviceID != 0 && (uint32_t)uDeviceID != WAVE_MAPPER && !find((void *)uDeviceID)) return MMSYSERR_BADDEVICEID;
+    if (uDeviceID != 0 && uDeviceID != WAVE_MAPPER) return MMSYSERR_BADDEVICEID;
     if (!caps) return MMSYSERR_INVALPARAM;
     memset(caps, 0, sizeof *caps);
     caps->wMid = 1;
