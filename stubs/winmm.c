@@ -3,7 +3,7 @@
  * winmm.dll: a plain stand-in for the sound device. This machine has no sound card, so the
  * stand-in plays with no sound.
  *
- * waveOut: one output device with a name. It takes the PCM format it is opened with and the
+ * waveOut: one output device (ID 0 or WAVE_MAPPER). It takes the PCM format it is opened with and the
  * written buffers in order, and plays each one at the format's real rate (its byte count over
  * nAvgBytesPerSec) on its own thread; then it marks the header done and calls the callback
  * (CALLBACK_FUNCTION) with WOM_DONE from that thread. The position counts the bytes played since
@@ -60,14 +60,6 @@ typedef struct {
 } WAVEHDR;
 
 typedef struct { int32_t wType, u, x; } MMTIME;
-
-typedef struct {
-    int16_t wMid, wPid;
-    int32_t vDriverVersion;
-    char szPname[64];
-    int32_t dwFormats;
-    int16_t wChannels, dwSupport;
-} WAVEOUTCAPS;
 
 typedef void (*WAVECALLBACK)(void *hwo, uint32_t uMsg, uintptr_t dwInstance, WAVEHDR *hdr, uintptr_t dwParam2);
 
@@ -347,23 +339,6 @@ int waveOutGetVolume(void *hwo, uint32_t *pdwVolume)
     if (!is_device(hwo)) return MMSYSERR_INVALHANDLE;
     if (!pdwVolume) return MMSYSERR_INVALPARAM;
     *pdwVolume = volume;
-    return MMSYSERR_NOERROR;
-}
-
-uint32_t waveOutGetNumDevs(void) { return 1; }
-
-int waveOutGetDevCapsA(uint32_t uDeviceID, WAVEOUTCAPS *caps, uint32_t cb)
-{
-    (void)cb;
-    if (uDeviceID != 0 && uDeviceID != WAVE_MAPPER) return MMSYSERR_BADDEVICEID;
-    if (!caps) return MMSYSERR_INVALPARAM;
-    memset(caps, 0, sizeof *caps);
-    caps->wMid = 1;
-    caps->vDriverVersion = 0x100;
-    strcpy(caps->szPname, "Silent wave output (no sound card)");
-    caps->dwFormats = 0xFFF;       /* the 8/16-bit, mono/stereo formats at 11, 22 and 44 kHz */
-    caps->wChannels = 2;
-    caps->dwSupport = 0x4 | 0x8;   /* volume, left and right */
     return MMSYSERR_NOERROR;
 }
 
