@@ -3,7 +3,7 @@
  * winmm.dll: a plain stand-in for the sound device. This machine has no sound card, so the
  * stand-in plays with no sound.
  *
- * waveOut: one output device with a name. It takes the PCM format it is opened with and the
+ * waveOut: one output device (ID 0 or WAVE_MAPPER). It takes the PCM format it is opened with and the
  * written buffers in order, and plays each one at the format's real rate (its byte count over
  * nAvgBytesPerSec) on its own thread; then it marks the header done and calls the callback
  * (CALLBACK_FUNCTION) with WOM_DONE from that thread. The position counts the bytes played since
@@ -61,14 +61,6 @@ typedef struct {
 
 typedef struct { int32_t wType, u, x; } MMTIME;
 
-typedef struct {
-    int16_t wMid, wPid;
-    int32_t vDriverVersion;
-    char szPname[64];
-    int32_t dwFormats;
-    int16_t wChannels, dwSupport;
-} WAVEOUTCAPS;
-
 typedef void (*WAVECALLBACK)(void *hwo, uint32_t uMsg, uintptr_t dwInstance, WAVEHDR *hdr, uintptr_t dwParam2);
 
 typedef struct Device {
@@ -76,7 +68,7 @@ typedef struct Device {
     pthread_mutex_t mu;
     pthread_cond_t wake, idle;
     pthread_t thread;
-    int quit, paused, in_callback;
+    int quit, detached, paused, in_callback;
     WAVEFORMAT fmt;
     WAVECALLBACK callback;
     uintptr_t instance;
@@ -150,6 +142,11 @@ static void *play_thread(void *arg)
         deliver(d, h);
     }
     pthread_mutex_unlock(&d->mu);
+    if (d->detached) {   /* closed from its own callback: the thread frees the device last */
+        free(d->queue);
+        free(d->returned);
+        free(d);
+    }
     return NULL;
 }
 
@@ -221,7 +218,6 @@ int waveOutWrite(void *hwo, WAVEHDR *h, uint32_t cb)
         d->cap = cap;
     }
     h->dwFlags = (h->dwFlags & ~WHDR_DONE) | WHDR_INQUEUE;
-    h->dwBufferLength -= h->dwBufferLength % d->fmt.nBlockAlign;
     d->queue[d->nqueue++] = h;
     pthread_cond_signal(&d->wake);
     pthread_mutex_unlock(&d->mu);
@@ -289,18 +285,24 @@ int waveOutClose(void *hwo)
     pthread_mutex_unlock(&devices_mu);
     pthread_mutex_lock(&d->mu);
     d->quit = 1;
-    pthread_cond_signal(&d->wake);
-    pthread_mutex_unlock(&d->mu);
-    if (!pthread_equal(pthread_self(), d->thread)) pthread_join(d->thread, NULL);
-    else pthread_detach(d->thread);
     for (int i = 0; i < d->nqueue; i++) d->queue[i]->dwFlags = (d->queue[i]->dwFlags & ~WHDR_INQUEUE) | WHDR_DONE;
+    d->nqueue = 0;
+    pthread_cond_signal(&d->wake);
+    if (pthread_equal(pthread_self(), d->thread)) {
+        d->detached = 1;
+        pthread_detach(d->thread);
+        pthread_mutex_unlock(&d->mu);
+        return MMSYSERR_NOERROR;
+    }
+    pthread_mutex_unlock(&d->mu);
+    pthread_join(d->thread, NULL);
     free(d->queue);
     free(d->returned);
     free(d);
     return MMSYSERR_NOERROR;
 }
 
-/* Bytes played since open or reset: the finished buffers and the part of the playing one. */
+/* Bytes played since open or reset: the finished buffers and what has played of the queued ones. */
 int waveOutGetPosition(void *hwo, MMTIME *t, uint32_t cb)
 {
     Device *d = find(hwo);
@@ -310,8 +312,10 @@ int waveOutGetPosition(void *hwo, MMTIME *t, uint32_t cb)
     pthread_mutex_lock(&d->mu);
     uint64_t pos = d->played;
     if (d->nqueue > 0 && d->head_started) {
-        double played = ((d->paused ? d->paused_at : now()) - d->head_start) * d->fmt.nAvgBytesPerSec;
-        if (played > d->queue[0]->dwBufferLength) played = d->queue[0]->dwBufferLength;
+        /* counted from the clock over the whole queue, so a late wake of the thread holds nothing up */
+        double queued = 0, played = ((d->paused ? d->paused_at : now()) - d->head_start) * d->fmt.nAvgBytesPerSec;
+        for (int i = 0; i < d->nqueue; i++) queued += d->queue[i]->dwBufferLength;
+        if (played > queued) played = queued;
         if (played > 0) pos += (uint64_t)played - (uint64_t)played % d->fmt.nBlockAlign;
     }
     pthread_mutex_unlock(&d->mu);
@@ -335,23 +339,6 @@ int waveOutGetVolume(void *hwo, uint32_t *pdwVolume)
     if (!is_device(hwo)) return MMSYSERR_INVALHANDLE;
     if (!pdwVolume) return MMSYSERR_INVALPARAM;
     *pdwVolume = volume;
-    return MMSYSERR_NOERROR;
-}
-
-uint32_t waveOutGetNumDevs(void) { return 1; }
-
-int waveOutGetDevCapsA(uintptr_t uDeviceID, WAVEOUTCAPS *caps, uint32_t cb)
-{
-    (void)cb;
-    if (uDeviceID != 0 && (uint32_t)uDeviceID != WAVE_MAPPER && !find((void *)uDeviceID)) return MMSYSERR_BADDEVICEID;
-    if (!caps) return MMSYSERR_INVALPARAM;
-    memset(caps, 0, sizeof *caps);
-    caps->wMid = 1;
-    caps->vDriverVersion = 0x100;
-    strcpy(caps->szPname, "Silent wave output (no sound card)");
-    caps->dwFormats = 0xFFF;       /* the 8/16-bit, mono/stereo formats at 11, 22 and 44 kHz */
-    caps->wChannels = 2;
-    caps->dwSupport = 0x4 | 0x8;   /* volume, left and right */
     return MMSYSERR_NOERROR;
 }
 
