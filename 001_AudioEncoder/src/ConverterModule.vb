@@ -43,7 +43,7 @@ Public Module ConverterModule
     ''' third argument. What that argument means is set by mode. The structure overload passes the
     ''' structure's address.
     ''' </summary>
-    Declare Function MPGE_setConfigureStrings Lib "gogo.dll" Alias "MPGE_setConfigureVB" (ByVal mode As Integer, ByVal dwPara1 As Integer, ByVal dwPara2 As String) As Integer
+    Declare Function MPGE_setConfigureStrings Lib "gogo.dll" Alias "MPGE_setConfigureVB" (ByVal mode As Integer, ByVal dwPara1 As Integer, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal dwPara2 As String) As Integer
     Declare Function MPGE_setConfigureLong Lib "gogo.dll" Alias "MPGE_setConfigureVB" (ByVal mode As Integer, ByVal dwPara1 As Integer, ByVal dwPara2 As Integer) As Integer
     Declare Function MPGE_setConfigureLong Lib "gogo.dll" Alias "MPGE_setConfigureVB" (ByVal mode As Integer, ByVal dwPara1 As Integer, ByRef dwPara2 As MCP_INPDEV_USERFUNC) As Integer
     Declare Function MPGE_getConfigure Lib "gogo.dll" Alias "MPGE_getConfigureVB" (ByVal mode As Integer, ByRef dwParam As Integer) As Integer
@@ -218,7 +218,7 @@ Public Module ConverterModule
     ''' cross as ANSI.
     ''' </summary>
     Declare Function mciGetErrorString Lib "winmm.dll" Alias "mciGetErrorStringA" (ByVal dwError As Integer, ByVal lpstrBuffer As String, ByVal uLength As Integer) As Integer
-    Declare Function mciSendString Lib "winmm.dll" Alias "mciSendStringA" (ByVal lpstrCommand As String, ByVal lpstrReturnString As String, ByVal uReturnLength As Integer, ByVal hwndCallback As Integer) As Integer
+    Declare Function mciSendString Lib "winmm.dll" Alias "mciSendStringA" (<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpstrCommand As String, ByVal lpstrReturnString As String, ByVal uReturnLength As Integer, ByVal hwndCallback As Integer) As Integer
 #End Region
 
 #Region "kzTvq API"
@@ -271,7 +271,7 @@ Public Module ConverterModule
     ''' same native functions. Neither set takes a handle, so position and stop state are held
     ''' inside the DLL itself.
     ''' </summary>
-    Declare Function a2w_RipPcmWave Lib "kzAvi.dll" Alias "AviReader_WritePCM" (ByVal InFile As String, ByVal OutFile As String) As Integer
+    Declare Function a2w_RipPcmWave Lib "kzAvi.dll" Alias "AviReader_WritePCM" (<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal InFile As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal OutFile As String) As Integer
     Declare Function a2w_GetMaximPos Lib "kzAvi.dll" Alias "AviReader_GetEndPoint" () As Integer
     Declare Function a2w_GetCurrentPos Lib "kzAvi.dll" Alias "AviReader_GetCurrentPos" () As Integer
     Declare Sub a2w_RippingStop Lib "kzAvi.dll" Alias "AviReader_Stop" ()
@@ -308,7 +308,7 @@ Public Module ConverterModule
         Public nQuality As Short               '  0...9   // [0,2]:High, [3,5]:Normal, [6,9]:Fast Quality
     End Structure
 
-    Declare Function LameEncoderInit Lib "kzLAME.dll" (ByRef Handle As IntPtr, ByVal OutFile As String, ByRef LameConfig As lame_config) As Integer
+    Declare Function LameEncoderInit Lib "kzLAME.dll" (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal OutFile As String, ByRef LameConfig As lame_config) As Integer
     Declare Function LameEncoderClose Lib "kzLAME.dll" (ByRef Handle As IntPtr) As Integer
     Declare Function LameEncoderEncode Lib "kzLAME.dll" (ByRef Handle As IntPtr, ByVal Buffer() As Short, ByVal ByteSize As Integer) As Integer
 
@@ -360,7 +360,7 @@ Public Module ConverterModule
 #End Region
 
 #Region "kzFLAC API"
-    Declare Function kzFLAC_EncoderInit Lib "kzFLAC.dll" (ByRef handle As IntPtr, ByVal outpath As String, ByVal SamplingRate As Integer, ByVal BitsPerSample As Integer, ByVal Channels As Integer, ByVal LPC As Integer, ByVal BlockSize As Integer, ByVal MidSide As Byte, ByVal ModelSearch As Byte, ByVal RiceOrder As Integer) As Integer
+    Declare Function kzFLAC_EncoderInit Lib "kzFLAC.dll" (ByRef handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal outpath As String, ByVal SamplingRate As Integer, ByVal BitsPerSample As Integer, ByVal Channels As Integer, ByVal LPC As Integer, ByVal BlockSize As Integer, ByVal MidSide As Byte, ByVal ModelSearch As Byte, ByVal RiceOrder As Integer) As Integer
     Declare Function kzFLAC_EncoderProcess Lib "kzFLAC.dll" (ByRef handle As IntPtr, ByVal Buffer() As Short, ByVal NumSamples As Integer) As Integer
     Declare Function kzFLAC_EncoderClose Lib "kzFLAC.dll" (ByRef handle As IntPtr) As Integer
 

@@ -277,7 +277,7 @@ Public Module ConverterModule
     Public Declare Function kzOgg_Vorbis_EncoderClose Lib "kzOggVorbis.dll" (ByRef Handle As IntPtr) As Integer
 
     Public Declare Function kzOgg_Vorbis_DecoderInit Lib "kzOggVorbis.dll" _
-    (ByRef Handle As IntPtr, ByVal OggPath As String, ByRef SamplingRate As Integer, ByRef Channels As Integer) As Integer
+    (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal OggPath As String, ByRef SamplingRate As Integer, ByRef Channels As Integer) As Integer
     Public Declare Function kzOgg_Vorbis_DecoderDecode Lib "kzOggVorbis.dll" _
     (ByRef Handle As IntPtr, ByRef Pointer As IntPtr, ByRef ByteSize As Integer) As Integer
     Public Declare Function kzOgg_Vorbis_DecoderSetTimePosition Lib "kzOggVorbis.dll" _
@@ -290,12 +290,12 @@ Public Module ConverterModule
     Public Declare Function kzOgg_Vorbis_DecoderClose Lib "kzOggVorbis.dll" _
     (ByRef Handle As IntPtr, ByRef Pointer As IntPtr) As Integer
 
-    Public Declare Function kzOgg_Vorbis_CommentInit Lib "kzOggVorbis.dll" (ByRef Handle As IntPtr, ByVal VorbisFile As String) As Integer
+    Public Declare Function kzOgg_Vorbis_CommentInit Lib "kzOggVorbis.dll" (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal VorbisFile As String) As Integer
     Public Declare Function kzOgg_Vorbis_CommentRead Lib "kzOggVorbis.dll" _
     (ByRef Handle As IntPtr, ByVal FieldName As String, ByVal FieldNameSize As Integer, ByRef FieldValue As IntPtr, ByRef FieldSize As Integer) As Integer
     Public Declare Sub kzOgg_Vorbis_CommentAdd Lib "kzOggVorbis.dll" (ByRef Handle As IntPtr, ByVal Field() As Byte)
     Public Declare Sub kzOgg_Vorbis_CommentClear Lib "kzOggVorbis.dll" (ByRef Handle As IntPtr)
-    Public Declare Sub kzOgg_Vorbis_CommentSave Lib "kzOggVorbis.dll" (ByRef Handle As IntPtr, ByVal TempPath As String)
+    Public Declare Sub kzOgg_Vorbis_CommentSave Lib "kzOggVorbis.dll" (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal TempPath As String)
     Public Declare Sub kzOgg_Vorbis_CommentClose Lib "kzOggVorbis.dll" (ByRef Handle As IntPtr)
 #End Region
 
@@ -419,7 +419,7 @@ Public Module ConverterModule
 #End Region
 
 #Region "MAD"
-    Public Declare Function kzMAD_init Lib "kzMAD.dll" (ByRef Handle As IntPtr, ByVal MpgFile As String, ByRef SamplingRate As Integer, ByRef Channels As Integer, ByRef TimeLength As Integer, ByRef BlockSize As Integer) As Integer
+    Public Declare Function kzMAD_init Lib "kzMAD.dll" (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal MpgFile As String, ByRef SamplingRate As Integer, ByRef Channels As Integer, ByRef TimeLength As Integer, ByRef BlockSize As Integer) As Integer
     Public Declare Function kzMAD_decode Lib "kzMAD.dll" (ByRef Handle As IntPtr, ByRef Pointer As IntPtr, ByVal ByteSize As Integer) As Integer
     Public Declare Function kzMAD_GetTimeLength Lib "kzMAD.dll" (ByRef Handle As IntPtr) As Integer
     Public Declare Function kzMAD_SetPosition Lib "kzMAD.dll" (ByRef Handle As IntPtr, ByVal NewMSec As Integer) As Integer
@@ -469,13 +469,13 @@ Public Module ConverterModule
     Public Declare Function kzFLAC_EncoderProcess Lib "kzFLAC.dll" (ByRef handle As IntPtr, ByVal Buffer() As Short, ByVal NumSamples As Integer) As Integer
     Public Declare Function kzFLAC_EncoderClose Lib "kzFLAC.dll" (ByRef handle As IntPtr) As Integer
 
-    Public Declare Function kzFLAC_DecoderInit Lib "kzFLAC.dll" (ByRef handle As IntPtr, ByVal StrInPath As String, ByRef SamplingRate As Integer, ByRef BitsPerSample As Integer, ByRef Channels As Integer) As Integer
+    Public Declare Function kzFLAC_DecoderInit Lib "kzFLAC.dll" (ByRef handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal StrInPath As String, ByRef SamplingRate As Integer, ByRef BitsPerSample As Integer, ByRef Channels As Integer) As Integer
     Public Declare Function kzFLAC_DecoderDecodeSamples Lib "kzFLAC.dll" (ByRef handle As IntPtr, ByRef Buffer As IntPtr, ByRef ReadedSamples As Integer) As Integer
     Public Declare Function kzFLAC_DecoderGetTimeLength Lib "kzFLAC.dll" (ByRef handle As IntPtr) As Integer
     Public Declare Function kzFLAC_DecoderClose Lib "kzFLAC.dll" (ByRef handle As IntPtr) As Integer
     Public Declare Function kzFLAC_DecoderSetPosition Lib "kzFLAC.dll" (ByRef handle As IntPtr, ByVal NewPos As Integer) As Integer
 
-    Public Declare Function kzFLAC_TagMgrOpen Lib "kzFLAC.dll" (ByRef handle As IntPtr, ByVal FilePath As String) As Integer
+    Public Declare Function kzFLAC_TagMgrOpen Lib "kzFLAC.dll" (ByRef handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal FilePath As String) As Integer
     Public Declare Function kzFLAC_TagMgrRead Lib "kzFLAC.dll" (ByRef handle As IntPtr, ByVal FieldName As String, ByVal Buffer() As Byte) As Integer
     Public Declare Function kzFLAC_TagMgrDeleteAll Lib "kzFLAC.dll" (ByRef handle As IntPtr) As Integer
     Public Declare Function kzFLAC_TagMgrCreate Lib "kzFLAC.dll" (ByRef handle As IntPtr) As Integer
