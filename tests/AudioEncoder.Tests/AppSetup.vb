@@ -48,7 +48,7 @@ Public Module AppSetup
 
     ''' <summary>
     ''' Closes, from the message loop, every window that opens over the main window (a message box
-    ''' or dialog the called code shows), and lists their titles.
+    ''' or dialog the called code shows) until the first one, and lists their titles.
     ''' </summary>
     Public Function DismissDialogs() As List(Of String)
         Dim Seen As New List(Of String)
@@ -59,6 +59,7 @@ Public Module AppSetup
                                    If Not TypeOf f Is frmMain Then
                                        Seen.Add(f.Text)
                                        f.Close()
+                                       T.Stop()
                                    End If
                                Next
                            End Sub
