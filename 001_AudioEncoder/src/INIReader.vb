@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Text
-
 ''' <summary>
 ''' Reads and writes the settings file (AudioEncoderSetting.ini): [section] lines and key=value
 ''' lines. A missing file, section or key gives the caller's default. Every Write saves the file.

@@ -1,8 +1,3 @@
-Imports System.IO
-Imports System.Text.RegularExpressions
-
-Imports elveVan
-
 Partial Public Class frmPlayer
 
     ''' <summary>

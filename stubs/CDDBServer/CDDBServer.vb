@@ -5,9 +5,6 @@
 ' laid out as <folder>/<category>/<disc id>, the same ID in several categories making several
 ' matches.
 ' Usage: mono CDDBServer.exe <entries folder> [port, default 8880]
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Text
 
 Public Module CDDBServer
     Private Root As String

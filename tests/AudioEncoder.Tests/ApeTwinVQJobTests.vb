@@ -1,5 +1,3 @@
-Imports System.Linq
-
 ''' <summary>Monkey'sAudio and TwinVQ jobs through AudioConverterCore, with their tags through TagInfoManager.</summary>
 Public Class ApeTwinVQJobTests
     ' Names and tags end in Japanese: each native call must hand them over whole (LPStr).

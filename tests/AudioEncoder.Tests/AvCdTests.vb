@@ -1,6 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
-
 ''' <summary>CD tracks (the kzAkRip drive, the CD dialog, CDDB), AVI and MIDI sources.</summary>
 Public Class AvCdTests
     ''' <summary>Converts to Wave; gives the output's path, or the message of a failure.</summary>

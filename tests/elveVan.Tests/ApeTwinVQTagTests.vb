@@ -1,5 +1,3 @@
-Imports System.Linq
-
 ''' <summary>APEv2 tags (at the end of any file) and TwinVQ's tag chunks, rewritten through TagInfoManager.</summary>
 Public Class ApeTwinVQTagTests
     Private Shared Function Tag(ByVal title As String) As TagInfoManager.TagInfo

@@ -1,5 +1,3 @@
-Imports System.Linq
-
 Public Class WmaTagTests
     ' data/ffmpeg.wma: 0.3 s of tone made by Debian's ffmpeg (wmav2, 32 kbps), tagged there with
     ' title "Old Title" and genre "Rock".

@@ -1,5 +1,3 @@
-Imports System.Linq
-
 Public Class FlacDecodeTests
     Private Shared Function Lang(ByVal Id As String) As String
         Return Id

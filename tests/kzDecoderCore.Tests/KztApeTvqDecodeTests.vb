@@ -1,5 +1,3 @@
-Imports System.Linq
-
 ''' <summary>KzT, Monkey's Audio and TwinVQ through AudioBlockDecoder, as the players use it: length, seek, samples.</summary>
 Public Class KztApeTvqDecodeTests
     Private Shared Function Decode(ByVal format As ConverterModule.AudioFormatType, ByVal path As String, ByVal seekMs As Integer, ByRef lengthMs As Integer) As Short()
