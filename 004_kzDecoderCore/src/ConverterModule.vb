@@ -133,13 +133,13 @@ Public Module ConverterModule
     ''' goes through ANSI conversion, so characters outside the system code page do not survive.
     ''' </summary>
     Public Declare Function kzAPE_InitComp Lib "kzAPE.dll" _
-    (ByRef Handle As IntPtr, ByVal FilePath As String, ByVal SamplingRate As Integer, ByVal BitDepth As Integer, ByVal Channels As Integer, _
+    (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal FilePath As String, ByVal SamplingRate As Integer, ByVal BitDepth As Integer, ByVal Channels As Integer, _
     ByVal MaxBufferSize As Integer, ByVal CompLevel As Integer) As Integer
     Public Declare Function kzAPE_Compress Lib "kzAPE.dll" (ByRef Handle As IntPtr, ByVal Buffer() As Short, ByVal BufferSize As Integer) As Integer
     Public Declare Sub kzAPE_FreeComp Lib "kzAPE.dll" (ByRef Handle As IntPtr)
 
     Public Declare Function kzAPE_InitDecomp Lib "kzAPE.dll" _
-    (ByRef Handle As IntPtr, ByVal FilePath As String, ByRef SamplingRate As Integer, ByRef BitDepth As Integer, ByRef Channels As Integer, ByRef BlockSize As Integer) As Integer
+    (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal FilePath As String, ByRef SamplingRate As Integer, ByRef BitDepth As Integer, ByRef Channels As Integer, ByRef BlockSize As Integer) As Integer
     ''' <summary>
     ''' Pointer comes back as native memory and is later handed to kzAPE_FreeDecomp along with the
     ''' handle, so keep it until then.
@@ -149,10 +149,10 @@ Public Module ConverterModule
     Public Declare Function kzAPE_SetTimePosition Lib "kzAPE.dll" (ByRef Handle As IntPtr, ByVal NewMSec As Integer) As Integer
     Public Declare Sub kzAPE_FreeDecomp Lib "kzAPE.dll" (ByRef Handle As IntPtr, ByRef Pointer As IntPtr)
 
-    Public Declare Function kzAPE_TagReaderInit Lib "kzAPE.dll" (ByRef Handle As IntPtr, ByVal ApeFile As String) As Integer
+    Public Declare Function kzAPE_TagReaderInit Lib "kzAPE.dll" (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal ApeFile As String) As Integer
     Public Declare Function kzAPE_TagReaderReadTag Lib "kzAPE.dll" _
     (ByRef Handle As IntPtr, ByVal FieldName As String, ByRef FieldValue As IntPtr, ByRef FieldSize As Integer) As Integer
-    Public Declare Sub kzAPE_TagReaderAddField Lib "kzAPE.dll" (ByRef Handle As IntPtr, ByVal FieldName As String, ByVal FieldValue As String)
+    Public Declare Sub kzAPE_TagReaderAddField Lib "kzAPE.dll" (ByRef Handle As IntPtr, ByVal FieldName As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal FieldValue As String)
     Public Declare Sub kzAPE_TagReaderSave Lib "kzAPE.dll" (ByRef Handle As IntPtr)
     Public Declare Sub kzAPE_TagReaderClearTag Lib "kzAPE.dll" (ByRef Handle As IntPtr)
     Public Declare Sub kzAPE_TagReaderClose Lib "kzAPE.dll" (ByRef Handle As IntPtr)
@@ -277,7 +277,7 @@ Public Module ConverterModule
     Public Declare Function kzOgg_Vorbis_EncoderClose Lib "kzOggVorbis.dll" (ByRef Handle As IntPtr) As Integer
 
     Public Declare Function kzOgg_Vorbis_DecoderInit Lib "kzOggVorbis.dll" _
-    (ByRef Handle As IntPtr, ByVal OggPath As String, ByRef SamplingRate As Integer, ByRef Channels As Integer) As Integer
+    (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal OggPath As String, ByRef SamplingRate As Integer, ByRef Channels As Integer) As Integer
     Public Declare Function kzOgg_Vorbis_DecoderDecode Lib "kzOggVorbis.dll" _
     (ByRef Handle As IntPtr, ByRef Pointer As IntPtr, ByRef ByteSize As Integer) As Integer
     Public Declare Function kzOgg_Vorbis_DecoderSetTimePosition Lib "kzOggVorbis.dll" _
@@ -290,12 +290,12 @@ Public Module ConverterModule
     Public Declare Function kzOgg_Vorbis_DecoderClose Lib "kzOggVorbis.dll" _
     (ByRef Handle As IntPtr, ByRef Pointer As IntPtr) As Integer
 
-    Public Declare Function kzOgg_Vorbis_CommentInit Lib "kzOggVorbis.dll" (ByRef Handle As IntPtr, ByVal VorbisFile As String) As Integer
+    Public Declare Function kzOgg_Vorbis_CommentInit Lib "kzOggVorbis.dll" (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal VorbisFile As String) As Integer
     Public Declare Function kzOgg_Vorbis_CommentRead Lib "kzOggVorbis.dll" _
     (ByRef Handle As IntPtr, ByVal FieldName As String, ByVal FieldNameSize As Integer, ByRef FieldValue As IntPtr, ByRef FieldSize As Integer) As Integer
     Public Declare Sub kzOgg_Vorbis_CommentAdd Lib "kzOggVorbis.dll" (ByRef Handle As IntPtr, ByVal Field() As Byte)
     Public Declare Sub kzOgg_Vorbis_CommentClear Lib "kzOggVorbis.dll" (ByRef Handle As IntPtr)
-    Public Declare Sub kzOgg_Vorbis_CommentSave Lib "kzOggVorbis.dll" (ByRef Handle As IntPtr, ByVal TempPath As String)
+    Public Declare Sub kzOgg_Vorbis_CommentSave Lib "kzOggVorbis.dll" (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal TempPath As String)
     Public Declare Sub kzOgg_Vorbis_CommentClose Lib "kzOggVorbis.dll" (ByRef Handle As IntPtr)
 #End Region
 
@@ -313,11 +313,11 @@ Public Module ConverterModule
 #End Region
 
 #Region "TwinVQコーデック関連"
-    Public Declare Function tvqEncoderInit Lib "kzTvq.dll" (ByRef Handle As IntPtr, ByVal OutTvqPath As String, ByVal Channels As Integer, ByVal SamplingRate As Integer, ByVal Bitrate As Integer, ByVal N_CAN As Integer) As Integer
+    Public Declare Function tvqEncoderInit Lib "kzTvq.dll" (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal OutTvqPath As String, ByVal Channels As Integer, ByVal SamplingRate As Integer, ByVal Bitrate As Integer, ByVal N_CAN As Integer) As Integer
     Public Declare Function tvqEncoderEncode Lib "kzTvq.dll" (ByRef Handle As IntPtr, ByVal Buffer() As Short) As Integer
     Public Declare Function tvqEncoderClose Lib "kzTvq.dll" (ByRef Handle As IntPtr) As Integer
 
-    Public Declare Function tvqDecoderInit Lib "kzTvq.dll" (ByRef Handle As IntPtr, ByVal TvqPath As String, ByRef SamplingRate As Integer, ByRef Channels As Integer, ByRef BufSize As Integer) As Integer
+    Public Declare Function tvqDecoderInit Lib "kzTvq.dll" (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal TvqPath As String, ByRef SamplingRate As Integer, ByRef Channels As Integer, ByRef BufSize As Integer) As Integer
     Public Declare Function tvqDecoderDecode Lib "kzTvq.dll" (ByRef Handle As IntPtr, ByRef pBuffer As IntPtr) As Integer
     Public Declare Function tvqDecoderSetTimePosition Lib "kzTvq.dll" (ByRef Handle As IntPtr, ByVal NewPos As Integer) As Integer
     Public Declare Function tvqDecoderGetTimeLength Lib "kzTvq.dll" (ByRef Handle As IntPtr) As Integer
@@ -419,7 +419,7 @@ Public Module ConverterModule
 #End Region
 
 #Region "MAD"
-    Public Declare Function kzMAD_init Lib "kzMAD.dll" (ByRef Handle As IntPtr, ByVal MpgFile As String, ByRef SamplingRate As Integer, ByRef Channels As Integer, ByRef TimeLength As Integer, ByRef BlockSize As Integer) As Integer
+    Public Declare Function kzMAD_init Lib "kzMAD.dll" (ByRef Handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal MpgFile As String, ByRef SamplingRate As Integer, ByRef Channels As Integer, ByRef TimeLength As Integer, ByRef BlockSize As Integer) As Integer
     Public Declare Function kzMAD_decode Lib "kzMAD.dll" (ByRef Handle As IntPtr, ByRef Pointer As IntPtr, ByVal ByteSize As Integer) As Integer
     Public Declare Function kzMAD_GetTimeLength Lib "kzMAD.dll" (ByRef Handle As IntPtr) As Integer
     Public Declare Function kzMAD_SetPosition Lib "kzMAD.dll" (ByRef Handle As IntPtr, ByVal NewMSec As Integer) As Integer
@@ -469,13 +469,13 @@ Public Module ConverterModule
     Public Declare Function kzFLAC_EncoderProcess Lib "kzFLAC.dll" (ByRef handle As IntPtr, ByVal Buffer() As Short, ByVal NumSamples As Integer) As Integer
     Public Declare Function kzFLAC_EncoderClose Lib "kzFLAC.dll" (ByRef handle As IntPtr) As Integer
 
-    Public Declare Function kzFLAC_DecoderInit Lib "kzFLAC.dll" (ByRef handle As IntPtr, ByVal StrInPath As String, ByRef SamplingRate As Integer, ByRef BitsPerSample As Integer, ByRef Channels As Integer) As Integer
+    Public Declare Function kzFLAC_DecoderInit Lib "kzFLAC.dll" (ByRef handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal StrInPath As String, ByRef SamplingRate As Integer, ByRef BitsPerSample As Integer, ByRef Channels As Integer) As Integer
     Public Declare Function kzFLAC_DecoderDecodeSamples Lib "kzFLAC.dll" (ByRef handle As IntPtr, ByRef Buffer As IntPtr, ByRef ReadedSamples As Integer) As Integer
     Public Declare Function kzFLAC_DecoderGetTimeLength Lib "kzFLAC.dll" (ByRef handle As IntPtr) As Integer
     Public Declare Function kzFLAC_DecoderClose Lib "kzFLAC.dll" (ByRef handle As IntPtr) As Integer
     Public Declare Function kzFLAC_DecoderSetPosition Lib "kzFLAC.dll" (ByRef handle As IntPtr, ByVal NewPos As Integer) As Integer
 
-    Public Declare Function kzFLAC_TagMgrOpen Lib "kzFLAC.dll" (ByRef handle As IntPtr, ByVal FilePath As String) As Integer
+    Public Declare Function kzFLAC_TagMgrOpen Lib "kzFLAC.dll" (ByRef handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal FilePath As String) As Integer
     Public Declare Function kzFLAC_TagMgrRead Lib "kzFLAC.dll" (ByRef handle As IntPtr, ByVal FieldName As String, ByVal Buffer() As Byte) As Integer
     Public Declare Function kzFLAC_TagMgrDeleteAll Lib "kzFLAC.dll" (ByRef handle As IntPtr) As Integer
     Public Declare Function kzFLAC_TagMgrCreate Lib "kzFLAC.dll" (ByRef handle As IntPtr) As Integer
@@ -489,7 +489,7 @@ Public Module ConverterModule
     ''' Only KzTLA_Init takes the handle by reference so it can fill it. The other KzTLA calls take
     ''' it by value, so pass them the IntPtr this call wrote.
     ''' </summary>
-    Public Declare Function KzTLA_Init Lib "KzTLADLL.dll" (ByRef handle As IntPtr, ByVal inpath As String) As Integer
+    Public Declare Function KzTLA_Init Lib "KzTLADLL.dll" (ByRef handle As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal inpath As String) As Integer
     ''' <summary>
     ''' Long is 64-bit in Visual Basic .NET, so length here and newPos in KzTLA_Seek are 64-bit,
     ''' unlike the Integer times used by the other decoders.

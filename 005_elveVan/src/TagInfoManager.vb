@@ -312,7 +312,7 @@ EndRead:
                 ' only the text between the first and second '=', so any '=' in a value is
                 ' turned into '-'.
                 vcd(a) = vcd(a).Replace("=", "-")
-                kzOgg_Vorbis_CommentAdd(vc, System.Text.Encoding.UTF8.GetBytes(vcn(a) & "=" & vcd(a)))
+                kzOgg_Vorbis_CommentAdd(vc, System.Text.Encoding.UTF8.GetBytes(vcn(a) & "=" & vcd(a) & vbNullChar))
             End If
         Next
         tbt = TmpName
@@ -738,6 +738,8 @@ EndRead:
                     End If
                 Next
                 kzFLAC_TagMgrClose(FLACHandle)
+            Else
+                ReDim vcn(6)
             End If
         Finally
             With ReadFLACTag
@@ -768,7 +770,7 @@ EndRead:
             If vcd(i) <> "" Then
                 ' '=' in a value becomes '-', so each entry keeps a single name separator.
                 vcd(i) = vcd(i).Replace("=", "-")
-                TempByteArray = System.Text.Encoding.UTF8.GetBytes(vcn(i) & "=" & vcd(i))
+                TempByteArray = System.Text.Encoding.UTF8.GetBytes(vcn(i) & "=" & vcd(i) & vbNullChar)
                 Console.WriteLine("Add:(" & i & "/" & vcn.Length - 1 & ")" & CStr(kzFLAC_TagMgrAddField(FLACHandle, TempByteArray)))
             End If
         Next
