@@ -342,6 +342,30 @@ int waveOutGetVolume(void *hwo, uint32_t *pdwVolume)
     return MMSYSERR_NOERROR;
 }
 
+/* The device list waveOut.GetAudioDeviceList asks for: one device, with a name. The layout is the
+ * callers' WAVEOUTCAPS (szPname 64 bytes, dwSupport 16-bit). */
+typedef struct {
+    uint16_t wMid, wPid;
+    uint32_t vDriverVersion;
+    char szPname[64];
+    uint32_t dwFormats;
+    uint16_t wChannels, dwSupport;
+} WAVEOUTCAPS;
+
+int waveOutGetNumDevs(void) { return 1; }
+
+int waveOutGetDevCapsA(uint32_t uDeviceID, WAVEOUTCAPS *caps, uint32_t cb)
+{
+    if (uDeviceID != 0 && uDeviceID != WAVE_MAPPER) return MMSYSERR_BADDEVICEID;
+    if (!caps) return MMSYSERR_INVALPARAM;
+    memset(caps, 0, sizeof *caps);
+    strcpy(caps->szPname, "Silent waveOut stand-in");
+    caps->dwFormats = 0xFFFFF;
+    caps->wChannels = 2;
+    caps->dwSupport = 0x0C; /* WAVECAPS_VOLUME | WAVECAPS_LRVOLUME */
+    return MMSYSERR_NOERROR;
+}
+
 /* ---- mci: the waveaudio capture device ---- */
 
 #define MCIERR_INVALID_DEVICE_NAME 263
