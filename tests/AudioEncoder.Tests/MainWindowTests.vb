@@ -42,7 +42,7 @@ Public Class MainWindowTests
         TaggedWave(Path.Combine(dir, "sub"), "b.wav")
         File.WriteAllText(Path.Combine(dir, "notes.txt"), "x")
         Dim data As New DataObject(DataFormats.FileDrop, New String() {a, Path.Combine(dir, "sub")})
-        Dim seen As List(Of String) = AppSetup.DismissDialogs()
+        AppSetup.DismissDialogs()
         AppSetup.CallPrivate(f, "lvwList_DragDrop", f.lvwList, New DragEventArgs(data, 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
         Assert.Equal(2, f.lvwList.Items.Count)
         Assert.Equal("a", f.lvwList.Items(0).Text)
