@@ -277,8 +277,9 @@ Partial Public Class frmMain
             Dim tp As String
             FileGet(n, Size, Pos)
             Pos += 2
-            tp = Space(Size)
-            FileGet(n, tp, Pos, False)
+            Dim tb(Size - 1) As Byte
+            FileGet(n, tb, Pos)
+            tp = System.Text.Encoding.Default.GetString(tb)
             Dim Strs() As String = Split(tp, vbNullChar)
             LVI = New ListViewItem()
             LVI.Text = Strs(0)
@@ -315,11 +316,11 @@ Partial Public Class frmMain
             ' This drops the separator after the last field, so a record holds exactly one NUL
             ' fewer than the column count.
             s = Mid(s, 1, Len(s) - 1)
-            ' The prefix is the byte count in the default ANSI encoding, the same encoding FilePut
-            ' uses for the text, so it matches the bytes written. CShort limits one record to
+            ' The prefix is the byte count of the text in the default encoding, and the text is
+            ' written as those same bytes, so the two always match. CShort limits one record to
             ' 32767 bytes and overflows above that.
             FilePut(n, CShort(System.Text.Encoding.Default.GetByteCount(s)), LOF(n) + 1)
-            FilePut(n, s, LOF(n) + 1, False)
+            FilePut(n, System.Text.Encoding.Default.GetBytes(s), LOF(n) + 1)
         Next
 
         Dim s2() As Integer = {n}

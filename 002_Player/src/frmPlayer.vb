@@ -113,7 +113,7 @@ Partial Public Class frmPlayer
             Console.WriteLine(ex.Message)
         End Try
         If Not Player Is Nothing Then Player.SetBufferSetting(waveOutBufferCount, waveOutBufferLengthMS)
-        ' Counted from now; 0 never closes.
+        ' Counted from now; 0 never shuts down.
         If AutoShutdownMinute > 0 Then
             ShutdownTime = Date.Now.AddMinutes(AutoShutdownMinute)
         Else
@@ -123,8 +123,8 @@ Partial Public Class frmPlayer
 
     Private Sub tmrPlayer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles tmrPlayer.Tick
         If Date.Now >= ShutdownTime Then
-            Me.Close()
-            Exit Sub
+            ShutdownTime = Date.MaxValue
+            WindowsShutDown()
         End If
         If Player Is Nothing Then Exit Sub
         If Player.EndOfMedia Then
@@ -186,6 +186,45 @@ Partial Public Class frmPlayer
         fSettings.Owner = Me
         fSettings.ShowDialog(Me)
         fSettings.Dispose()
+    End Sub
+
+    '=====================================================
+    ' Shutting Windows down needs SeShutdownPrivilege enabled on this process's token first, as in
+    ' AudioEncoder's frmMain.WindowsShutDown.
+    '=====================================================
+    Private Structure tagLUID
+        Dim LowPart As Integer
+        Dim HighPart As Integer
+    End Structure
+
+    Private Structure LUID_AND_ATTRIBUTES
+        Dim Luid As tagLUID
+        Dim Attributes As Integer
+    End Structure
+
+    Private Structure TOKEN_PRIVILEGES
+        Dim PrivilegeCount As Integer
+        Dim Privileges As LUID_AND_ATTRIBUTES
+    End Structure
+
+    Private Declare Function ExitWindowsEx Lib "user32.dll" (ByVal uFlags As Long, ByVal dwReserved As Integer) As Integer
+    Private Declare Function GetCurrentProcess Lib "kernel32.dll" () As Integer
+    Private Declare Function OpenProcessToken Lib "advapi32.dll" (ByVal ProcessHandle As Integer, ByVal DesiredAccess As Integer, ByRef TokenHandle As Integer) As Integer
+    Private Declare Function AdjustTokenPrivileges Lib "advapi32.dll" (ByVal TokenHandle As Integer, ByVal DisableAllPrivileges As Integer, ByRef NewState As TOKEN_PRIVILEGES, ByVal BufferLength As Integer, ByRef PreviousState As TOKEN_PRIVILEGES, ByRef ReturnLength As Integer) As Integer
+    Private Declare Function LookupPrivilegeValue Lib "advapi32.dll" Alias "LookupPrivilegeValueA" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpSystemName As String, ByVal lpName As String, ByRef lpLuid As tagLUID) As Integer
+
+    ''' <summary>
+    ''' EWX_SHUTDOWN Or EWX_FORCE Or EWX_POWEROFF (13), as AudioEncoder asks after a conversion.
+    ''' </summary>
+    Private Sub WindowsShutDown()
+        Dim token, RetLen As Integer
+        OpenProcessToken(GetCurrentProcess(), 40, token)
+        Dim tp, tpPrev As TOKEN_PRIVILEGES
+        LookupPrivilegeValue(Nothing, "SeShutdownPrivilege", tp.Privileges.Luid)
+        tp.PrivilegeCount = 1
+        tp.Privileges.Attributes = 2
+        AdjustTokenPrivileges(token, 0, tp, Len(tpPrev), tpPrev, RetLen)
+        ExitWindowsEx(13, 0)
     End Sub
 
     Private Sub frmPlayer_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed

@@ -13,8 +13,11 @@ Public Class PlayerTests
         Return Titles
     End Function
 
+    Private Declare Function dup Lib "libc" (ByVal fd As Integer) As Integer
+    Private Declare Function dup2 Lib "libc" (ByVal fd As Integer, ByVal fd2 As Integer) As Integer
+
     <Fact>
-    Public Sub PlaysTwoFilesInTurnAndClosesAfterTheLast()
+    Public Sub PlaysTwoFilesInTurnAndClosesAfterTheLastOrAsksForShutdown()
         Dim a As String = TestWav.Write(TestWav.TempPath(".wav"), TestWav.Tone(6615))
         Dim b As String = TestWav.Write(TestWav.TempPath(".wav"), TestWav.Tone(6615))
         Dim f As New frmPlayer
@@ -23,7 +26,23 @@ Public Class PlayerTests
         Dim Titles As List(Of String) = RunUntilClosed(f, New String() {a, b}, 10)
         Assert.True(f.IsDisposed)
         Assert.Equal(New String() {Path.GetFileName(a), Path.GetFileName(b)}, Titles.ToArray())
-        File.Delete(a) : File.Delete(b)
+
+        ' Once its minute has passed, the automatic shutdown asks the stand-ins (their requests go
+        ' to standard error, caught here in a file) once, and the Player stays.
+        Dim g As New frmPlayer
+        g.AutoShutdownMinute = 1
+        g.EnableSettings()
+        Dim log As String = TestWav.TempPath(".log"), stderr As Integer = dup(2)
+        Using fs As New FileStream(log, FileMode.Create)
+            dup2(fs.SafeFileHandle.DangerousGetHandle().ToInt32(), 2)
+            RunUntilClosed(g, New String() {a}, 65)
+            dup2(stderr, 2)
+        End Using
+        Assert.False(g.IsDisposed)
+        Assert.Single(Text.RegularExpressions.Regex.Matches(File.ReadAllText(log), "ExitWindowsEx\(flags 13:"))
+        Assert.Contains("enable SeShutdownPrivilege", File.ReadAllText(log))
+        g.Close()
+        File.Delete(a) : File.Delete(b) : File.Delete(log)
     End Sub
 
     <Fact>
