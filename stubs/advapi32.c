@@ -1,8 +1,9 @@
 // LIBS:
 /*
  * advapi32.dll: a plain stand-in for the host operating system's privileges, for the shutdown
- * request after a conversion (frmMain.WindowsShutDown). It grants what it is asked and writes each
- * request (the privilege named and enabled) to standard error; it changes nothing on this machine.
+ * requests of AudioEncoder (frmMain.WindowsShutDown) and the Player (frmPlayer.WindowsShutDown). It
+ * grants what it is asked and writes each request (the privilege named and enabled) to standard
+ * error; it changes nothing on this machine.
  */
 #include <stdint.h>
 #include <stdio.h>

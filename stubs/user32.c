@@ -1,8 +1,9 @@
 // LIBS:
 /*
- * user32.dll: a plain stand-in for the host operating system's shutdown, for the after-run action
- * "shut down" (frmMain.WindowsShutDown). It does not shut this machine down, log off or restart:
- * it writes the request it received, with its ExitWindowsEx flags, to standard error.
+ * user32.dll: a plain stand-in for the host operating system's shutdown, for AudioEncoder's
+ * after-run action "shut down" (frmMain.WindowsShutDown) and the Player's automatic shutdown. It
+ * does not shut this machine down, log off or restart: it writes the request it received, with its
+ * ExitWindowsEx flags, to standard error.
  */
 #include <stdint.h>
 #include <stdio.h>
