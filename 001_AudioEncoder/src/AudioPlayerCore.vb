@@ -137,6 +137,7 @@ Public Class AudioPlayerCore
     End Enum
 
     Private Const WHDR_DONE As Integer = 1 ' Done bit
+    Private Const WHDR_INQUEUE As Integer = &H10 ' Queued bit
 
     Public Enum PlayerStatus
         Playing
@@ -296,6 +297,9 @@ Public Class AudioPlayerCore
                 End If
 
             Else
+                ' A run that played to its end leaves its device and decoder open; they are
+                ' released before the new ones are made.
+                StopPlay()
                 m_Callback = New WaveDelegate(AddressOf WaveCallBack)
                 BufSpool.Create()
                 Decoder = New kzDecoderCore.AudioBlockDecoder
@@ -321,6 +325,7 @@ Public Class AudioPlayerCore
                         m_LastTime = DateTime.Now
                         Return ""
                     Else
+                        Decoder.Close()
                         Return "Unable to open the WAVE file."
                     End If
 
@@ -334,9 +339,9 @@ Public Class AudioPlayerCore
         End Try
     End Function
     ''' <summary>
-    ''' The order matters. The code waits for any refill in progress, then clears m_Playing so the
-    ''' buffers that waveOutReset returns are not refilled. Only after that does it unprepare and
-    ''' free the memory, then close the device.
+    ''' The order matters. The code clears m_Playing so no refill starts and the buffers that
+    ''' waveOutReset returns are not refilled, then waits for any refill in progress. Only after
+    ''' that does it unprepare and free the memory, then close the device.
     ''' </summary>
     Protected Sub StopPlay()
         Try
@@ -352,10 +357,10 @@ Public Class AudioPlayerCore
 
             Else
                 If Not WaveOutHandle.Equals(IntPtr.Zero) Then
-                    While p_BufferFilling = True
-                    End While
                     m_Playing = False
                     m_Paused = False
+                    While p_BufferFilling = True
+                    End While
                     waveOutReset(WaveOutHandle)
                     FreeBuffer()
                     waveOutClose(WaveOutHandle)
@@ -370,11 +375,11 @@ Public Class AudioPlayerCore
         End Try
     End Sub
     ''' <summary>
-    ''' The size is in bytes. For 44100 Hz, 16-bit stereo, it is 44100*4*2*0.1 = 35280, which is
-    ''' 8820 frames of 4 bytes.
+    ''' The size is in bytes. For 44100 Hz, 16-bit stereo, it is 44100*4*0.1 = 17640, which is
+    ''' 4410 frames of 4 bytes.
     ''' </summary>
     Private Sub CalcBufferSize()
-        m_BufferSize = CInt((m_Format.nSamplesPerSec * m_Format.nBlockAlign * m_Format.nChannels * BUFFER_SECONDS))
+        m_BufferSize = CInt((m_Format.nSamplesPerSec * m_Format.nBlockAlign * BUFFER_SECONDS))
         ' Trimming to a multiple of nBlockAlign keeps each buffer a whole number of frames, so the
         ' channels stay interleaved correctly.
         m_BufferSize = m_BufferSize - (m_BufferSize Mod m_Format.nBlockAlign)
@@ -465,13 +470,14 @@ Public Class AudioPlayerCore
         Dim Temp As Integer
         Try
             If uMsg = MM_WOM_DONE Then
+                ' StopPlay and the Position setter wait on this flag before resetting the
+                ' device and freeing buffers. It is raised before m_Playing is read, so a stop
+                ' that clears m_Playing either sees it or keeps this refill from starting.
+                p_BufferFilling = True
                 If m_Playing = True Then
-                    ' StopPlay and the Position setter wait on this flag before resetting the
-                    ' device and freeing buffers.
-                    p_BufferFilling = True
                     PlayerParam.DecoderEOF = False
                     ' Decodes 8192-sample blocks until the spooler holds at least m_BufferSize \ 2
-                    ' Shorts. That is 17640 Shorts, or 35280 bytes, for 44.1 kHz stereo.
+                    ' Shorts. That is 8820 Shorts, or 17640 bytes, for 44.1 kHz stereo.
                     If BufSpool.BufferLength < (m_BufferSize) \ 2 Then
 
                         Do
@@ -593,6 +599,8 @@ Public Class AudioPlayerCore
                 m_LastTime = DateTime.Now
                 PlayerParam.TimePosition = Value
             Else
+                ' With no device open (not yet played, or stopped) there is no queue to rebuild.
+                If WaveOutHandle.Equals(IntPtr.Zero) Then Exit Property
                 ' Seeking rebuilds the queue. m_Playing is cleared first so the buffers returned
                 ' by waveOutReset are not refilled with data from before the seek.
                 m_Playing = False
@@ -693,17 +701,19 @@ Public Class AudioPlayerCore
 
                     If waveOutGetPosition(WaveOutHandle, tp, Len(tp)) = 0 Then
                         ' A byte position of 0 means nothing has been played since the device was
-                        ' opened or reset.
-                        If tp.u = 0 Then
+                        ' opened or reset. While m_Playing is set the device is only starting, and
+                        ' m_Playing stays set so the callback goes on refilling.
+                        If tp.u = 0 And Not m_Playing Then
 
                             m_Playing = False
                             m_Paused = False
 
                             Return False
                         End If
-                        ' If the played-byte count has not moved since the last poll and the
-                        ' decoder has reached its end, the queue has drained.
-                        If tp.u = LastWaveoutPos And PlayerParam.DecoderEOF Then
+                        ' If the played-byte count has not moved since the last poll, the decoder
+                        ' has reached its end and no buffer is still queued, the queue has drained.
+                        ' A paused device or two polls close together leave the count unmoved too.
+                        If tp.u = LastWaveoutPos And PlayerParam.DecoderEOF And Not Array.Exists(hdr, Function(h As WAVEHDR) (h.dwFlags And WHDR_INQUEUE) <> 0) Then
 
                             RaiseEvent PlayedToLast()
                             m_Playing = False
