@@ -376,11 +376,13 @@ ConvComp:
 
         ChangeStatusMsg(LangReaderRead("Msg.Comp"))
         OutputFileName = ConvParam.OutPath
+        blnEncodeStop = False
         GC.Collect()
         Return LangReaderRead("Msg.Comp")
 ' Close is wrapped because the decoder or encoder may still be Nothing, depending on where the
 ' failure happened.
 ErrorHandling:
+        blnEncodeStop = False
         Try
             ABDecoder.Close()
         Catch
@@ -406,7 +408,8 @@ ErrorHandling:
 
     ''' <summary>
     ''' Only sets the flag. Work stops at the next block, the next MIDI wait tick, or the next AVI
-    ''' poll.
+    ''' poll; the run it stops (or a run that ends first) clears it again, so the next run on this
+    ''' converter goes ahead.
     ''' </summary>
     Public Sub StopEncode()
         blnEncodeStop = True
@@ -827,6 +830,7 @@ ErrorHandling:
         strMciErr = Space(256)
         mciGetErrorString(returnValue, strMciErr, 256)
         If blnEncodeStop = True Then strMciErr = LangReaderRead("Msg.StopByUser")
+        blnEncodeStop = False
         returnValue = mciSendString("stop capt", "", 0, 0)
         kzDxPlayer_FileClose(HPLAYER)
         returnValue = mciSendString("close capt", "", 0, 0)
@@ -863,7 +867,7 @@ ErrorHandling:
             currentValue = a2w_GetCurrentPos
             ChangeProgressSub(currentValue, maxValue)
             ' A stop request asks the ripper to end; it then returns code 9.
-            If blnEncodeStop = True Then a2w_RippingStop()
+            If blnEncodeStop = True Then a2w_RippingStop() : blnEncodeStop = False
             If threadAvi.ThreadState = Threading.ThreadState.Stopped Then Exit Do
             PublicModule.Wait(100)
         Loop While True

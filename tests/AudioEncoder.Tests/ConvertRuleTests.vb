@@ -39,4 +39,16 @@ Public Class ConvertRuleTests
         Assert.True(New FileInfo(outNoExt & ".wav").Length > 1)
         IniManager.Write("DATA", "WriteMode", 1)
     End Sub
+
+    <Fact>
+    Public Sub AStoppedRunLeavesTheConverterReadyForTheNext()
+        AppSetup.Init()
+        Dim src As String = TestWav.Write(TestWav.TempPath(".wav"), TestWav.Tone(88200))
+        Dim conv As New AudioConverterCore
+        Dim stopNow As AudioConverterCore.ChangeProgressEventHandler = Sub(v, m) conv.StopEncode()
+        AddHandler conv.ChangeProgress, stopNow
+        Assert.Equal(LangReaderRead("Msg.StopByUser"), conv.AudioConvert(src, TestWav.TempPath(""), "Wave [16bit]", ""))
+        RemoveHandler conv.ChangeProgress, stopNow
+        Assert.Equal(LangReaderRead("Msg.Comp"), conv.AudioConvert(src, TestWav.TempPath(""), "Wave [16bit]", ""))
+    End Sub
 End Class
