@@ -140,14 +140,14 @@ Public Module ConverterModule
     <StructLayout(LayoutKind.Sequential)> Public Structure WAVEHEADER
         '包括之后的文件长度，一般长度数值是NT-H-8字节;
         '=文件长度－１--//－8字节
-        <MarshalAs(UnmanagedType.ByValTStr, SizeConst:=4)> Public RiffID As String
+        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=4)> Public RiffID As Char()
         ''' <summary>
         ''' For a plain 44-byte header, RiffSize = 36 + nDataBytes. For example, 10 seconds of 44.1
         ''' kHz 16-bit stereo has nDataBytes 1764000, so RiffSize is 1764036.
         ''' </summary>
         Public RiffSize As Integer
-        <MarshalAs(UnmanagedType.ByValTStr, SizeConst:=4)> Public WaveID As String
-        <MarshalAs(UnmanagedType.ByValTStr, SizeConst:=4)> Public FmtID As String
+        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=4)> Public WaveID As Char()
+        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=4)> Public FmtID As Char()
         Public FmtSize As Integer
         Public wFormatTag As Short
         Public nChannels As Short
@@ -159,7 +159,7 @@ Public Module ConverterModule
         Public nAvgBytesPerSec As Integer
         Public nBlockAlign As Short
         Public wBitsPerSample As Short
-        <MarshalAs(UnmanagedType.ByValTStr, SizeConst:=4)> Public DataID As String
+        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=4)> Public DataID As Char()
         Public nDataBytes As Integer
     End Structure
 
@@ -336,7 +336,7 @@ Public Module ConverterModule
     Declare Function kzAkRip_GetTrackAdrs Lib "kzAkRip.dll" (ByRef handle As IntPtr, ByVal TrackNum As Integer) As Integer
     Declare Function kzAkRip_GetTrackNum Lib "kzAkRip.dll" (ByRef handle As IntPtr) As Integer
     'int __declspec(dllexport) kzAkRip_ReadFrames(HANDLE handle, int StartFrame, int FrameNum, int* byteSize, void** Buffer);
-    Declare Function kzAkRip_ReadFrames Lib "kzAkRip.dll" (ByRef handle As IntPtr, ByVal StartFrame As Integer, ByVal FrameNum As Integer, ByRef byteSize As Integer, ByRef Buffer As IntPtr) As Integer
+    Declare Function kzAkRip_ReadFrames Lib "kzAkRip.dll" (ByVal handle As IntPtr, ByVal StartFrame As Integer, ByVal FrameNum As Integer, ByRef byteSize As Integer, ByRef Buffer As IntPtr) As Integer
     Declare Function kzAkRip_GetDiskID Lib "kzAkRip.dll" (ByRef handle As IntPtr, ByRef Id1 As Byte, ByRef Id2 As Byte, ByRef Id3 As Byte, ByRef Id4 As Byte) As Integer ' online FreeDB ID 
     Declare Function kzAkRip_ResetOverlap Lib "kzAkRip.dll" (ByRef handle As IntPtr) As Integer
     Declare Function kzAkRip_CloseCD Lib "kzAkRip.dll" (ByRef handle As IntPtr) As Integer
