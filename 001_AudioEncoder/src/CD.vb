@@ -60,11 +60,13 @@ Public Class CD
             If result = 0 Then
                 ReDim buffer2(length - 1)
                 Marshal.Copy(pNameList, buffer2, 0, buffer2.Length)
-                ' Cut the copied bytes at the first NUL.
+                ' Cut the copied bytes at the first NUL, or keep them all when there is none.
                 length = Array.IndexOf(buffer2, CByte(0)) '長さを再定義
+                If length < 0 Then length = buffer2.Length
                 ' Drops the NUL and the byte just before it, so the string ends one character
-                ' short of the NUL.
-                ReDim Preserve buffer2(length - 2) '長さを再定義
+                ' short of the NUL (or of the copied bytes); an empty list stays empty and is
+                ' reported as no drive.
+                ReDim Preserve buffer2(Math.Max(length, 1) - 2) '長さを再定義
                 buffer = System.Text.Encoding.Default.GetString(buffer2)
                 cdlist = buffer.Split("%")
                 Console.WriteLine(buffer)
@@ -142,8 +144,8 @@ Public Class CD
             Dim diskID(3) As Byte
             kzAkRip_GetDiskID(p_handle, diskID(0), diskID(1), diskID(2), diskID(3))
             ' The four ID bytes are read in host byte order, e.g. 01 02 03 04 on x86 gives
-            ' "4030201" (hex, no leading zeros).
-            p_DiskID = Convert.ToInt64(BitConverter.ToUInt32(diskID, 0)).ToString("X")
+            ' "04030201" (hex, padded to the 8 digits of a disc ID).
+            p_DiskID = Convert.ToInt64(BitConverter.ToUInt32(diskID, 0)).ToString("X8")
 
             Dim c As Integer = kzAkRip_GetTrackNum(p_handle)
             If c > 0 Then
@@ -257,14 +259,16 @@ Public Class CD
                         Exit Sub
                     End If
 
-                    cdinfo = d.p_CDDB.CDInfo
+                    ' A dialog disconnected before its client was made leaves cdinfo empty.
+                    If Not d.p_CDDB Is Nothing Then cdinfo = d.p_CDDB.CDInfo
                     Dim i As Integer
 
                     If Not cdinfo.TrackTitles Is Nothing Then
                         txtAlbum.Text = cdinfo.DiscTitle
                         txtArtist.Text = cdinfo.DiscAuther
-                        ' Titles are matched to list rows by position.
-                        For i = 0 To cdinfo.TrackTitles.Length - 1
+                        ' Titles are matched to list rows by position; titles past the last row
+                        ' are dropped.
+                        For i = 0 To Math.Min(cdinfo.TrackTitles.Length, TrackList.Items.Count) - 1
                             TrackList.Items. _
                             Item(i).Text = cdinfo.TrackTitles(i)
                         Next i

@@ -76,11 +76,11 @@ Public Class CDDBClass
                 Dim readArray(3) As Byte
                 If ConverterModule.kzAkRip_GetDiskID(hCD, readArray(0), readArray(1), readArray(2), readArray(3)) >= 0 Then
                     ' On a little-endian machine the four bytes become one UInt32. It is widened
-                    ' to Int64 so "x" prints it unsigned, in lowercase hex without zero padding.
-                    ' Bytes 0C 0B 0E 8A give "8a0e0b0c".
+                    ' to Int64 so "x8" prints it unsigned, in lowercase hex padded to the 8 digits
+                    ' of a disc ID. Bytes 0C 0B 0E 8A give "8a0e0b0c", 03 06 00 0A "0a000603".
                     Dim d As Int64 = Convert.ToInt64(BitConverter.ToUInt32(readArray, 0))
 
-                    p_CDInfo.DiscID = d.ToString("x")
+                    p_CDInfo.DiscID = d.ToString("x8")
                     Dim TotalTracks As Integer = ConverterModule.kzAkRip_GetTrackNum(hCD)
                     If 0 < TotalTracks Then
                         p_CDInfo.TotalTracks = TotalTracks
@@ -145,6 +145,8 @@ Public Class CDDBClass
             p_Tcp.Connect(IniManager.ReadString("DATA", "CDDBServer", "cddb.intnl.com"), IniManager.ReadInteger("DATA", "CDDBPort", 8880))
             p_Stream = p_Tcp.GetStream()
         Catch ex As Exception
+            ' ConnectionClose closes only a connection that has a stream.
+            p_Tcp.Close()
             Return -2
         End Try
 
@@ -210,15 +212,16 @@ Public Class CDDBClass
             '文字列に変換
             strBuffer = System.Text.Encoding.Default.GetString( _
             bytesBuffer, 0, bytesAll)
-            ' Reading stops on a code from 200 to 209, a one-line reply, or on a code from 210 to
-            ' 219 once CR LF followed by "." has arrived, which ends a multi-line reply.
+            ' Reading stops on any code but 210 to 219, a one-line reply (errors such as 401 or 500
+            ' too), or on a code from 210 to 219 once CR LF followed by "." has arrived, which ends
+            ' a multi-line reply.
             Select Case strBuffer.TrimEnd(Chr(&HD)).Length > 2
                 Case True
                     Dim strValue As String = strBuffer.TrimEnd(Chr(&HD))
                     ' Takes the first three characters; CInt throws when they are not digits.
                     Dim MsgNum As Integer = CInt(strValue.Substring(0, strValue.Length - (strValue.Length - 3)))
                     Select Case True
-                        Case (199 < MsgNum And MsgNum < 210) OrElse _
+                        Case Not (209 < MsgNum And MsgNum < 220) OrElse _
                                     (209 < MsgNum And MsgNum < 220 AndAlso strValue.LastIndexOf(".") >= 2 AndAlso strValue.Substring(strValue.LastIndexOf(".") - 2, 3) = CrLf & ".")
                             Exit Do
                     End Select
@@ -369,9 +372,11 @@ Public Class CDDBClass
                     A(lngIndex) = A(lngIndex).Substring(1)
 
                     If A(lngIndex).Substring(0, 6).ToUpper = "TTITLE" Then
-                        ' Titles are stored in the order the lines arrive, not by the number in
-                        ' the key. More TTITLE lines than tracks overflow the array and return -3.
-                        p_CDInfo.TrackTitles(lngCounter) = A(lngIndex).Substring(A(lngIndex).IndexOf("=") + 1)
+                        ' Titles are stored by the number in the key; a title continued over
+                        ' several lines with the same key is joined. A number past the tracks
+                        ' overflows the array and returns -3.
+                        Dim lngTrack As Integer = CInt(A(lngIndex).Substring(6, A(lngIndex).IndexOf("=") - 6))
+                        p_CDInfo.TrackTitles(lngTrack) = p_CDInfo.TrackTitles(lngTrack) & A(lngIndex).Substring(A(lngIndex).IndexOf("=") + 1)
                         lngCounter = lngCounter + 1
                     ElseIf A(lngIndex).Substring(0, 6).ToUpper = "DTITLE" Then
                         Dim strA0 As String = A(lngIndex).Substring(A(lngIndex).IndexOf("=") + 1)

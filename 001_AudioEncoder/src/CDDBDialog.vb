@@ -6,6 +6,7 @@ Public Class CDDBDialog
     Private p_DriveIndex As Integer
     Private p_UserName As String
     Private Thrd As Threading.Thread
+    Private p_Picked As New Threading.ManualResetEvent(False)
 
 #End Region
 
@@ -29,6 +30,9 @@ Public Class CDDBDialog
         Application.DoEvents()
 
         Thrd = New Threading.Thread(AddressOf CDDBThread)
+        ' A worker left waiting for a match choice when the form is closed does not keep the
+        ' program running.
+        Thrd.IsBackground = True
         Thrd.Start()
 
     End Sub
@@ -52,20 +56,22 @@ Public Class CDDBDialog
             If UBound(p_CDDB.CDInfo.QueryLists) > 0 Then
 
                 ' Height 135 uncovers the list and the OK button, which sit below the 34-pixel
-                ' status row.
-                Me.ClientSize = New Size(Me.ClientSize.Width, 135)
+                ' status row. The form is changed on its own thread.
+                Me.Invoke(New MethodInvoker(Sub()
+                    Me.ClientSize = New Size(Me.ClientSize.Width, 135)
 
-                Me.ListBox1.Items.Clear()
-                For lngcounter As Integer = 0 To UBound(p_CDDB.CDInfo.QueryLists)
-                    Me.ListBox1.Items.Add(p_CDDB.CDInfo.QueryLists(lngcounter))
-                Next
-                Me.ListBox1.SelectedIndex = 0
-                Me.btnOK.Enabled = True
-                Me.ListBox1.Focus()
-                ' The worker parks itself here until btnOK resumes it, so SelectedIndex is read
-                ' only after the user has picked a match.
-                Me.Thrd.Suspend()
-                Index = Me.ListBox1.SelectedIndex
+                    Me.ListBox1.Items.Clear()
+                    For lngcounter As Integer = 0 To UBound(p_CDDB.CDInfo.QueryLists)
+                        Me.ListBox1.Items.Add(p_CDDB.CDInfo.QueryLists(lngcounter))
+                    Next
+                    Me.ListBox1.SelectedIndex = 0
+                    Me.btnOK.Enabled = True
+                    Me.ListBox1.Focus()
+                End Sub))
+                ' The worker waits here until btnOK sets p_Picked (a click that comes first is
+                ' kept), so SelectedIndex is read only after the user has picked a match.
+                p_Picked.WaitOne()
+                Index = CInt(Me.Invoke(New Func(Of Integer)(Function() Me.ListBox1.SelectedIndex)))
             Else
                 Index = 0
             End If
@@ -86,13 +92,26 @@ Public Class CDDBDialog
                 p_CDDB.ConnectionClose()
             Catch
             End Try
-            ' Every early exit ends the dialog as No; only a successful ReadData sets OK.
+            ' Every early exit ends the dialog as No; only a successful ReadData sets OK. The form
+            ' is closed on its own thread, unless it has closed already.
             If Me.DialogResult <> Windows.Forms.DialogResult.OK Then Me.DialogResult = Windows.Forms.DialogResult.No
-            Me.Close()
+            Try
+                Me.Invoke(New MethodInvoker(AddressOf Me.Close))
+            Catch
+            End Try
         End Try
     End Sub
 
     Private Sub p_CDDB_ChangeStatus(ByVal Msg As String) Handles p_CDDB.ChangeStatus
+        ' Raised on the worker thread, it runs on the form's own thread; once the form has
+        ' closed the status is dropped.
+        If lblStatus.InvokeRequired Then
+            Try
+                Me.Invoke(New CDDBClass.ChangeStatusEventHandler(AddressOf p_CDDB_ChangeStatus), Msg)
+            Catch
+            End Try
+            Exit Sub
+        End If
         lblStatus.Text = Msg
         Try
             lblStatus.Update()
@@ -111,10 +130,11 @@ Public Class CDDBDialog
 #Region " Controll Event"
 
     Private Sub btnDisconnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDisconnect.Click
-        If Thrd.ThreadState = Threading.ThreadState.Running Or Thrd.ThreadState = Threading.ThreadState.Stopped Then
+        ' Running, waiting for the match choice or blocked in network I/O alike.
+        If Thrd.IsAlive Then
             Thrd.Abort()
         End If
-        p_CDDB.ConnectionClose()
+        If Not p_CDDB Is Nothing Then p_CDDB.ConnectionClose()
         Me.Close()
     End Sub
 
@@ -122,10 +142,7 @@ Public Class CDDBDialog
         If Me.ListBox1.SelectedIndex >= 0 Then
             Me.ClientSize = New Size(Me.ClientSize.Width, 34)
 
-            Select Case Me.Thrd.ThreadState
-                Case Threading.ThreadState.Stopped, Threading.ThreadState.StopRequested, Threading.ThreadState.Suspended, Threading.ThreadState.SuspendRequested
-                    Me.Thrd.Resume()
-            End Select
+            p_Picked.Set()
         End If
 
         Me.btnOK.Enabled = False

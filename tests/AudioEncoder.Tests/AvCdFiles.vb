@@ -66,6 +66,36 @@ Public Module AvCdFiles
         Return dir
     End Function
 
+    ''' <summary>Starts the CDDB server stand-in on a free port, with the entry of the disc
+    ''' MakeDisc(75, 150, 225) makes in each category given, and points the settings at it; gives
+    ''' the entries folder.</summary>
+    Public Function StartCddb(ByVal ParamArray categories() As String) As String
+        Dim db As String = TestWav.TempPath("")
+        For Each c As String In categories
+            Directory.CreateDirectory(Path.Combine(db, c))
+            File.WriteAllLines(Path.Combine(db, c, "0a000603"), {"# xmcd", "DISCID=0a000603", "DTITLE=Someone / An Album", "TTITLE0=One", "TTITLE1=Two", "TTITLE2=Three"})
+        Next
+        Dim free As New TcpListener(IPAddress.Loopback, 0)
+        free.Start()
+        Dim port As Integer = CType(free.LocalEndpoint, IPEndPoint).Port
+        free.Stop()
+        Dim server As New Threading.Thread(Sub() CDDBServer.Main({db, CStr(port)}))
+        server.IsBackground = True
+        server.Start()
+        IniManager.Write("DATA", "CDDBServer", "127.0.0.1")
+        IniManager.Write("DATA", "CDDBPort", port)
+        For i As Integer = 1 To 20
+            Try
+                Using New TcpClient("127.0.0.1", port)
+                End Using
+                Exit For
+            Catch ex As SocketException
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
+        Return db
+    End Function
+
     Public Function ReadWavData(ByVal path As String) As Short()
         Dim b As Byte() = File.ReadAllBytes(path)
         Dim p As Integer = 12

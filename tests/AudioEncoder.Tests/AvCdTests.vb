@@ -19,7 +19,7 @@ Public Class AvCdTests
         Dim cddb As New CDDBClass("tester")
         Assert.Equal(0, cddb.GetCDInfo(0))
         ' CDDB: digit sums of 2, 3 and 5 s = 0x0a; 8 s - 2 s = 6 s; 3 tracks.
-        Assert.Equal("a000603", cddb.CDInfo.DiscID)
+        Assert.Equal("0a000603", cddb.CDInfo.DiscID)
         Assert.Equal({150, 225, 375}, cddb.CDInfo.OffsetOfTracks)
     End Sub
 
@@ -27,34 +27,81 @@ Public Class AvCdTests
     Public Sub CddbQueriesAndReadsTheServer()
         AppSetup.Init()
         MakeDisc(75, 150, 225)
-        Dim db As String = Path.Combine(TestWav.TempPath(""), "rock")
-        Directory.CreateDirectory(db)
-        File.WriteAllLines(Path.Combine(db, "0a000603"), {"# xmcd", "DISCID=0a000603", "DTITLE=Someone / An Album", "TTITLE0=One", "TTITLE1=Two", "TTITLE2=Three"})
-        Dim free As New TcpListener(IPAddress.Loopback, 0)
-        free.Start()
-        Dim port As Integer = CType(free.LocalEndpoint, IPEndPoint).Port
-        free.Stop()
-        Dim server As New Threading.Thread(Sub() CDDBServer.Main({Path.GetDirectoryName(db), CStr(port)}))
-        server.IsBackground = True
-        server.Start()
-        IniManager.Write("DATA", "CDDBServer", "127.0.0.1")
-        IniManager.Write("DATA", "CDDBPort", port)
+        Dim db As String = StartCddb("rock")
         Dim cddb As New CDDBClass("tester")
         Assert.Equal(0, cddb.GetCDInfo(0))
-        Dim connected As Integer = -2
-        For i As Integer = 1 To 20
-            connected = cddb.ConnectServer()
-            If connected <> -2 Then Exit For
-            Threading.Thread.Sleep(100)
-        Next
-        Assert.Equal(0, connected)
+        Assert.Equal(0, cddb.ConnectServer())
         Assert.Equal(0, cddb.GetDataQuery())
         Assert.Equal(0, cddb.ReadData(0))
+        ' The entry gone, the server answers 401 and the read fails instead of waiting forever.
+        File.Delete(Path.Combine(db, "rock", "0a000603"))
+        Dim again As Threading.Tasks.Task(Of Integer) = Threading.Tasks.Task.Run(Function() cddb.ReadData(0))
+        Assert.True(again.Wait(5000))
+        Assert.Equal(-2, again.Result)
         cddb.ConnectionClose()
         Assert.Equal("rock", cddb.CDInfo.Category)
         Assert.Equal("Someone", cddb.CDInfo.DiscAuther)
         Assert.Equal("An Album", cddb.CDInfo.DiscTitle)
         Assert.Equal({"One", "Two", "Three"}, cddb.CDInfo.TrackTitles)
+    End Sub
+
+    <Fact>
+    Public Sub CddbDialogShowsMatchesAndReadsTheChosenOne()
+        AppSetup.Init()
+        MakeDisc(75, 150, 225)
+        StartCddb("misc", "rock")
+        ' As under a debugger: a control used from a thread that did not make it throws.
+        Control.CheckForIllegalCrossThreadCalls = True
+        Try
+            Using d As New CDDBDialog(0, "tester"), t As New Timer With {.Interval = 100}
+                AddHandler t.Tick, Sub()
+                                       If d.btnOK.Enabled Then
+                                           d.ListBox1.SelectedIndex = 1
+                                           d.btnOK.PerformClick()
+                                       End If
+                                   End Sub
+                t.Start()
+                Assert.Equal(DialogResult.OK, d.ShowDialog())
+                Assert.Equal("rock", d.p_CDDB.CDInfo.Category)
+            End Using
+        Finally
+            Control.CheckForIllegalCrossThreadCalls = False
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CddbDialogDisconnectedAtTheMatchChoiceEndsItsWorker()
+        AppSetup.Init()
+        MakeDisc(75, 150, 225)
+        StartCddb("misc", "rock")
+        Using d As New CDDBDialog(0, "tester"), t As New Timer With {.Interval = 100}
+            AddHandler t.Tick, Sub()
+                                   If d.btnOK.Enabled Then
+                                       t.Stop()
+                                       d.btnDisconnect.PerformClick()
+                                   End If
+                               End Sub
+            t.Start()
+            d.ShowDialog()
+            Dim worker As Threading.Thread = CType(GetType(CDDBDialog).GetField("Thrd", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(d), Threading.Thread)
+            Assert.True(worker.Join(5000))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CdDialogTakesCddbTitlesOfALongerDisc()
+        AppSetup.Init()
+        MakeDisc(75)
+        Using dlg As New CD(New Form)
+            dlg.Show()
+            ' The disc is changed for one of three tracks and the list is not refreshed.
+            MakeDisc(75, 150, 225)
+            StartCddb("rock")
+            Dim bar As ToolBar = CType(dlg.Controls.Find("TBar", True)(0), ToolBar)
+            CallPrivate(dlg, "TBar_ButtonClick", bar, New ToolBarButtonClickEventArgs(bar.Buttons(5)))
+            Dim list As ListView = CType(dlg.Controls.Find("TrackList", True)(0), ListView)
+            Assert.Equal({"One"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+        End Using
     End Sub
 
     <Fact>
