@@ -78,13 +78,16 @@ Public Class CDDBDialog
 
             If p_CDDB.ReadData(Index) = 0 Then
 
-                Me.DialogResult = Windows.Forms.DialogResult.OK
+                Me.BeginInvoke(New MethodInvoker(Sub() Me.DialogResult = Windows.Forms.DialogResult.OK))
 
             End If
 
 
         Catch ex As Exception
-            Me.DialogResult = System.Windows.Forms.DialogResult.No
+            Try
+                Me.BeginInvoke(New MethodInvoker(Sub() Me.DialogResult = System.Windows.Forms.DialogResult.No))
+            Catch
+            End Try
 
         Finally
             ' Errors from closing are swallowed so Me.Close always runs.
@@ -92,22 +95,25 @@ Public Class CDDBDialog
                 p_CDDB.ConnectionClose()
             Catch
             End Try
-            ' Every early exit ends the dialog as No; only a successful ReadData sets OK. The form
-            ' is closed on its own thread, unless it has closed already.
-            If Me.DialogResult <> Windows.Forms.DialogResult.OK Then Me.DialogResult = Windows.Forms.DialogResult.No
+            ' Every early exit ends the dialog as No; only a successful ReadData sets OK. The
+            ' result and the closing go to the form's own thread, in order, unless it has closed
+            ' already; the worker does not wait for them.
             Try
-                Me.Invoke(New MethodInvoker(AddressOf Me.Close))
+                Me.BeginInvoke(New MethodInvoker(Sub()
+                    If Me.DialogResult <> Windows.Forms.DialogResult.OK Then Me.DialogResult = Windows.Forms.DialogResult.No
+                    Me.Close()
+                End Sub))
             Catch
             End Try
         End Try
     End Sub
 
     Private Sub p_CDDB_ChangeStatus(ByVal Msg As String) Handles p_CDDB.ChangeStatus
-        ' Raised on the worker thread, it runs on the form's own thread; once the form has
+        ' Raised on the worker thread, it is passed to the form's own thread; once the form has
         ' closed the status is dropped.
         If lblStatus.InvokeRequired Then
             Try
-                Me.Invoke(New CDDBClass.ChangeStatusEventHandler(AddressOf p_CDDB_ChangeStatus), Msg)
+                Me.BeginInvoke(New CDDBClass.ChangeStatusEventHandler(AddressOf p_CDDB_ChangeStatus), Msg)
             Catch
             End Try
             Exit Sub
