@@ -6,6 +6,7 @@ Public Class CDDBDialog
     Private p_DriveIndex As Integer
     Private p_UserName As String
     Private Thrd As Threading.Thread
+    Private p_Picked As New Threading.ManualResetEvent(False)
 
 #End Region
 
@@ -29,6 +30,9 @@ Public Class CDDBDialog
         Application.DoEvents()
 
         Thrd = New Threading.Thread(AddressOf CDDBThread)
+        ' A worker left waiting for a match choice when the form is closed does not keep the
+        ' program running.
+        Thrd.IsBackground = True
         Thrd.Start()
 
     End Sub
@@ -52,33 +56,38 @@ Public Class CDDBDialog
             If UBound(p_CDDB.CDInfo.QueryLists) > 0 Then
 
                 ' Height 135 uncovers the list and the OK button, which sit below the 34-pixel
-                ' status row.
-                Me.ClientSize = New Size(Me.ClientSize.Width, 135)
+                ' status row. The form is changed on its own thread.
+                Me.Invoke(New MethodInvoker(Sub()
+                    Me.ClientSize = New Size(Me.ClientSize.Width, 135)
 
-                Me.ListBox1.Items.Clear()
-                For lngcounter As Integer = 0 To UBound(p_CDDB.CDInfo.QueryLists)
-                    Me.ListBox1.Items.Add(p_CDDB.CDInfo.QueryLists(lngcounter))
-                Next
-                Me.ListBox1.SelectedIndex = 0
-                Me.btnOK.Enabled = True
-                Me.ListBox1.Focus()
-                ' The worker parks itself here until btnOK resumes it, so SelectedIndex is read
-                ' only after the user has picked a match.
-                Me.Thrd.Suspend()
-                Index = Me.ListBox1.SelectedIndex
+                    Me.ListBox1.Items.Clear()
+                    For lngcounter As Integer = 0 To UBound(p_CDDB.CDInfo.QueryLists)
+                        Me.ListBox1.Items.Add(p_CDDB.CDInfo.QueryLists(lngcounter))
+                    Next
+                    Me.ListBox1.SelectedIndex = 0
+                    Me.btnOK.Enabled = True
+                    Me.ListBox1.Focus()
+                End Sub))
+                ' The worker waits here until btnOK sets p_Picked (a click that comes first is
+                ' kept), so SelectedIndex is read only after the user has picked a match.
+                p_Picked.WaitOne()
+                Index = CInt(Me.Invoke(New Func(Of Integer)(Function() Me.ListBox1.SelectedIndex)))
             Else
                 Index = 0
             End If
 
             If p_CDDB.ReadData(Index) = 0 Then
 
-                Me.DialogResult = Windows.Forms.DialogResult.OK
+                Me.BeginInvoke(New MethodInvoker(Sub() Me.DialogResult = Windows.Forms.DialogResult.OK))
 
             End If
 
 
         Catch ex As Exception
-            Me.DialogResult = System.Windows.Forms.DialogResult.No
+            Try
+                Me.BeginInvoke(New MethodInvoker(Sub() Me.DialogResult = System.Windows.Forms.DialogResult.No))
+            Catch
+            End Try
 
         Finally
             ' Errors from closing are swallowed so Me.Close always runs.
@@ -86,13 +95,29 @@ Public Class CDDBDialog
                 p_CDDB.ConnectionClose()
             Catch
             End Try
-            ' Every early exit ends the dialog as No; only a successful ReadData sets OK.
-            If Me.DialogResult <> Windows.Forms.DialogResult.OK Then Me.DialogResult = Windows.Forms.DialogResult.No
-            Me.Close()
+            ' Every early exit ends the dialog as No; only a successful ReadData sets OK. The
+            ' result and the closing go to the form's own thread, in order, unless it has closed
+            ' already; the worker does not wait for them.
+            Try
+                Me.BeginInvoke(New MethodInvoker(Sub()
+                    If Me.DialogResult <> Windows.Forms.DialogResult.OK Then Me.DialogResult = Windows.Forms.DialogResult.No
+                    Me.Close()
+                End Sub))
+            Catch
+            End Try
         End Try
     End Sub
 
     Private Sub p_CDDB_ChangeStatus(ByVal Msg As String) Handles p_CDDB.ChangeStatus
+        ' Raised on the worker thread, it is passed to the form's own thread; once the form has
+        ' closed the status is dropped.
+        If lblStatus.InvokeRequired Then
+            Try
+                Me.BeginInvoke(New CDDBClass.ChangeStatusEventHandler(AddressOf p_CDDB_ChangeStatus), Msg)
+            Catch
+            End Try
+            Exit Sub
+        End If
         lblStatus.Text = Msg
         Try
             lblStatus.Update()
@@ -111,10 +136,11 @@ Public Class CDDBDialog
 #Region " Controll Event"
 
     Private Sub btnDisconnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDisconnect.Click
-        If Thrd.ThreadState = Threading.ThreadState.Running Or Thrd.ThreadState = Threading.ThreadState.Stopped Then
+        ' Running, waiting for the match choice or blocked in network I/O alike.
+        If Thrd.IsAlive Then
             Thrd.Abort()
         End If
-        p_CDDB.ConnectionClose()
+        If Not p_CDDB Is Nothing Then p_CDDB.ConnectionClose()
         Me.Close()
     End Sub
 
@@ -122,10 +148,7 @@ Public Class CDDBDialog
         If Me.ListBox1.SelectedIndex >= 0 Then
             Me.ClientSize = New Size(Me.ClientSize.Width, 34)
 
-            Select Case Me.Thrd.ThreadState
-                Case Threading.ThreadState.Stopped, Threading.ThreadState.StopRequested, Threading.ThreadState.Suspended, Threading.ThreadState.SuspendRequested
-                    Me.Thrd.Resume()
-            End Select
+            p_Picked.Set()
         End If
 
         Me.btnOK.Enabled = False
