@@ -8,11 +8,11 @@
 #include <stdint.h>
 #include <stdio.h>
 
-int ExitWindowsEx(int64_t uFlags, int dwReserved)
+int ExitWindowsEx(uint32_t uFlags, int dwReserved)
 {
     static const char *bits[] = { "EWX_SHUTDOWN", "EWX_REBOOT", "EWX_FORCE", "EWX_POWEROFF", "EWX_FORCEIFHUNG" };
     (void)dwReserved;
-    fprintf(stderr, "user32: ExitWindowsEx(flags %lld:", (long long)uFlags);
+    fprintf(stderr, "user32: ExitWindowsEx(flags %u:", (unsigned)uFlags);
     if ((uFlags & 0xB) == 0) fprintf(stderr, " EWX_LOGOFF");
     for (int i = 0; i < 5; i++)
         if (uFlags & (1 << i)) fprintf(stderr, " %s", bits[i]);

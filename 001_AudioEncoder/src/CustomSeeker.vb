@@ -37,14 +37,18 @@ Public Class CustomSeeker
         Dim g As Graphics = Graphics.FromImage(bm)
         g.Clear(BackColor)
 
-        g.DrawRectangle(New Pen(Me.BorderColor), 0, 0, Width - 1, Height - 1)
+        Using p As New Pen(Me.BorderColor)
+            g.DrawRectangle(p, 0, 0, Width - 1, Height - 1)
+        End Using
 
         ' Nothing is filled while Maximum or Value is zero or below. Example: Width 102, Maximum
         ' 1000 and Value 490 give (102-2)*490/1000 = 49 pixels inside the border.
         If m_Max > 0 And m_Value > 0 Then
-            Dim tValue As Single = (Width - 2) * m_Value / m_Max
+            Dim tValue As Single = CDbl(Width - 2) * m_Value / m_Max
             If tValue > 0 Then
-                g.FillRectangle(New SolidBrush(Me.BarColor), 1, 1, tValue, Height - 2)
+                Using b As New SolidBrush(Me.BarColor)
+                    g.FillRectangle(b, 1, 1, tValue, Height - 2)
+                End Using
             End If
 
             m_cur_border = tValue + 1

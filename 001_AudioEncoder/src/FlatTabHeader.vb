@@ -67,19 +67,23 @@ Public Class FlatTabHeader
             TabWidth(i) = y + 4
             ' The shape is 20 pixels taller than the control, so the bottom corners fall outside
             ' and only the top corners look rounded.
-            cGraphics.FillPath(New SolidBrush(tabBgColor), PublicModule.GetRoundRectPath(totalWidth, 0, TabWidth(i), Me.Height + 20, 10))
-            cGraphics.DrawPath(New Pen(Color.Black), PublicModule.GetRoundRectPath(totalWidth, 0, TabWidth(i), Me.Height + 20, 10))
-            cGraphics.DrawString(TabCollection.Item(i + 1), Me.Font, New SolidBrush(tabFntColor), totalWidth + 2, (Me.Height - Me.Font.Height) \ 2)
-            ' Only unselected tabs get a bottom line. This leaves the selected tab open at the
-            ' base.
-            If i <> SelectedIndex Then
-                cGraphics.DrawLine(New Pen(Color.Black), totalWidth, Height - 1, totalWidth + TabWidth(i), Height - 1)
-            End If
+            Using bgBrush As New SolidBrush(tabBgColor), fntBrush As New SolidBrush(tabFntColor), blackPen As New Pen(Color.Black), tabPath As GraphicsPath = PublicModule.GetRoundRectPath(totalWidth, 0, TabWidth(i), Me.Height + 20, 10)
+                cGraphics.FillPath(bgBrush, tabPath)
+                cGraphics.DrawPath(blackPen, tabPath)
+                cGraphics.DrawString(TabCollection.Item(i + 1), Me.Font, fntBrush, totalWidth + 2, (Me.Height - Me.Font.Height) \ 2)
+                ' Only unselected tabs get a bottom line. This leaves the selected tab open at the
+                ' base.
+                If i <> SelectedIndex Then
+                    cGraphics.DrawLine(blackPen, totalWidth, Height - 1, totalWidth + TabWidth(i), Height - 1)
+                End If
+            End Using
             totalWidth += TabWidth(i)
 
         Next
         ' Continues the base line from the last tab to the right edge.
-        cGraphics.DrawLine(New Pen(Color.Black), totalWidth, Height - 1, Width, Height - 1)
+        Using blackPen As New Pen(Color.Black)
+            cGraphics.DrawLine(blackPen, totalWidth, Height - 1, Width, Height - 1)
+        End Using
 
         cGraphics.Dispose()
         pe.Graphics.DrawImage(cBmp, 0, 0)

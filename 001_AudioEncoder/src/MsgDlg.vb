@@ -16,6 +16,7 @@ Public Class MsgDlg
         ' DefaultIndex must index Button; that button's text is the answer when time runs out.
         mDef = Button(DefaultIndex)
         mMsg = Message
+        Label1.Text = Message
         Me.Text = Title
 
         If TimeOut > 0 Then
@@ -34,7 +35,9 @@ Public Class MsgDlg
             btn = New Windows.Forms.Button()
             Panel1.Controls.Add(btn)
             btn.Text = Button(i)
-            btn.Width = CSng(Me.CreateGraphics.MeasureString(Button(i), Me.Font).Width + 16)
+            Dim g As Graphics = Me.CreateGraphics
+            btn.Width = CSng(g.MeasureString(Button(i), Me.Font).Width + 16)
+            g.Dispose()
             btn.Height = Me.FontHeight + 16
             btn.Top = 0
             btn.Left = tmpLeft
@@ -54,7 +57,9 @@ Public Class MsgDlg
     Private Sub MsgDlg_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
 
         ' The message wraps within 600 pixels; the width adds 20 and is never under 320.
-        Dim w As Integer = CSng(Me.CreateGraphics.MeasureString(mMsg, Me.Font, New System.Drawing.SizeF(600, 480)).Width + 20)
+        Dim g As Graphics = Me.CreateGraphics
+        Dim w As Integer = CSng(g.MeasureString(mMsg, Me.Font, New System.Drawing.SizeF(600, 480)).Width + 20)
+        g.Dispose()
 
         If w < 320 Then
             w = 320
@@ -67,6 +72,7 @@ Public Class MsgDlg
     Private Sub btn_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         ' The caller reads the answer from Tag as a button caption, the same form a timeout gives.
         Me.Tag = DirectCast(sender, Windows.Forms.Button).Text
+        Timer1.Enabled = False
         Me.Close()
     End Sub
 
@@ -78,6 +84,7 @@ Public Class MsgDlg
         mTimeOut = mTimeOut - 1000
         Label1.Text = mMsg & " (" & CStr(mTimeOut \ 1000) & ")"
         If mTimeOut <= 0 Then
+            Timer1.Enabled = False
             Me.Tag = mDef
             Me.Close()
         End If

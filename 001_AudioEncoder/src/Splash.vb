@@ -17,7 +17,9 @@ Public Class Splash
         ' Shown and painted from the constructor so the version is drawn at once, without waiting
         ' for a Paint message.
         Show()
-        Splash_Paint(Me, New PaintEventArgs(CreateGraphics(), New Rectangle))
+        Using g As Graphics = CreateGraphics()
+            Splash_Paint(Me, New PaintEventArgs(g, New Rectangle))
+        End Using
     End Sub
 
     Private WithEvents Tim As System.Windows.Forms.Timer
@@ -43,6 +45,8 @@ Public Class Splash
         Dim g As Graphics = e.Graphics
         g.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
         ' Draws the first four version characters; a shorter string makes Substring throw.
-        g.DrawString(PublicModule.GetVersionNumber.Substring(0, 4), Me.Font, New SolidBrush(Drawing.Color.Black), 279, 34)
+        Using b As New SolidBrush(Drawing.Color.Black)
+            g.DrawString(PublicModule.GetVersionNumber.Substring(0, 4), Me.Font, b, 279, 34)
+        End Using
     End Sub
 End Class

@@ -39,14 +39,18 @@ Public Class VerticalCustomSeeker
         Dim g As Graphics = Graphics.FromImage(bm)
         g.Clear(BackColor)
 
-        g.DrawRectangle(New Pen(Me.BorderColor), 0, 0, Width - 1, Height - 1)
+        Using p As New Pen(Me.BorderColor)
+            g.DrawRectangle(p, 0, 0, Width - 1, Height - 1)
+        End Using
 
         If m_Max > 0 And m_Value > 0 Then
             ' Example: Height 102, Maximum 1000 and Value 490 give 49 pixels. The fill starts at y
             ' = 102-1-49 = 52, so it touches the bottom border.
-            Dim tValue As Single = (Height - 2) * m_Value / m_Max
+            Dim tValue As Single = CDbl(Height - 2) * m_Value / m_Max
             If tValue > 0 Then
-                g.FillRectangle(New SolidBrush(Me.BarColor), 1, Me.Height - 1 - tValue, Width - 2, tValue)
+                Using b As New SolidBrush(Me.BarColor)
+                    g.FillRectangle(b, 1, Me.Height - 1 - tValue, Width - 2, tValue)
+                End Using
             End If
 
             m_cur_border = tValue + 1

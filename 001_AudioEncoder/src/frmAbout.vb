@@ -58,9 +58,9 @@ Public Class frmAbout
     Private Sub frmAbout_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         Dim gc As Graphics = e.Graphics
         Dim rect As New Rectangle(3, FTab.Height + FTab.Top - 1, ClientSize.Width - 7, ClientSize.Height - FTab.Top - 3 - FTab.Height)
-        gc.FillRectangle(New SolidBrush(Color.White), rect)
-        gc.DrawRectangle(New Pen(Color.Black, 1), rect)
-        gc.Dispose()
-        e.Dispose()
+        Using b As New SolidBrush(Color.White), p As New Pen(Color.Black, 1)
+            gc.FillRectangle(b, rect)
+            gc.DrawRectangle(p, rect)
+        End Using
     End Sub
 End Class

@@ -254,9 +254,11 @@ Partial Public Class frmMain
         Dim th() As Byte = SHA1.ComputeHash(fs)
         fs.Close()
         fs = Nothing
-        ' A single differing byte rejects the whole list, and no item is added.
+        ' A single differing byte rejects the whole list, and no item is added; the digest cut
+        ' off above is put back so the file stays as it was.
         For i = 0 To fb.GetUpperBound(0)
             If fb(i) <> th(i) Then
+                fs = New FileStream(Path, FileMode.Append) : fs.Write(fb, 0, fb.Length) : fs.Close()
                 MessageBox.Show(LangReaderRead("Err.BrokenEncList"))
                 Exit Sub
             End If
@@ -271,8 +273,9 @@ Partial Public Class frmMain
 
         ' Each record is a 2-byte length followed by that many bytes of fields joined by NUL, one
         ' field per list column. Positions are 1-based. For example, the record "a", NUL, "b" at
-        ' Pos 1 has Size 3, its text sits at 3 to 5, and the next record starts at 6.
-        Do
+        ' Pos 1 has Size 3, its text sits at 3 to 5, and the next record starts at 6. A list saved
+        ' with no items has no records.
+        Do While (Pos + 1) < LOF(n)
             Dim Size As Short
             Dim tp As String
             FileGet(n, Size, Pos)
@@ -288,7 +291,7 @@ Partial Public Class frmMain
             Next
             lvwList.Items.Add(LVI)
             Pos += Size
-        Loop While (Pos + 1) < LOF(n)
+        Loop
 
         ' This writes the digest cut off above back after the last record, so the file can be
         ' opened again.
@@ -299,7 +302,7 @@ Partial Public Class frmMain
         mnuItemUnselAll_Click(Nothing, Nothing)
         ' This selects the first item loaded from the file, which follows any items already in the
         ' list.
-        lvwList.Items(SumCountA).Selected = True
+        If lvwList.Items.Count > SumCountA Then lvwList.Items(SumCountA).Selected = True
     End Sub
     Public Sub SaveEncodeList(ByVal Path As String)
         Dim n As Integer = FreeFile()

@@ -367,6 +367,8 @@ Partial Public Class frmMain
 
         Catch
             Exit Sub
+        Finally
+            x.Dispose()
         End Try
         If MkFmt = "" Then Exit Sub
         If lvwList.SelectedItems.Count = 0 Then Exit Sub

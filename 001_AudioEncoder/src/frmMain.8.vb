@@ -525,7 +525,9 @@ Final:
                 If SetPriority(i + 1) Then
                     menuPriority(i).Checked = True
                 Else
+                    ' A previous entry further down is not unchecked yet, so it is left checked.
                     If BeforeSel >= 0 Then menuPriority(BeforeSel).Checked = True
+                    Exit For
                 End If
             End If
         Next i

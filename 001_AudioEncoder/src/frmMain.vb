@@ -54,7 +54,7 @@ Partial Public Class frmMain
     Dim bChangeSubItem As Boolean
     Dim ControlEnter As Boolean
 
-    Public Declare Function ExitWindowsEx Lib "user32.dll" (ByVal uFlags As Long, ByVal dwReserved As Integer) As Integer
+    Public Declare Function ExitWindowsEx Lib "user32.dll" (ByVal uFlags As Integer, ByVal dwReserved As Integer) As Integer
     Public Declare Function GetCurrentProcess Lib "kernel32.dll" () As Integer
     Public Declare Function OpenProcessToken Lib "advapi32.dll" (ByVal ProcessHandle As Integer, ByVal DesiredAccess As Integer, ByRef TokenHandle As Integer) As Integer
     ''' <summary>

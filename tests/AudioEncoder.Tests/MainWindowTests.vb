@@ -109,6 +109,36 @@ Public Class MainWindowTests
         f.OpenEncodeList(list)
         Assert.Empty(f.lvwList.Items)
         Assert.NotEmpty(seen)
+        Assert.Equal(bytes, File.ReadAllBytes(list))
+    End Sub
+
+    <Fact>
+    Public Sub TheSeekBarTakesATrackHoursLong()
+        Dim f As frmMain = AppSetup.MainForm()
+        f.csSeeker.Maximum = 5 * 3600 * 1000
+        f.csSeeker.Value = 4 * 3600 * 1000
+        f.csSeeker.Maximum = 0
+    End Sub
+
+    <Fact>
+    Public Sub TheShutdownQuestionShowsItsTextAndStopsCountingWhenAnswered()
+        Assert.Equal("Shut down?", New MsgDlg("AudioEncoder", "Shut down?", New String() {"OK", "Cancel"}).Label1.Text)
+        Dim d As New MsgDlg("AudioEncoder", "Shut down?", New String() {"OK", "Cancel"}, 0, 2000)
+        Dim click As New Timer With {.Interval = 100}
+        AddHandler click.Tick, Sub()
+                                   click.Stop()
+                                   DirectCast(d.Panel1.Controls(1), Button).PerformClick()
+                               End Sub
+        click.Start()
+        d.ShowDialog()
+        Assert.Equal("Cancel", d.Tag)
+        Assert.False(d.Timer1.Enabled)
+        d.Dispose()
+        d = New MsgDlg("AudioEncoder", "Shut down?", New String() {"OK", "Cancel"}, 0, 1000)
+        d.ShowDialog()
+        Assert.Equal("OK", d.Tag)
+        Assert.False(d.Timer1.Enabled)
+        d.Dispose()
     End Sub
 
     <Fact>
