@@ -36,7 +36,7 @@ int kzAPE_InitComp(void **handle, const char *path, int rate, int bits, int chan
     ApeCodec *c;
     (void)maxBuf;
     *handle = NULL;
-    if (!path || rate <= 0 || (bits != 8 && bits != 16) || channels <= 0) return -1;
+    if (!path || rate <= 0 || (bits != 8 && bits != 16 && bits != 24) || channels <= 0) return -1;
     c = calloc(1, sizeof *c);
     if (!c || !(c->f = fopen(path, "wb"))) { free(c); return -1; }
     memcpy(c->h.magic, "APE-STUB", 8);
@@ -80,7 +80,7 @@ int kzAPE_InitDecomp(void **handle, const char *path, int *rate, int *bits, int 
     fileLen = ftell(c->f);
     fseek(c->f, 0, SEEK_SET);
     if (fread(&c->h, sizeof c->h, 1, c->f) != 1 || memcmp(c->h.magic, "APE-STUB", 8) != 0 ||
-        c->h.rate <= 0 || (c->h.bits != 8 && c->h.bits != 16) || c->h.channels <= 0 ||
+        c->h.rate <= 0 || (c->h.bits != 8 && c->h.bits != 16 && c->h.bits != 24) || c->h.channels <= 0 ||
         c->h.dataBytes < 0 || c->h.dataBytes > fileLen - (int64_t)sizeof c->h || c->h.dataBytes > INT32_MAX) {
         fclose(c->f); free(c); return -2;
     }

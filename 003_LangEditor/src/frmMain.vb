@@ -74,17 +74,15 @@ Public Class frmMain
 		' ファイル未読込のときは保存しない
 		If (DSet Is Nothing) Then Exit Sub
 
-		' The rows are walked in the same order BuildTree filled the arrays, but each row is
-		' matched by name, so a reordered table still maps correctly.
-		Dim Rows As DataRowCollection = DSet.Tables.Item("section").Rows
+		' The rows are walked in the same order BuildTree filled the arrays, so a row's index is
+		' its slot, also for rows sharing a name.
+		Dim Rows As DataRowCollection = If(DSet.Tables.Item("section"), New DataTable()).Rows
 		Dim Row As DataRow
 		Dim Key As Integer
 
 		For Each Row In Rows
 
-			' Array.IndexOf returns the first match, so rows sharing a name all receive the first
-			' entry's edited text.
-			Key = Array.IndexOf(LangTextKeys, CStr(Row.Item("name")))
+			Key = Rows.IndexOf(Row)
 
 			If (Key >= 0) Then
 
@@ -92,8 +90,7 @@ Public Class frmMain
 
 			Else
 
-				' A row whose name is not in the key list keeps its original value and is still
-				' written out.
+				' A row without a slot keeps its original value and is still written out.
 				Console.WriteLine("Error: name=" & Row("name"))
 
 			End If
@@ -133,7 +130,8 @@ Public Class frmMain
 		If Not DSet Is Nothing Then
 			nIndex = 0
 
-			Dim Rows As DataRowCollection = DSet.Tables.Item("section").Rows
+			' A file without section elements has no "section" table and gives zero rows.
+			Dim Rows As DataRowCollection = If(DSet.Tables.Item("section"), New DataTable()).Rows
 
 			' LangTextKeys and LangTextAry are parallel: index i holds the name and text of the
 			' i-th row. With zero rows, Count - 1 = -1 gives empty arrays.
@@ -144,7 +142,8 @@ Public Class frmMain
 
 				tvElements.Nodes.Add(Row.Item("name"))
 				LangTextKeys(nIndex) = CStr(Row.Item("name"))
-				LangTextAry(nIndex) = CStr(Row.Item("value"))
+				' A section without a value gives "".
+				LangTextAry(nIndex) = Row.Item("value").ToString()
 
 				nIndex += 1
 
@@ -187,7 +186,8 @@ Public Class frmMain
 
 	Private Sub tvElements_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles tvElements.AfterSelect
 
-		Dim Key As Integer = Array.IndexOf(LangTextKeys, e.Node.Text)
+		' Nodes were added in row order, so a node's index is its slot.
+		Dim Key As Integer = e.Node.Index
 
 		If (Key >= 0) Then
 			' Setting Text raises TextChanged, which writes the same text back for this node.
@@ -203,7 +203,7 @@ Public Class frmMain
 		' 変更があったときは、textArray を変更
 		If (Not tvElements.SelectedNode Is Nothing) Then
 
-			Key = Array.IndexOf(LangTextKeys, tvElements.SelectedNode.Text)
+			Key = tvElements.SelectedNode.Index
 
 			If (Key >= 0) Then
 

@@ -279,6 +279,7 @@ Public Class AudioBlockDecoder
     ''' </summary>
     Public Sub Seek(ByVal NewPos As Integer)
         'newPos milliseconds
+        EndFlag = False
         Try
             Select Case p_SourceFormat
                 Case ConverterModule.AudioFormatType.Wave
@@ -316,7 +317,7 @@ Public Class AudioBlockDecoder
     End Sub
 
     Public Function Close() As Integer
-        If Not p_ClassHandle.Equals(IntPtr.Zero) Then
+        If Not p_ClassHandle.Equals(IntPtr.Zero) Or PcmReader IsNot Nothing Then
             Try
                 Select Case p_SourceFormat
                     Case ConverterModule.AudioFormatType.Wave
@@ -361,7 +362,7 @@ Public Class AudioBlockDecoder
         ' Size2 is the number of 32-bit values available at pPointer. A Size of 0 means no more
         ' data.
         Size = KzTLA_Process(p_ClassHandle, pPointer, Size2)
-        If Size = 0 Then Return -1
+        If Size = 0 Then Return 1
         ReDim t(Size2 - 1)
         Marshal.Copy(pPointer, t, 0, Size2)
         ReDim pBuffer(t.Length - 1)
@@ -443,6 +444,14 @@ Public Class AudioBlockDecoder
 
             If p_AudioFormat.BitDepth = 16 Then
                 Marshal.Copy(pPointer, pBuffer, 0, CInt((p_DecPara1 * size) / (p_AudioFormat.BitDepth / 8)))
+            ElseIf p_AudioFormat.BitDepth = 24 Then
+                ReDim buffer2(pBuffer.Length * 3 - 1)
+                Marshal.Copy(pPointer, buffer2, 0, buffer2.Length)
+
+                For i As Integer = 0 To pBuffer.GetUpperBound(0)
+                    ' Keeps the upper two bytes of each little-endian 24-bit sample.
+                    pBuffer(i) = BitConverter.ToInt16(buffer2, i * 3 + 1)
+                Next
             Else
                 ReDim buffer2(pBuffer.GetUpperBound(0))
                 Marshal.Copy(pPointer, buffer2, 0, buffer2.Length)

@@ -29,6 +29,7 @@ Public Class BufferSpooler
     ''' yields [1,2,3] and leaves [5,4]. Returns the count actually taken.
     ''' </summary>
     Public Function GetBuffer(ByRef Buffer() As Short, ByVal Length As Integer) As Integer
+        If AllBuffer Is Nothing Then ReDim Buffer(-1) : Return 0
         If AllBuffer.Length > Length Then
             ReDim Buffer(Length - 1)
             System.Array.Copy(AllBuffer, AllBuffer.Length - Length, Buffer, 0, Length)

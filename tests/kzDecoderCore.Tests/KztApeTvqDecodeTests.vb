@@ -50,4 +50,33 @@ Public Class KztApeTvqDecodeTests
         Assert.Equal(samples.Take(whole).Skip(whole - got.Length).ToArray(), got)
         Assert.Equal((whole \ 2) * 1000 \ 44100, length)
     End Sub
+
+    <Fact>
+    Public Sub MonkeysAudio24BitDecodesAndPlaysAgainAfterASeekFromTheEnd()
+        Dim samples As Short() = TestWav.Tone(4410, 2), h As IntPtr, ape As String = TestWav.TempPath(".ape")
+        ' Little-endian 24-bit: a low byte of &H5A under each 16-bit sample.
+        Dim pcm(samples.Length * 3 - 1) As Byte, packed(samples.Length * 3 \ 2 - 1) As Short
+        For i As Integer = 0 To samples.Length - 1
+            pcm(i * 3) = &H5A : pcm(i * 3 + 1) = CByte(samples(i) And &HFF) : pcm(i * 3 + 2) = CByte((samples(i) >> 8) And &HFF)
+        Next
+        Buffer.BlockCopy(pcm, 0, packed, 0, pcm.Length)
+        kzAPE_InitComp(h, ape, 44100, 24, 2, 1073741824, 2000)
+        kzAPE_Compress(h, packed, pcm.Length)
+        kzAPE_FreeComp(h)
+        Dim d As New AudioBlockDecoder
+        d.LangReaderRead = Function(id As String) id
+        Dim rate, ch, bits, para, max As Integer, block As Integer = 8192
+        Assert.Equal("", d.Init(ConverterModule.AudioFormatType.MonkeysAudio, ape, rate, ch, bits, block, para, max) & "")
+        Assert.Equal(24, bits)
+        Dim buf() As Short = Nothing, got As New List(Of Short)
+        For pass As Integer = 1 To 2
+            While d.DecodeBlock(buf, block) = 0
+                got.AddRange(buf)
+            End While
+            ' Back to 50 ms (2205 frames) after the end was reached.
+            d.Seek(50)
+        Next
+        d.Close()
+        Assert.Equal(samples.Concat(samples.Skip(4410)).ToArray(), got.ToArray())
+    End Sub
 End Class

@@ -19,6 +19,8 @@ Public Class WaveDecodeTests
         End While
         d.Close()
         Assert.Equal(samples, got.GetRange(0, samples.Length).ToArray())
+        ' Close let the file go: nothing else holds it open.
+        File.Open(path, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
         File.Delete(path)
     End Sub
 End Class
