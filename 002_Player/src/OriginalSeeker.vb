@@ -261,7 +261,9 @@ Public Class OriginalSeeker
         Else
             If v1 >= 0 And v2 >= 0 Then
                 g.Clear(Me.BackColor)
-                g.FillRectangle(New SolidBrush(Me.ForeColor), New Rectangle(v2, 0, v1 - v2, pnlBaseLine.Height))
+                Using Brush As New SolidBrush(Me.ForeColor)
+                    g.FillRectangle(Brush, New Rectangle(v2, 0, v1 - v2, pnlBaseLine.Height))
+                End Using
             End If
         End If
         g.Dispose()
@@ -269,7 +271,9 @@ Public Class OriginalSeeker
     End Sub
 
     Private Sub pnlBaseLine_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pnlBaseLine.Paint
-        DrawRange(e.Graphics, -1)
+        ' DrawRange disposes what it is given, so it draws on a Graphics of its own and not on
+        ' e.Graphics, which belongs to the panel's painting.
+        DrawRange(pnlBaseLine.CreateGraphics(), -1)
     End Sub
 
 End Class

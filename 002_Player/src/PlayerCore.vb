@@ -87,9 +87,15 @@ Public Class PlayerCore
         m_waveOut = New waveOut
         m_waveOut.BUFFER_SECONDS = BufferLengthMS / 1000.0
         m_waveOut.NUM_BUFFERS = BufferCount
-        If (m_waveOut.Open(m_SamplesPerSec, CShort(m_Resolution), CShort(m_Channels)) <> 0) Then
-            Throw New Exception("waveOutを開けませんでした")
-        End If
+        Try
+            If (m_waveOut.Open(m_SamplesPerSec, CShort(m_Resolution), CShort(m_Channels)) <> 0) Then
+                Throw New Exception("waveOutを開けませんでした")
+            End If
+        Catch
+            ' The decoder is closed, so the file is not left open when the output cannot open.
+            m_Decoder.Close()
+            Throw
+        End Try
     End Sub
 
 

@@ -46,11 +46,12 @@ Partial Public Class frmSettings
         ByVal e As System.Windows.Forms.KeyPressEventArgs) _
         Handles upBufferCount.KeyPress, upBufferLength.KeyPress, _
         udAutoShutdown.KeyPress
-        ' Judges the key as if appended to the current Value, not to the edited text; with Maximum
-        ' 10 and Value 1, typing 5 gives 15 and is dropped. Control keys such as Backspace always
-        ' pass.
+        ' Judges the key as typed into the edited text, in place of its selection; with Maximum
+        ' 1000 and all of 500 selected, typing 3 gives 3 and passes, while with the caret after it
+        ' gives 5003 and is dropped. Control keys such as Backspace always pass.
+        Dim Edit As TextBox = CType(sender, NumericUpDown).Controls.OfType(Of TextBox)().First()
         If Not Char.IsControl(e.KeyChar) AndAlso (Not Char.IsNumber(e.KeyChar) _
-            OrElse Not CType(sender, NumericUpDown).Maximum >= CType(Convert.ToInt32(CType(sender, NumericUpDown).Value) & e.KeyChar, Integer)) Then
+            OrElse Not CType(sender, NumericUpDown).Maximum >= Val(Edit.Text.Remove(Edit.SelectionStart, Edit.SelectionLength).Insert(Edit.SelectionStart, e.KeyChar))) Then
             e.Handled = True
         End If
     End Sub

@@ -183,6 +183,7 @@ Public Class waveOut
     Private m_hdr() As WAVEHDR
     Private m_pmem() As IntPtr
     Private m_UnprepBufferCount As Integer = 0
+    Private m_FillLock As New Object
     Private BufSpool As BufferSpooler = Nothing
 
 #End Region
@@ -275,7 +276,7 @@ Public Class waveOut
         m_Format.nBlockAlign = Channels * (Resolution \ 8)
         m_Format.wFormatTag = 1 ' PCM
 
-        m_BufferSize = m_Format.nSamplesPerSec * m_Format.nBlockAlign * m_Format.nChannels * BUFFER_SECONDS
+        m_BufferSize = m_Format.nSamplesPerSec * m_Format.nBlockAlign * BUFFER_SECONDS
         ' The buffer size is rounded down to a whole number of frames. For example, 11025 Hz,
         ' 16-bit mono gives 11025, which becomes 11024.
         m_BufferSize = m_BufferSize - (m_BufferSize Mod m_Format.nBlockAlign)
@@ -438,6 +439,10 @@ Public Class waveOut
             lngResult = waveOutPrepareHeader(m_DeviceHandle, m_hdr(X), Marshal.SizeOf(m_hdr(X)))
 
             If lngResult <> 0 Then
+                ' What this call has allocated so far is freed before failing.
+                m_Alloced = True
+                BufSpool = New BufferSpooler
+                FreeBuffer()
                 Throw New Exception("Unable to prepare the WAVE buffers.")
             End If
         Next
@@ -502,14 +507,15 @@ Public Class waveOut
     Private Sub WaveCallBackProc(ByVal hwo As Integer, ByVal uMsg As Integer, ByVal dwInstance As Integer, ByRef wavhdr As WAVEHDR, ByVal dwParam2 As Integer)
         Dim Result As Integer
         Dim curBuffer() As Short
+        Dim Locked As Boolean = False
         Try
             ' Only completed-buffer notifications refill blocks, and only while playing; after
             ' Pause or StopPlaying the returned headers stay idle until Play primes them again.
             If uMsg = MM_WOM_DONE And m_Playing = True Then
 
-                ' Callbacks are serialized through m_Working. WaitWorkFinish busy-waits for the
-                ' previous fill to finish, but gives up after 2 seconds.
-                WaitWorkFinish()
+                ' Fills are serialized by m_FillLock, so the priming in Play and the device's
+                ' callbacks never fill at once. m_Working tells StopPlaying a fill is in progress.
+                Monitor.Enter(m_FillLock, Locked)
                 m_Working = True
 
                 ' The spooler counts Shorts, so m_BufferSize \ 2 Shorts make one full device
@@ -519,6 +525,7 @@ Public Class waveOut
                         ' Keep asking the consumer until a full block is spooled or the handler
                         ' leaves the buffer as Nothing, which means no more data right now.
                         Do
+                            curBuffer = Nothing
                             RaiseEvent WaveCallback(curBuffer, m_BufferSize)
                             If curBuffer Is Nothing Then
                                 Exit Do
@@ -554,6 +561,11 @@ Public Class waveOut
 
                 Else
                     System.Console.WriteLine("UnderBuffer:" & CStr(BufSpool.BufferLength))
+                    ' The header goes back to the device with a block of silence, so it comes back
+                    ' and is filled again once the handler has data.
+                    Marshal.Copy(New Byte(m_BufferSize - 1) {}, 0, New IntPtr(wavhdr.lpData), m_BufferSize)
+                    wavhdr.dwBufferLength = m_BufferSize
+                    Result = waveOutWrite(m_DeviceHandle, wavhdr, Marshal.SizeOf(wavhdr))
 
                     ' EndOfMedia becomes true once NUM_BUFFERS callbacks in a row find the spool
                     ' empty, meaning every device block has drained.
@@ -569,9 +581,10 @@ Public Class waveOut
         Catch ex As Exception
             System.Console.WriteLine("WaveCallBack:Error        " & ex.Message)
         Finally
-            ' This is cleared even after an exception so the next callback is not held up by
-            ' WaitWorkFinish.
+            ' This is cleared, and the lock released, even after an exception so neither
+            ' StopPlaying's WaitWorkFinish nor the next fill is held up.
             m_Working = False
+            If Locked Then Monitor.Exit(m_FillLock)
         End Try
     End Sub
 #End Region
