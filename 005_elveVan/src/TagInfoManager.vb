@@ -109,6 +109,7 @@ Public Class TagInfoManager
         Dim BR As New BinaryReader(MetaFile.OpenRead)
         ' A file that doesn't start with this 12-character ID yields an empty tag.
         If New String(BR.ReadChars(12)) <> "TWIN97012000" Then
+            BR.Close()
             Return Tag
         End If
         ' The header size is big-endian. The chunk scan stops once it passes this value plus
@@ -317,9 +318,10 @@ EndRead:
         Next
         tbt = TmpName
         ' The result is saved to a temporary file, and the original is replaced only
-        ' afterwards.
+        ' afterwards. Without a temporary file the save failed, and the original is kept.
         kzOgg_Vorbis_CommentSave(vc, tbt)
         kzOgg_Vorbis_CommentClose(vc)
+        If Not File.Exists(TmpName) Then Throw New IOException(TmpName)
         File.Delete(FileName)
         File.Move(TmpName, FileName)
     End Sub
@@ -373,11 +375,11 @@ EndRead:
             BR.Close()
             Return tag
         End If
-        ' Reads the LIST size, then the "INFO" form type. Neither value is used.
-        ChunkSize = BR.ReadInt32
+        ' Reads the LIST size, which bounds the entries, then the "INFO" form type.
+        ChunkSize = BoundedChunkSize(BR.BaseStream, BR.ReadInt32)
+        Dim ListEndPos As Long = BR.BaseStream.Position + ChunkSize
         ChunkBuf = New String(BR.ReadChars(4))
-        ' Entries are read until fewer than 8 bytes (an ID plus a size) remain in the file.
-        ' The LIST size is not used as the bound.
+        ' Entries are read until fewer than 8 bytes (an ID plus a size) remain in the LIST.
         Do
             ChunkBuf = New String(BR.ReadChars(4))
             ChunkSize = BoundedChunkSize(BR.BaseStream, BR.ReadInt32)
@@ -406,7 +408,7 @@ EndRead:
                     tag.Genre = Data
 
             End Select
-        Loop While BR.BaseStream.Position + 4 + 4 <= BR.BaseStream.Length
+        Loop While BR.BaseStream.Position + 4 + 4 <= ListEndPos
         BR.Close()
         Return tag
     End Function
@@ -418,24 +420,36 @@ EndRead:
         ' and TrackNo has no entry, so it is never written to WAV.
         Dim TagText As String() = {"ISBJ", Tag.Title, "INAM", Tag.Title, "IART", Tag.Artist, "IPRD", Tag.Album, "IGNR", Tag.Genre, "ICRD", Tag.Year, "ICMT", Tag.Comment}
         Dim DataLen As Int32
+        Dim Rest As Byte() = {}
         Dim CheckStream As Stream = New FileInfo(FileName).OpenRead
         Dim RetSearch As Boolean = RiffHasListChunk(CheckStream, MemPos)
+        If RetSearch = True Then
+            ' Every chunk after the old LIST (the audio too, when the LIST comes first) is kept
+            ' and written again after the new one.
+            Dim CheckReader As New BinaryReader(CheckStream)
+            CheckStream.Position = MemPos + 8 + BoundedChunkSize(CheckStream, CheckReader.ReadInt32)
+            Rest = CheckReader.ReadBytes(CInt(CheckStream.Length - CheckStream.Position))
+        End If
         CheckStream.Close()
         If RetSearch = True Then
             BW = New BinaryWriter(New FileInfo(FileName).OpenWrite)
             BW.BaseStream.Position = MemPos
-            ' Truncating at the end of the audio drops the old LIST and everything after it,
-            ' so the new LIST takes its place.
+            ' Truncating at the old LIST drops it and everything after it, so the new LIST
+            ' takes its place and the rest follows.
             BW.BaseStream.SetLength(BW.BaseStream.Position)
         Else
             BW = New BinaryWriter(New FileInfo(FileName).OpenWrite)
-            ' Without a LIST, writing starts at the end of the audio data. Bytes already there
-            ' are overwritten, not moved.
+            ' Without a LIST, writing starts after the last chunk.
             BW.BaseStream.Position = MemPos
         End If
         ' With every field empty, the file is left without a LIST. If one existed, it has
-        ' already been cut off above.
+        ' already been cut off above, and the RIFF size counts what is left.
         If Tag.Title = "" And Tag.Artist = "" And Tag.Album = "" And Tag.Genre = "" And Tag.Year = "" And Tag.Comment = "" Then
+            If RetSearch = True Then
+                BW.Write(Rest)
+                BW.BaseStream.Position = 4
+                BW.Write(CInt(BW.BaseStream.Length - 8))
+            End If
             BW.Close()
             Exit Sub
         End If
@@ -462,6 +476,7 @@ EndRead:
         ' "INFO". Then patches the RIFF size at offset 4, which is the file length minus 8.
         ' Example: a LIST at 1000 that ends at 1032 gets size 24.
         Dim ChunkEndPos As Integer = BW.BaseStream.Position
+        BW.Write(Rest)
         BW.BaseStream.Position = MemPos + 4
         BW.Write(ChunkEndPos - MemPos - 8)
         BW.BaseStream.Position = 4
@@ -471,21 +486,24 @@ EndRead:
     Public Function RiffHasListChunk(ByVal Stream As Stream, ByRef ListStartPos As Integer) As Boolean
         Try
             Dim BR As New BinaryReader(Stream)
-            ' Assumes the canonical header, where the data chunk's size sits at offset 40 and
-            ' the audio starts at 44. ListStartPos becomes the end of the audio data whether
-            ' or not a LIST follows, and WriteListChunk uses it as its insert point.
-            BR.BaseStream.Position = 40
-            Dim DataSize As Integer = BR.ReadInt32
-            BR.BaseStream.Position += DataSize
-            ListStartPos = CInt(BR.BaseStream.Position)
-            If BR.BaseStream.Position + 10 < BR.BaseStream.Length Then
-                ' On True the reader is left open, positioned just past "LIST". ReadListChunk
-                ' reads on from that position through the same stream.
-                If New String(BR.ReadChars(4)) = "LIST" Then
+            ' Walks the chunks after "RIFF", its size and "WAVE", however long the fmt chunk is
+            ' and whatever other chunks come before or after the data. ListStartPos becomes the
+            ' start of the first LIST of form INFO, before or after the data; without one, the
+            ' end of the last chunk, which WriteListChunk uses as its insert point.
+            BR.BaseStream.Position = 12
+            Do While BR.BaseStream.Position + 8 <= BR.BaseStream.Length
+                ListStartPos = CInt(BR.BaseStream.Position)
+                Dim ChunkID As String = New String(BR.ReadChars(4))
+                Dim ChunkSize As Integer = BoundedChunkSize(BR.BaseStream, BR.ReadInt32)
+                If ChunkID = "LIST" AndAlso New String(BR.ReadChars(4)) = "INFO" Then
+                    ' On True the reader is left open, positioned just past "LIST". ReadListChunk
+                    ' reads on from that position through the same stream.
+                    BR.BaseStream.Position = ListStartPos + 4
                     Return True
                 End If
-                Return False
-            End If
+                BR.BaseStream.Position = ListStartPos + 8 + ChunkSize
+            Loop
+            ListStartPos = CInt(BR.BaseStream.Position)
             BR.Close()
         Catch
             Return False
@@ -758,28 +776,43 @@ EndRead:
         Dim vcd As String() = {Tag.Album, Tag.Artist, Tag.Comment, Tag.Year, Tag.Title, Tag.TrackNo, Tag.Genre}
         Dim FLACHandle As IntPtr
         Dim TempByteArray() As Byte
+        Dim Result As Integer
+        Dim Failed As String = ""
         FLACHandle = IntPtr.Zero
         ' A nonzero return from Open aborts without changes.
         If kzFLAC_TagMgrOpen(FLACHandle, FileName) Then Exit Sub
         ' Existing comments are deleted and a new block is created, so empty fields are
-        ' dropped. Each step's return code is only printed to the console.
-        Console.WriteLine("DELETE:" & CStr(kzFLAC_TagMgrDeleteAll(FLACHandle)))
-        Console.WriteLine("CREATE:" & CStr(kzFLAC_TagMgrCreate(FLACHandle)))
+        ' dropped. Each step's return code is printed to the console; a failed step (Delete
+        ' gives the number removed, below zero on failure, the others nonzero) skips the save,
+        ' and raises once the handle is closed.
+        Result = kzFLAC_TagMgrDeleteAll(FLACHandle)
+        Console.WriteLine("DELETE:" & CStr(Result))
+        If Result < 0 Then Failed = "DELETE:" & CStr(Result)
+        Result = kzFLAC_TagMgrCreate(FLACHandle)
+        Console.WriteLine("CREATE:" & CStr(Result))
+        If Result <> 0 Then Failed = "CREATE:" & CStr(Result)
         For i = 0 To vcn.Length - 1
             If vcd(i) Is Nothing Then Continue For
             If vcd(i) <> "" Then
                 ' '=' in a value becomes '-', so each entry keeps a single name separator.
                 vcd(i) = vcd(i).Replace("=", "-")
                 TempByteArray = System.Text.Encoding.UTF8.GetBytes(vcn(i) & "=" & vcd(i) & vbNullChar)
-                Console.WriteLine("Add:(" & i & "/" & vcn.Length - 1 & ")" & CStr(kzFLAC_TagMgrAddField(FLACHandle, TempByteArray)))
+                Result = kzFLAC_TagMgrAddField(FLACHandle, TempByteArray)
+                Console.WriteLine("Add:(" & i & "/" & vcn.Length - 1 & ")" & CStr(Result))
+                If Result <> 0 Then Failed = "Add:" & vcn(i) & ":" & CStr(Result)
             End If
         Next
-        Console.WriteLine("SAVE:" & CStr(kzFLAC_TagMgrSave(FLACHandle)))
+        If Failed = "" Then
+            Result = kzFLAC_TagMgrSave(FLACHandle)
+            Console.WriteLine("SAVE:" & CStr(Result))
+            If Result <> 0 Then Failed = "SAVE:" & CStr(Result)
+        End If
         ' Errors from Close are ignored once the save has run.
         Try
             kzFLAC_TagMgrClose(FLACHandle)
         Catch
         End Try
+        If Failed <> "" Then Throw New IOException(FileName & " " & Failed)
     End Sub
 
     'Reserved Sub

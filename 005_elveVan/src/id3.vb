@@ -70,9 +70,9 @@ Public Class id3
                 Reader.BaseStream.Seek(-128, System.IO.SeekOrigin.End)
                 If System.Text.Encoding.ASCII.GetString(Reader.ReadBytes(3)) = "TAG" Then
                     ' The block starts 128 bytes before the end and 3 bytes of "TAG" are already
-                    ' read, so this seek lands on byte 124 of the block. A zero there classes the
-                    ' block as tagVer11, anything else as tagVer10.
-                    Reader.BaseStream.Seek(121, System.IO.SeekOrigin.Current)
+                    ' read, so this seek lands on byte 125 of the block, the zero before the track
+                    ' byte. A zero there classes the block as tagVer11, anything else as tagVer10.
+                    Reader.BaseStream.Seek(122, System.IO.SeekOrigin.Current)
                     If Reader.ReadByte = 0 Then
                         CheckTag = TagVersion.tagVer11
                     Else
@@ -87,7 +87,7 @@ Public Class id3
         Catch
             CheckTag = TagVersion.err
         Finally
-            Reader.Close()
+            If Not Reader Is Nothing Then Reader.Close()
             Reader = Nothing
             GC.Collect()
         End Try
@@ -129,7 +129,7 @@ Public Class id3
         Catch
             Return Nothing
         Finally
-            Reader.Close()
+            If Not Reader Is Nothing Then Reader.Close()
             Reader = Nothing
             GC.Collect()
         End Try
@@ -177,7 +177,8 @@ Public Class id3
 
                 If Info.version >= 3 Then
                     FrameID = System.Text.Encoding.ASCII.GetString(Reader.ReadBytes(4))
-                    FrameSize = ReadUnsyncInt32(Reader)
+                    ' Version 2.4 stores the frame size sync-safe, 2.3 as a plain integer.
+                    If Info.version >= 4 Then FrameSize = ReadSyncSafeInt32(Reader) Else FrameSize = ReadUnsyncInt32(Reader)
                     FrameFlags = SetFrameFlag(Reader.ReadByte, Reader.ReadByte)
                 Else
                     FrameID = System.Text.Encoding.ASCII.GetString(Reader.ReadBytes(3))
@@ -194,6 +195,10 @@ Public Class id3
                     'Unicode文字列
                     If FrameID.Substring(0, 1) = "T" Or _
                     FrameID = "COMM" Or FrameID = "COM" Then
+                        ' A comment's 3-byte language code is ISO-8859-1 in every encoding, so its
+                        ' text is decoded from byte 4 on.
+                        Dim TextStart As Integer = 1
+                        If FrameID = "COMM" Or FrameID = "COM" Then TextStart = 4
                         ' Encode is reset to Nothing each pass, so an encoding byte other than 0
                         ' to 3 leaves it Nothing and GetString raises into the Catch.
                         Select Case Buffer(0)
@@ -201,8 +206,12 @@ Public Class id3
                                 'ISO-8859-1
                                 Encode = System.Text.Encoding.Default
                             Case &H1
-                                'UTF-16(BOM)
-                                Encode = System.Text.Encoding.Unicode
+                                'UTF-16(BOM): FE FF marks big-endian, FF FE or none little-endian
+                                If Buffer.Length > TextStart + 1 AndAlso Buffer(TextStart) = &HFE AndAlso Buffer(TextStart + 1) = &HFF Then
+                                    Encode = System.Text.Encoding.BigEndianUnicode
+                                Else
+                                    Encode = System.Text.Encoding.Unicode
+                                End If
                             Case &H2
                                 'UTF-16(BE)
                                 Encode = System.Text.Encoding.BigEndianUnicode
@@ -211,7 +220,10 @@ Public Class id3
                                 Encode = System.Text.Encoding.UTF8
                         End Select
 
-                        tempString = Encode.GetString(Buffer, 1, Buffer.Length - 1).Trim
+                        ' Byte-order marks are dropped. A text frame's NUL terminator and padding go
+                        ' too; a comment keeps its NULs, which part the description from the text.
+                        tempString = Encode.GetString(Buffer, TextStart, Buffer.Length - TextStart).Replace(ChrW(&HFEFF), "").Trim
+                        If TextStart = 1 Then tempString = tempString.TrimEnd(Chr(0)).Trim
 
                         Select Case FrameID
                             Case "TPE1", "TP1"
@@ -227,8 +239,8 @@ Public Class id3
                             Case "TYER", "TYE"
                                 Info.year = tempString.Trim
                             Case "COMM", "COM"
-                                ' The comment text follows the language code, a description and a
-                                ' NUL, so element 1 after splitting on NUL is the text itself.
+                                ' The comment text follows a description and a NUL, so element 1
+                                ' after splitting on NUL is the text itself.
                                 Info.comment = CStr(tempString.Trim.Split(Chr(0)).GetValue(1))
                         End Select
                     End If
@@ -270,7 +282,7 @@ Public Class id3
 
         End If
 
-        Reader.Close()
+        If Not Reader Is Nothing Then Reader.Close()
         Reader = Nothing
         GC.Collect()
 
@@ -278,8 +290,8 @@ Public Class id3
     End Function
 
     ''' <summary>
-    ''' Appends a new 128-byte block without looking for an old one. Text fields must not be
-    ''' Nothing, since GetBytes raises on Nothing and the method returns 1.
+    ''' Appends a new 128-byte block without looking for an old one. A text field that is
+    ''' Nothing is written as an empty one.
     ''' </summary>
     Public Function SaveId3v1(ByRef FileName As String, ByRef TagInfo As ID3Tag) As Integer
         Dim Writer As System.IO.BinaryWriter
@@ -289,24 +301,24 @@ Public Class id3
 
             Writer.Write(System.Text.Encoding.Default.GetBytes("TAG"))
             Dim Buffer() As Byte
-            Buffer = System.Text.Encoding.Default.GetBytes(TagInfo.title)
+            Buffer = System.Text.Encoding.Default.GetBytes(TagInfo.title & "")
             ' ReDim Preserve cuts or zero-pads each field to its fixed width, here 30 bytes.
             ReDim Preserve Buffer(29)
             Writer.Write(Buffer)
 
-            Buffer = System.Text.Encoding.Default.GetBytes(TagInfo.artist)
+            Buffer = System.Text.Encoding.Default.GetBytes(TagInfo.artist & "")
             ReDim Preserve Buffer(29)
             Writer.Write(Buffer)
 
-            Buffer = System.Text.Encoding.Default.GetBytes(TagInfo.album)
+            Buffer = System.Text.Encoding.Default.GetBytes(TagInfo.album & "")
             ReDim Preserve Buffer(29)
             Writer.Write(Buffer)
 
-            Buffer = System.Text.Encoding.Default.GetBytes(TagInfo.year)
+            Buffer = System.Text.Encoding.Default.GetBytes(TagInfo.year & "")
             ReDim Preserve Buffer(3)
             Writer.Write(Buffer)
 
-            Buffer = System.Text.Encoding.Default.GetBytes(TagInfo.comment)
+            Buffer = System.Text.Encoding.Default.GetBytes(TagInfo.comment & "")
             ReDim Preserve Buffer(27)
             Writer.Write(Buffer)
 
@@ -329,7 +341,7 @@ Public Class id3
             Console.WriteLine(e.Message)
             Return 1
         Finally
-            Writer.Close()
+            If Not Writer Is Nothing Then Writer.Close()
             Writer = Nothing
             GC.Collect()
         End Try
@@ -471,8 +483,8 @@ Public Class id3
         End If
 
         Writer.Write(System.Text.Encoding.ASCII.GetBytes(FrameName))
-        ' The size goes out big-endian with a 00 inserted after every FF, which ReadUnsyncInt32
-        ' skips. For example, 255 is written as 00 00 00 FF 00.
+        ' The size goes out as four big-endian bytes, which ReadUnsyncInt32 reads. For example,
+        ' 255 is written as 00 00 00 FF.
         Writer.Write(GetUnsyncInt32(FrameData.Length))
 
         Writer.Write(CByte(0))      'Frame Status Flag
@@ -579,12 +591,6 @@ Public Class id3
         For i = 0 To Source.GetUpperBound(0)
 
             Result(i + Pos) = Source(i)
-
-            If Source(i) = &HFF Then
-                ReDim Preserve Result(Result.Length)
-                Pos += 1
-                Result(i + Pos) = 0
-            End If
         Next
 
         Return Result
@@ -670,17 +676,13 @@ Public Class id3
         For i = 1 To 3
             Data = Reader.ReadByte
             Result = Result * &H100 + Data
-            If Data = &HFF Then
-                Data = Reader.ReadByte()
-            End If
         Next
 
         Return Result
     End Function
 
     ''' <summary>
-    ''' Big-endian, and the byte after each FF is read and discarded. 00 00 01 FF 00 gives 511 and
-    ''' consumes 5 bytes.
+    ''' Big-endian over four bytes, the version 2.3 frame size. 00 00 01 FF gives 511.
     ''' </summary>
     Private Function ReadUnsyncInt32(ByRef Reader As System.IO.BinaryReader) As Integer
         Dim Data As Byte
@@ -690,9 +692,6 @@ Public Class id3
         For i = 1 To 4
             Data = Reader.ReadByte
             Result = Result * &H100 + Data
-            If Data = &HFF Then
-                Data = Reader.ReadByte()
-            End If
         Next
 
         Return Result

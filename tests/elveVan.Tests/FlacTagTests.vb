@@ -26,4 +26,16 @@ Public Class FlacTagTests
         Assert.Equal("", r.Title) : Assert.Equal("", r.Album)
         File.Delete(path)
     End Sub
+
+    <Fact>
+    Public Sub AFailedSaveRaises()
+        Dim path As String = TestFlac.Write(TestWav.TempPath(".flac"), TestWav.Tone(4410))
+        ' A folder where the library's temporary file would go makes a save that grows the tags fail.
+        Directory.CreateDirectory(path & ".metadata_edit")
+        Dim t As New TagInfoManager.TagInfo
+        t.Title = "Title" : t.Comment = New String("c"c, 20000)
+        Assert.Throws(Of IOException)(Sub() Call New TagInfoManager(path).WriteTagInfo(t))
+        Directory.Delete(path & ".metadata_edit")
+        File.Delete(path)
+    End Sub
 End Class

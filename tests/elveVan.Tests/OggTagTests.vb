@@ -37,4 +37,16 @@ Public Class OggTagTests
         Assert.Equal({"", ""}, {t.Title, t.Artist})
         File.Delete(path)
     End Sub
+
+    <Fact>
+    Public Sub AFailedSaveKeepsTheFile()
+        Dim path As String = TestOgg.Write(TestWav.TempPath(".ogg"), TestWav.Tone(22050))
+        Dim size As Long = New FileInfo(path).Length
+        ' A folder where the temporary file would go makes the save fail.
+        Directory.CreateDirectory(path & ".tagwrite.temp")
+        Assert.Throws(Of IOException)(Sub() Call New TagInfoManager(path).WriteTagInfo(New TagInfoManager.TagInfo("T", "", "", "", "", "", "")))
+        Assert.Equal(size, New FileInfo(path).Length)
+        Directory.Delete(path & ".tagwrite.temp")
+        File.Delete(path)
+    End Sub
 End Class
