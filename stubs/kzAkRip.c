@@ -146,9 +146,9 @@ int kzAkRip_GetDiskID(void **handle, unsigned char *Id1, unsigned char *Id2, uns
 
 /* Reads up to FrameNum frames (no more than MaxNumFrames) from address StartFrame, never past
  * the lead-out; returns the frames read, their bytes in byteSize and the data in Buffer. */
-int kzAkRip_ReadFrames(void **handle, int StartFrame, int FrameNum, int *byteSize, void **Buffer)
+int kzAkRip_ReadFrames(void *handle, int StartFrame, int FrameNum, int *byteSize, void **Buffer)
 {
-    Disc *d = *handle;
+    Disc *d = handle;
     int f, k = 0;
     *byteSize = 0;
     if (!d || StartFrame < d->adrs[0] || StartFrame >= d->adrs[d->ntracks] || FrameNum <= 0) return -1;

@@ -108,15 +108,15 @@ Public Module ConverterModule
     Public Structure WAVEHEADER
         ''' <summary>
         ''' Field order and widths must match the 44-byte header. Under the default ANSI marshaling
-        ''' each ByValTStr field is four single-byte characters, giving offsets RiffID 0, RiffSize
+        ''' each ID is four single-byte characters, giving offsets RiffID 0, RiffSize
         ''' 4, WaveID 8, FmtID 12, FmtSize 16, wFormatTag 20, nChannels 22, nSamplesPerSec 24,
         ''' nAvgBytesPerSec 28, nBlockAlign 32, wBitsPerSample 34, DataID 36 and nDataBytes 40.
         ''' Reordering or widening a field shifts every later offset.
         ''' </summary>
-        <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValTStr, SizeConst:=4)> Public RiffID As String
+        <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=4)> Public RiffID As Char()
         Public RiffSize As Integer
-        <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValTStr, SizeConst:=4)> Public WaveID As String
-        <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValTStr, SizeConst:=4)> Public FmtID As String
+        <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=4)> Public WaveID As Char()
+        <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=4)> Public FmtID As Char()
         Public FmtSize As Integer
         Public wFormatTag As Short
         Public nChannels As Short
@@ -124,7 +124,7 @@ Public Module ConverterModule
         Public nAvgBytesPerSec As Integer
         Public nBlockAlign As Short
         Public wBitsPerSample As Short
-        <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValTStr, SizeConst:=4)> Public DataID As String
+        <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=4)> Public DataID As Char()
         Public nDataBytes As Integer
     End Structure
     ''' <summary>
@@ -434,7 +434,7 @@ Public Module ConverterModule
     Public Declare Function kzAkRip_GetTrackAdrs Lib "kzAkRip.dll" (ByRef handle As IntPtr, ByVal TrackNum As Integer) As Integer
     Public Declare Function kzAkRip_GetTrackNum Lib "kzAkRip.dll" (ByRef handle As IntPtr) As Integer
     Public Declare Function kzAkRip_ReadFrames Lib "kzAkRip.dll" _
-    (ByRef handle As IntPtr, ByVal StartFrame As Integer, ByVal FrameNum As Integer, ByRef byteSize As Integer, ByRef Buffer As IntPtr) As Integer
+    (ByVal handle As IntPtr, ByVal StartFrame As Integer, ByVal FrameNum As Integer, ByRef byteSize As Integer, ByRef Buffer As IntPtr) As Integer
     Public Declare Function kzAkRip_GetDiskID Lib "kzAkRip.dll" _
     (ByRef handle As IntPtr, ByRef Id1 As Byte, ByRef Id2 As Byte, ByRef Id3 As Byte, ByRef Id4 As Byte) As Integer
     Public Declare Function kzAkRip_ResetOverlap Lib "kzAkRip.dll" (ByRef handle As IntPtr) As Integer
