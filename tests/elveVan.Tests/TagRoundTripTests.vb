@@ -28,14 +28,7 @@ Public Class TagRoundTripTests
         Dim t As TagInfoManager.TagInfo = Sample()
         Call New TagInfoManager(path).WriteTagInfo(t)
         AssertSame(t, New TagInfoManager(path).ReadTagInfo())
-        Dim d As New AudioBlockDecoder
-        d.LangReaderRead = Function(id As String) id
-        Dim rate, ch, bits, block, para, max As Integer
-        Assert.True(String.IsNullOrEmpty(d.Init(ConverterModule.AudioFormatType.Wave, path, rate, ch, bits, block, para, max)))
-        Dim buf(samples.Length - 1) As Short
-        d.DecodeBlock(buf, buf.Length)
-        d.Close()
-        Assert.Equal(samples, buf)
+        AssertDecodesTo(samples, path)
         File.Delete(path)
     End Sub
 
@@ -142,15 +135,19 @@ Public Class TagRoundTripTests
             End While
             Assert.Equal(chunks(i), ids) : Assert.Equal(b.Length, pos)
             If i = 0 Then Assert.Equal(after, b.Skip(58 + samples.Length * 2).Take(after.Length).ToArray())
-            Dim d As New AudioBlockDecoder
-            d.LangReaderRead = Function(id As String) id
-            Dim rate, ch, bits, block, para, max As Integer
-            Assert.True(String.IsNullOrEmpty(d.Init(ConverterModule.AudioFormatType.Wave, path, rate, ch, bits, block, para, max)))
-            Dim buf(samples.Length - 1) As Short
-            d.DecodeBlock(buf, buf.Length)
-            d.Close()
-            Assert.Equal(samples, buf)
+            AssertDecodesTo(samples, path)
             File.Delete(path)
         Next
+    End Sub
+
+    Private Shared Sub AssertDecodesTo(ByVal samples As Short(), ByVal path As String)
+        Dim d As New AudioBlockDecoder
+        d.LangReaderRead = Function(id As String) id
+        Dim rate, ch, bits, block, para, max As Integer
+        Assert.True(String.IsNullOrEmpty(d.Init(ConverterModule.AudioFormatType.Wave, path, rate, ch, bits, block, para, max)))
+        Dim buf(samples.Length - 1) As Short
+        d.DecodeBlock(buf, buf.Length)
+        d.Close()
+        Assert.Equal(samples, buf)
     End Sub
 End Class
