@@ -425,6 +425,8 @@ Public Class waveOut
         ' The header array is pinned so the addresses handed to the device do not move for as long
         ' as the buffers are prepared.
         m_hHdr = GCHandle.Alloc(m_hdr, GCHandleType.Pinned)
+        BufSpool = New BufferSpooler
+        BufSpool.Create()
 
 
         For X = 0 To (NUM_BUFFERS - 1)
@@ -441,13 +443,10 @@ Public Class waveOut
             If lngResult <> 0 Then
                 ' What this call has allocated so far is freed before failing.
                 m_Alloced = True
-                BufSpool = New BufferSpooler
                 FreeBuffer()
                 Throw New Exception("Unable to prepare the WAVE buffers.")
             End If
         Next
-        BufSpool = New BufferSpooler
-        BufSpool.Create()
         m_Alloced = True
     End Sub
 #End Region
