@@ -44,7 +44,6 @@ Public Class AudioBlockDecoder
         Dim errStr As String
         Dim lngTime As Long
 
-        Dim pathTemp As String = InPath
         EndFlag = False
         p_SourceFormat = SourceFormat
         Try
@@ -136,8 +135,7 @@ Public Class AudioBlockDecoder
                     Dim ret As Integer
                     Dim twinKpbs As Integer
                     Try
-                        pathTemp = InPath
-                        ret = tvqDecoderInit(p_ClassHandle, pathTemp, DecRate, DecChannels, BlockSize)
+                        ret = tvqDecoderInit(p_ClassHandle, InPath, DecRate, DecChannels, BlockSize)
                         DecBitDepth = 16
                         twinKpbs = ret
                         ' A positive return is the bitrate in kbps. Negative values are error
@@ -479,8 +477,7 @@ Public Class AudioBlockDecoder
         If pBuffer Is Nothing Then
             Return 1
         End If
-        ' CInt(Nothing) is 0, the success code.
-        Return CInt(Nothing)
+        Return 0
     End Function
 
     Private Function DecodeBlockWMA(ByRef pBuffer() As Short, ByVal BlockSize As Integer, ByRef Progress As Integer) As Integer
@@ -498,7 +495,7 @@ Public Class AudioBlockDecoder
             ' For example, 8820 shorts at 44100 Hz stereo is 100 ms.
             Progress += (ret / (p_AudioFormat.SamplingRate * p_AudioFormat.Channels)) * 1000  'in ms
         End If
-        Return CInt(Nothing)
+        Return 0
     End Function
 
     Private Function DecodeBlockTwinVQ(ByRef pBuffer() As Short, ByVal BlockSize As Integer, ByRef Progress As Integer) As Integer
@@ -514,17 +511,17 @@ Public Class AudioBlockDecoder
             Marshal.Copy(pPointer, pBuffer, 0, pBuffer.Length)
             Progress += BlockSize
         End If
-        Return CInt(Nothing)
+        Return 0
     End Function
 
     Private Function RipCDTrack(ByRef pBuffer() As Short, ByRef Progress As Integer) As Integer
         Dim size As Integer
-        Dim toRead As Object = p_CD_ReadFrames
+        Dim toRead As Integer = p_CD_ReadFrames
         ' Shortens the last read so it never passes the track end.
         If (p_CD_CurAdrs + toRead) > p_CD_TrackEndAdrs Then toRead = p_CD_TrackEndAdrs - p_CD_CurAdrs
         ' Returns 1 once the current address reaches the track end.
         If toRead = 0 Or p_CD_TrackEndAdrs = p_CD_CurAdrs Then Return 1
-        Dim s As Integer = kzAkRip_ReadFrames(p_ClassHandle, p_CD_CurAdrs, CInt(toRead), size, pPointer) 'doesn't work on cd+ >:-(
+        Dim s As Integer = kzAkRip_ReadFrames(p_ClassHandle, p_CD_CurAdrs, toRead, size, pPointer) 'doesn't work on cd+ >:-(
         ' s is the number of sectors read and size is the byte count. A size of 1 or less counts
         ' as a failed read.
         If s >= 0 And Not size <= 1 Then
@@ -548,7 +545,7 @@ Public Class AudioBlockDecoder
             Progress += toRead
 
         End If
-        Return CInt(Nothing)
+        Return 0
     End Function
 
 #End Region
