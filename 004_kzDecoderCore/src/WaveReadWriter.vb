@@ -129,10 +129,10 @@ Public Class WaveReadWriter
         Return ConvertedArray
     End Function
     Public Function GetTimeLength() As Integer
-        Dim DoubleVal As Single
+        Dim Seconds As Single
         ' For example, 176400 bytes at 44100 Hz stereo 16-bit is 1 second, returned as 1000 ms.
-        DoubleVal = CSng(Me.FileLength / (Me.mSamplingRate * mChannels * (mBitDepth \ 8)))
-        Return (DoubleVal * 1000)
+        Seconds = CSng(Me.FileLength / (Me.mSamplingRate * mChannels * (mBitDepth \ 8)))
+        Return (Seconds * 1000)
     End Function
     Public Sub SetTimePosition(ByVal NewPos As Integer)
         Console.WriteLine(NewPos)
@@ -207,12 +207,12 @@ Public Class WaveReadWriter
         StreamWrite(FStream, "t"c)
         StreamWrite(FStream, " "c)
 
-        StreamWrite(FStream, CInt(16))
+        StreamWrite(FStream, 16)
         StreamWrite(FStream, CShort(1))
         StreamWrite(FStream, CShort(Channels))
-        StreamWrite(FStream, CInt(Samplingrate))
+        StreamWrite(FStream, Samplingrate)
         ' Byte rate.
-        StreamWrite(FStream, CInt(Samplingrate * Channels * (BitDepth \ 8)))
+        StreamWrite(FStream, Samplingrate * Channels * (BitDepth \ 8))
 
         ' Block align, the bytes per frame.
         StreamWrite(FStream, CShort(Channels * (BitDepth \ 8)))
@@ -227,10 +227,9 @@ Public Class WaveReadWriter
 
     End Sub
     Public Sub WriteSamples(ByRef Buffer() As Int16)
-        Dim c As Integer
         If mBitDepth = 16 Then
             For Each SampleVal In Buffer
-                StreamWrite(FStream, CShort(SampleVal))
+                StreamWrite(FStream, SampleVal)
             Next
         ElseIf mBitDepth = 8 Then
             For Each SampleVal In Buffer
