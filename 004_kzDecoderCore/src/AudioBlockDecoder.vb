@@ -50,9 +50,8 @@ Public Class AudioBlockDecoder
             Select Case SourceFormat
 
                 Case ConverterModule.AudioFormatType.KzTLA
-                    errStr = CStr(KzTLA_Init(p_ClassHandle, InPath))
                     ' A zero return from KzTLA_Init means the file could not be opened.
-                    If CDbl(errStr) = 0 Then
+                    If KzTLA_Init(p_ClassHandle, InPath) = 0 Then
                         errStr = LangReaderRead.Invoke("Err.FailedOpenFile")
                         Exit Select
                     End If
@@ -61,11 +60,11 @@ Public Class AudioBlockDecoder
                     errStr = ""
                 'FLAC########################################
                 Case ConverterModule.AudioFormatType.FLAC
-                    errStr = CStr(kzFLAC_DecoderInit(p_ClassHandle, InPath, DecRate, DecBitDepth, DecChannels))
+                    Dim ret As Integer = kzFLAC_DecoderInit(p_ClassHandle, InPath, DecRate, DecBitDepth, DecChannels)
 
                     ' A positive return is both the success signal and the progress maximum.
-                    If CDbl(errStr) > 0 Then
-                        ProgressMax = CInt(errStr)
+                    If ret > 0 Then
+                        ProgressMax = ret
                         errStr = ""
                     Else
                         errStr = LangReaderRead.Invoke("Err.FailedOpenFile")
