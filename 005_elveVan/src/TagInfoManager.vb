@@ -300,10 +300,8 @@ EndRead:
         Dim vcn As String() = {"ALBUM", "ARTIST", "COMMENT", "DATE", "TITLE", "TRACKNUMBER", "GENRE"}
         Dim vcd As String() = {Tag.Album, Tag.Artist, Tag.Comment, Tag.Year, Tag.Title, Tag.TrackNo, Tag.Genre}
         Dim TmpName As String = FileName + ".tagwrite.temp"
-        Dim tbt As String
-        tbt = FileName
         ' A nonzero return from Init aborts without writing anything.
-        If kzOgg_Vorbis_CommentInit(vc, tbt) Then Exit Sub
+        If kzOgg_Vorbis_CommentInit(vc, FileName) Then Exit Sub
         ' All existing comments are removed. Empty fields are not re-added, so they disappear
         ' from the file.
         kzOgg_Vorbis_CommentClear(vc)
@@ -316,10 +314,9 @@ EndRead:
                 kzOgg_Vorbis_CommentAdd(vc, System.Text.Encoding.UTF8.GetBytes(vcn(a) & "=" & vcd(a) & vbNullChar))
             End If
         Next
-        tbt = TmpName
         ' The result is saved to a temporary file, and the original is replaced only
         ' afterwards. Without a temporary file the save failed, and the original is kept.
-        kzOgg_Vorbis_CommentSave(vc, tbt)
+        kzOgg_Vorbis_CommentSave(vc, TmpName)
         kzOgg_Vorbis_CommentClose(vc)
         If Not File.Exists(TmpName) Then Throw New IOException(TmpName)
         File.Delete(FileName)
@@ -328,12 +325,10 @@ EndRead:
     Public Function ReadVorbisTag() As TagInfo
         Dim vc As IntPtr
         Dim vcn As String() = {"ALBUM", "ARTIST", "COMMENT", "DATE", "TITLE", "TRACKNUMBER", "GENRE"}
-        Dim tbt As String
         Dim var As IntPtr
         Dim byfstSize As Integer
-        tbt = FileName
         ' A nonzero return from Init gives an empty TagInfo.
-        If kzOgg_Vorbis_CommentInit(vc, tbt) Then Return Nothing
+        If kzOgg_Vorbis_CommentInit(vc, FileName) Then Return Nothing
         For a = 0 To vcn.GetUpperBound(0)
             ' A zero return means the field was found, and the buffer then holds "NAME=value"
             ' as UTF-8.
@@ -350,8 +345,7 @@ EndRead:
                 vcn(a) = ""
             End If
         Next
-        tbt = ""
-        kzOgg_Vorbis_CommentRead(vc, tbt, 0, var, byfstSize)
+        kzOgg_Vorbis_CommentRead(vc, "", 0, var, byfstSize)
         kzOgg_Vorbis_CommentClose(vc)
         Dim RetVal As TagInfo
         RetVal.Album = vcn(0)
@@ -655,15 +649,13 @@ EndRead:
     Public Function ReadApeTag() As TagInfo
         Dim vc As IntPtr
         Dim vcn As String() = {"Album", "Artist", "Comment", "Genre", "Title", "Track", "Year"}
-        Dim tbt As String
         Dim var As IntPtr
         Dim byfstSize As Integer
         Dim RetVal As TagInfo
-        tbt = FileName
         ' Finally frees the value pointer and closes the reader, even on the early return
         ' after a failed Init.
         Try
-            If kzAPE_TagReaderInit(vc, tbt) Then Return Nothing
+            If kzAPE_TagReaderInit(vc, FileName) Then Return Nothing
             For a = 0 To vcn.GetUpperBound(0)
                 If kzAPE_TagReaderReadTag(vc, vcn(a), var, byfstSize) = 0 Then
                     vcn(a) = ""
@@ -694,9 +686,7 @@ EndRead:
     End Function
     Public Sub WriteApeTag(ByVal Tag As TagInfo)
         Dim vc As IntPtr
-        Dim tbt As String
-        tbt = FileName
-        If kzAPE_TagReaderInit(vc, tbt) Then Exit Sub
+        If kzAPE_TagReaderInit(vc, FileName) Then Exit Sub
         ' Unlike the other writers, this adds every field, including empty ones.
         kzAPE_TagReaderClearTag(vc)
         kzAPE_TagReaderAddField(vc, "Album", Tag.Album)
