@@ -118,7 +118,7 @@ Public Class TagInfoManager
         Dim ChunkType As String
         Dim ChunkSize As Int32
         Dim I16 As Int16
-        Dim BSF As String
+        Dim ChunkText As String
 
         Do
             ChunkType = New String(BR.ReadChars(4))
@@ -129,16 +129,16 @@ Public Class TagInfoManager
                 Case "NAME", "COMT", "AUTH", "ALBM" ' String
                     ChunkSize = BoundedChunkSize(BR.BaseStream, BytesToInt32(BR.ReadBytes(4), True))
                     Data = BR.ReadBytes(ChunkSize)
-                    BSF = System.Text.Encoding.Default.GetString(Data)
+                    ChunkText = System.Text.Encoding.Default.GetString(Data)
                     Select Case ChunkType
                         Case "NAME"
-                            Tag.Title = BSF
+                            Tag.Title = ChunkText
                         Case "COMT"
-                            Tag.Comment = BSF
+                            Tag.Comment = ChunkText
                         Case "AUTH"
-                            Tag.Artist = BSF
+                            Tag.Artist = ChunkText
                         Case "ALBM"
-                            Tag.Album = BSF
+                            Tag.Album = ChunkText
                     End Select
                 ' The size field is skipped and the value is read as a big-endian Int16. A
                 ' YEAR chunk, as written by WriteTwinVQTag, carries one extra byte after the
@@ -325,18 +325,18 @@ EndRead:
     Public Function ReadVorbisTag() As TagInfo
         Dim vc As IntPtr
         Dim vcn As String() = {"ALBUM", "ARTIST", "COMMENT", "DATE", "TITLE", "TRACKNUMBER", "GENRE"}
-        Dim var As IntPtr
-        Dim byfstSize As Integer
+        Dim ValuePtr As IntPtr
+        Dim ValueSize As Integer
         ' A nonzero return from Init gives an empty TagInfo.
         If kzOgg_Vorbis_CommentInit(vc, FileName) Then Return Nothing
         For a = 0 To vcn.GetUpperBound(0)
             ' A zero return means the field was found, and the buffer then holds "NAME=value"
             ' as UTF-8.
-            If kzOgg_Vorbis_CommentRead(vc, vcn(a), vcn(a).Length, var, byfstSize) = 0 Then
-                If byfstSize > 0 Then
-                    Dim Reto(byfstSize - 1) As Byte
-                    System.Runtime.InteropServices.Marshal.Copy(var, Reto, 0, byfstSize)
-                    vcn(a) = System.Text.Encoding.UTF8.GetString(Reto)
+            If kzOgg_Vorbis_CommentRead(vc, vcn(a), vcn(a).Length, ValuePtr, ValueSize) = 0 Then
+                If ValueSize > 0 Then
+                    Dim ValueBytes(ValueSize - 1) As Byte
+                    System.Runtime.InteropServices.Marshal.Copy(ValuePtr, ValueBytes, 0, ValueSize)
+                    vcn(a) = System.Text.Encoding.UTF8.GetString(ValueBytes)
                     vcn(a) = vcn(a).Split(CChar("="))(1)
                 Else
                     vcn(a) = ""
@@ -345,7 +345,7 @@ EndRead:
                 vcn(a) = ""
             End If
         Next
-        kzOgg_Vorbis_CommentRead(vc, "", 0, var, byfstSize)
+        kzOgg_Vorbis_CommentRead(vc, "", 0, ValuePtr, ValueSize)
         kzOgg_Vorbis_CommentClose(vc)
         Dim RetVal As TagInfo
         RetVal.Album = vcn(0)
@@ -647,24 +647,24 @@ EndRead:
     End Sub
     'ApeTag
     Public Function ReadApeTag() As TagInfo
-        Dim vc As IntPtr
+        Dim ApeHandle As IntPtr
         Dim vcn As String() = {"Album", "Artist", "Comment", "Genre", "Title", "Track", "Year"}
-        Dim var As IntPtr
-        Dim byfstSize As Integer
+        Dim ValuePtr As IntPtr
+        Dim ValueSize As Integer
         Dim RetVal As TagInfo
         ' Finally frees the value pointer and closes the reader, even on the early return
         ' after a failed Init.
         Try
-            If kzAPE_TagReaderInit(vc, FileName) Then Return Nothing
+            If kzAPE_TagReaderInit(ApeHandle, FileName) Then Return Nothing
             For a = 0 To vcn.GetUpperBound(0)
-                If kzAPE_TagReaderReadTag(vc, vcn(a), var, byfstSize) = 0 Then
+                If kzAPE_TagReaderReadTag(ApeHandle, vcn(a), ValuePtr, ValueSize) = 0 Then
                     vcn(a) = ""
-                    If byfstSize > 0 Then
-                        Dim Reto(byfstSize - 1) As Byte
-                        System.Runtime.InteropServices.Marshal.Copy(var, Reto, 0, byfstSize)
+                    If ValueSize > 0 Then
+                        Dim ValueBytes(ValueSize - 1) As Byte
+                        System.Runtime.InteropServices.Marshal.Copy(ValuePtr, ValueBytes, 0, ValueSize)
                         ' APE values are decoded with the system ANSI code page, not with the
                         ' UTF-8 used for Vorbis and FLAC.
-                        vcn(a) = System.Text.Encoding.Default.GetString(Reto)
+                        vcn(a) = System.Text.Encoding.Default.GetString(ValueBytes)
                     End If
                 Else
                     vcn(a) = ""
@@ -679,25 +679,25 @@ EndRead:
             RetVal.TrackNo = vcn(5)
             RetVal.Year = vcn(6)
         Finally
-            kzAPE_FreePointer(var)
-            kzAPE_TagReaderClose(vc)
+            kzAPE_FreePointer(ValuePtr)
+            kzAPE_TagReaderClose(ApeHandle)
         End Try
         Return RetVal
     End Function
     Public Sub WriteApeTag(ByVal Tag As TagInfo)
-        Dim vc As IntPtr
-        If kzAPE_TagReaderInit(vc, FileName) Then Exit Sub
+        Dim ApeHandle As IntPtr
+        If kzAPE_TagReaderInit(ApeHandle, FileName) Then Exit Sub
         ' Unlike the other writers, this adds every field, including empty ones.
-        kzAPE_TagReaderClearTag(vc)
-        kzAPE_TagReaderAddField(vc, "Album", Tag.Album)
-        kzAPE_TagReaderAddField(vc, "Artist", Tag.Artist)
-        kzAPE_TagReaderAddField(vc, "Comment", Tag.Comment)
-        kzAPE_TagReaderAddField(vc, "Genre", Tag.Genre)
-        kzAPE_TagReaderAddField(vc, "Title", Tag.Title)
-        kzAPE_TagReaderAddField(vc, "Track", Tag.TrackNo)
-        kzAPE_TagReaderAddField(vc, "Year", Tag.Year)
-        kzAPE_TagReaderSave(vc)
-        kzAPE_TagReaderClose(vc)
+        kzAPE_TagReaderClearTag(ApeHandle)
+        kzAPE_TagReaderAddField(ApeHandle, "Album", Tag.Album)
+        kzAPE_TagReaderAddField(ApeHandle, "Artist", Tag.Artist)
+        kzAPE_TagReaderAddField(ApeHandle, "Comment", Tag.Comment)
+        kzAPE_TagReaderAddField(ApeHandle, "Genre", Tag.Genre)
+        kzAPE_TagReaderAddField(ApeHandle, "Title", Tag.Title)
+        kzAPE_TagReaderAddField(ApeHandle, "Track", Tag.TrackNo)
+        kzAPE_TagReaderAddField(ApeHandle, "Year", Tag.Year)
+        kzAPE_TagReaderSave(ApeHandle)
+        kzAPE_TagReaderClose(ApeHandle)
     End Sub
     Public Function ReadMidiTag() As TagInfo
         Dim FI As New FileInfo(FileName)
