@@ -510,14 +510,14 @@ EndRead:
         On Error Resume Next
         ' On Error Resume Next means a missing attribute or a failed call leaves that field
         ' unset, and reading carries on.
-        Dim Tag As New MetaEditor
+        Dim Meta As New MetaEditor
         Dim Editor As IWMMetadataEditor
         Dim BufStr As String
         Dim Editor3 As IWMHeaderInfo3
         MetaEditor.WMCreateEditor(Editor)
         Editor.Open(FileName)
         Editor3 = Editor
-        With Tag
+        With Meta
             ReadWMMetaData.Album = Me.NTrim(.GetStringAttributeByName(Editor3, 0, "WM/AlbumTitle", WMT_ATTR_DATATYPE.WMT_TYPE_STRING))
             ReadWMMetaData.Artist = Me.NTrim(.GetStringAttributeByName(Editor3, 0, "Author", WMT_ATTR_DATATYPE.WMT_TYPE_STRING))
             ReadWMMetaData.Comment = Me.NTrim(.GetStringAttributeByName(Editor3, 0, "Description", WMT_ATTR_DATATYPE.WMT_TYPE_STRING))
@@ -539,14 +539,13 @@ EndRead:
         End With
         Editor.Close()
         Editor = Nothing
-        Tag = Nothing
+        Meta = Nothing
         Editor3 = Nothing
     End Function
     Public Sub WriteWMMetaData(ByVal Tag As TagInfo)
         Dim Editor As IWMMetadataEditor
         Dim Editor3 As IWMHeaderInfo3
         Dim MetaBuff() As Byte
-        Dim Meta As New MetaEditor
         MetaEditor.WMCreateEditor(Editor)
         Editor.Open(FileName)
         Editor3 = Editor
