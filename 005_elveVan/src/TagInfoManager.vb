@@ -362,7 +362,7 @@ EndRead:
         Dim BR As New BinaryReader(New FileInfo(FileName).OpenRead)
         Dim tag As TagInfo
         Dim ChunkSize As Integer
-        Dim ChunkBuf As String
+        Dim ChunkID As String
         Dim Data As String
         Dim ListChunkPos As Int32
         If RiffHasListChunk(BR.BaseStream, ListChunkPos) = False Then
@@ -372,10 +372,10 @@ EndRead:
         ' Reads the LIST size, which bounds the entries, then the "INFO" form type.
         ChunkSize = BoundedChunkSize(BR.BaseStream, BR.ReadInt32)
         Dim ListEndPos As Long = BR.BaseStream.Position + ChunkSize
-        ChunkBuf = New String(BR.ReadChars(4))
+        ChunkID = New String(BR.ReadChars(4))
         ' Entries are read until fewer than 8 bytes (an ID plus a size) remain in the LIST.
         Do
-            ChunkBuf = New String(BR.ReadChars(4))
+            ChunkID = New String(BR.ReadChars(4))
             ChunkSize = BoundedChunkSize(BR.BaseStream, BR.ReadInt32)
             ' RIFF subchunks are padded to an even length, and reading the pad byte keeps the
             ' next ID aligned. Example: a 5-byte INAM is followed by one pad byte, so 6 bytes
@@ -384,7 +384,7 @@ EndRead:
                 ChunkSize += 1
             End If
             Data = NTrim(System.Text.Encoding.Default.GetString(BR.ReadBytes(ChunkSize)))
-            Select Case ChunkBuf
+            Select Case ChunkID
                 Case "ISBJ"
                     tag.Title = Data
                 ' An INAM that comes after ISBJ in the file overrides the title.
@@ -409,32 +409,32 @@ EndRead:
     Public Sub WriteListChunk(ByVal Tag As TagInfo)
         Dim BW As BinaryWriter
         Dim Dat As Byte()
-        Dim MemPos As Integer
+        Dim ListChunkPos As Integer
         ' Name and value pairs are read two at a time. The title goes into both ISBJ and INAM,
         ' and TrackNo has no entry, so it is never written to WAV.
         Dim TagText As String() = {"ISBJ", Tag.Title, "INAM", Tag.Title, "IART", Tag.Artist, "IPRD", Tag.Album, "IGNR", Tag.Genre, "ICRD", Tag.Year, "ICMT", Tag.Comment}
         Dim DataLen As Int32
         Dim Rest As Byte() = {}
         Dim CheckStream As Stream = New FileInfo(FileName).OpenRead
-        Dim RetSearch As Boolean = RiffHasListChunk(CheckStream, MemPos)
+        Dim RetSearch As Boolean = RiffHasListChunk(CheckStream, ListChunkPos)
         If RetSearch = True Then
             ' Every chunk after the old LIST (the audio too, when the LIST comes first) is kept
             ' and written again after the new one.
             Dim CheckReader As New BinaryReader(CheckStream)
-            CheckStream.Position = MemPos + 8 + BoundedChunkSize(CheckStream, CheckReader.ReadInt32)
+            CheckStream.Position = ListChunkPos + 8 + BoundedChunkSize(CheckStream, CheckReader.ReadInt32)
             Rest = CheckReader.ReadBytes(CInt(CheckStream.Length - CheckStream.Position))
         End If
         CheckStream.Close()
         If RetSearch = True Then
             BW = New BinaryWriter(New FileInfo(FileName).OpenWrite)
-            BW.BaseStream.Position = MemPos
+            BW.BaseStream.Position = ListChunkPos
             ' Truncating at the old LIST drops it and everything after it, so the new LIST
             ' takes its place and the rest follows.
             BW.BaseStream.SetLength(BW.BaseStream.Position)
         Else
             BW = New BinaryWriter(New FileInfo(FileName).OpenWrite)
             ' Without a LIST, writing starts after the last chunk.
-            BW.BaseStream.Position = MemPos
+            BW.BaseStream.Position = ListChunkPos
         End If
         ' With every field empty, the file is left without a LIST. If one existed, it has
         ' already been cut off above, and the RIFF size counts what is left.
@@ -448,7 +448,7 @@ EndRead:
             Exit Sub
         End If
         BW.Write("LIST".ToCharArray)
-        BW.Write(CType(0, Integer))
+        BW.Write(0)
         BW.Write("INFO".ToCharArray)
         For a = 0 To TagText.GetUpperBound(0) \ 2
             If TagText(a * 2 + 1) <> "" Then
@@ -471,8 +471,8 @@ EndRead:
         ' Example: a LIST at 1000 that ends at 1032 gets size 24.
         Dim ChunkEndPos As Integer = BW.BaseStream.Position
         BW.Write(Rest)
-        BW.BaseStream.Position = MemPos + 4
-        BW.Write(ChunkEndPos - MemPos - 8)
+        BW.BaseStream.Position = ListChunkPos + 4
+        BW.Write(ChunkEndPos - ListChunkPos - 8)
         BW.BaseStream.Position = 4
         BW.Write(CInt(BW.BaseStream.Length - 8))
         BW.Close()
