@@ -360,7 +360,7 @@ Public Class id3
         Dim Buffer() As Byte
         Dim Max As Integer
         Dim Writed As Integer
-        Dim Padding As Integer
+        Dim TagSize As Integer
 
         Try
             FromInfo = New System.IO.FileInfo(FileName)
@@ -409,18 +409,18 @@ Public Class id3
             If TagInfo.genre <> "" Then WriteFrame(Writer, "TCON", CreateTextFrame(TagInfo.genre))
             If TagInfo.year <> "" Then WriteFrame(Writer, "TYER", CreateTextFrame(TagInfo.year))
 
-            Padding = Writer.BaseStream.Length - 10
+            TagSize = Writer.BaseStream.Length - 10
             ' Pads to a multiple of 4 plus 256 spare bytes. With 101 bytes of frames: 101 Mod 4 =
             ' 1, so 259 zeros, and the size becomes 360. An exact multiple still gets 260 zeros.
-            ReDim Buffer(256 + (4 - Padding Mod 4) - 1)
+            ReDim Buffer(256 + (4 - TagSize Mod 4) - 1)
             Array.Clear(Buffer, 0, Buffer.Length)
             Writer.Write(Buffer)
 
-            Padding = Writer.BaseStream.Length - 10
+            TagSize = Writer.BaseStream.Length - 10
             Writer.BaseStream.Seek(6, IO.SeekOrigin.Begin)
             ' The size is patched only after padding is added. The integer's little-endian bytes
             ' are already in sync-safe order, so Write emits them as the header expects.
-            Writer.Write(GetSyncSafeInt32(Padding))
+            Writer.Write(GetSyncSafeInt32(TagSize))
 
             Writer.BaseStream.Seek(0, IO.SeekOrigin.End)
             Reader.BaseStream.Seek(0, IO.SeekOrigin.Begin)
@@ -584,13 +584,12 @@ Public Class id3
 
         Dim Result() As Byte
         Dim i As Integer
-        Dim Pos As Integer = 0
 
         ReDim Preserve Result(Source.GetUpperBound(0))
 
         For i = 0 To Source.GetUpperBound(0)
 
-            Result(i + Pos) = Source(i)
+            Result(i) = Source(i)
         Next
 
         Return Result
