@@ -718,7 +718,7 @@ EndRead:
         If ChunkHead > 0 AndAlso ChunkHead + 2 < ChunkData.Length Then
             ' The single byte after FF 03 is taken as the length, clamped to the bytes left.
             ' Example: FF 03 05 followed by five bytes gives a 5-character title.
-            Dim Len As Integer = Math.Min(CInt(ChunkData(ChunkHead + 2)), ChunkData.Length - ChunkHead - 3)
+            Dim Len As Integer = Math.Min(ChunkData(ChunkHead + 2), ChunkData.Length - ChunkHead - 3)
             RetTag.Title = NTrim(System.Text.Encoding.Default.GetString(ChunkData, ChunkHead + 3, Len))
         End If
         Return RetTag
@@ -810,7 +810,7 @@ EndRead:
         ' bytes left, a size of 5000 or -1 gives 100; at the end of the stream it gives 0.
         Dim Remaining As Long = Math.Max(0L, Stream.Length - Stream.Position)
         If Size < 0 OrElse Size > Remaining Then
-            Return CInt(Math.Min(Remaining, CLng(Integer.MaxValue - 1)))
+            Return CInt(Math.Min(Remaining, Integer.MaxValue - 1))
         End If
         Return Size
     End Function
