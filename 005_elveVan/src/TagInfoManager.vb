@@ -118,7 +118,7 @@ Public Class TagInfoManager
         Dim ChunkType As String
         Dim ChunkSize As Int32
         Dim I16 As Int16
-        Dim BSF As String
+        Dim ChunkText As String
 
         Do
             ChunkType = New String(BR.ReadChars(4))
@@ -129,16 +129,16 @@ Public Class TagInfoManager
                 Case "NAME", "COMT", "AUTH", "ALBM" ' String
                     ChunkSize = BoundedChunkSize(BR.BaseStream, BytesToInt32(BR.ReadBytes(4), True))
                     Data = BR.ReadBytes(ChunkSize)
-                    BSF = System.Text.Encoding.Default.GetString(Data)
+                    ChunkText = System.Text.Encoding.Default.GetString(Data)
                     Select Case ChunkType
                         Case "NAME"
-                            Tag.Title = BSF
+                            Tag.Title = ChunkText
                         Case "COMT"
-                            Tag.Comment = BSF
+                            Tag.Comment = ChunkText
                         Case "AUTH"
-                            Tag.Artist = BSF
+                            Tag.Artist = ChunkText
                         Case "ALBM"
-                            Tag.Album = BSF
+                            Tag.Album = ChunkText
                     End Select
                 ' The size field is skipped and the value is read as a big-endian Int16. A
                 ' YEAR chunk, as written by WriteTwinVQTag, carries one extra byte after the
@@ -300,10 +300,8 @@ EndRead:
         Dim vcn As String() = {"ALBUM", "ARTIST", "COMMENT", "DATE", "TITLE", "TRACKNUMBER", "GENRE"}
         Dim vcd As String() = {Tag.Album, Tag.Artist, Tag.Comment, Tag.Year, Tag.Title, Tag.TrackNo, Tag.Genre}
         Dim TmpName As String = FileName + ".tagwrite.temp"
-        Dim tbt As String
-        tbt = FileName
         ' A nonzero return from Init aborts without writing anything.
-        If kzOgg_Vorbis_CommentInit(vc, tbt) Then Exit Sub
+        If kzOgg_Vorbis_CommentInit(vc, FileName) Then Exit Sub
         ' All existing comments are removed. Empty fields are not re-added, so they disappear
         ' from the file.
         kzOgg_Vorbis_CommentClear(vc)
@@ -316,10 +314,9 @@ EndRead:
                 kzOgg_Vorbis_CommentAdd(vc, System.Text.Encoding.UTF8.GetBytes(vcn(a) & "=" & vcd(a) & vbNullChar))
             End If
         Next
-        tbt = TmpName
         ' The result is saved to a temporary file, and the original is replaced only
         ' afterwards. Without a temporary file the save failed, and the original is kept.
-        kzOgg_Vorbis_CommentSave(vc, tbt)
+        kzOgg_Vorbis_CommentSave(vc, TmpName)
         kzOgg_Vorbis_CommentClose(vc)
         If Not File.Exists(TmpName) Then Throw New IOException(TmpName)
         File.Delete(FileName)
@@ -328,20 +325,18 @@ EndRead:
     Public Function ReadVorbisTag() As TagInfo
         Dim vc As IntPtr
         Dim vcn As String() = {"ALBUM", "ARTIST", "COMMENT", "DATE", "TITLE", "TRACKNUMBER", "GENRE"}
-        Dim tbt As String
-        Dim var As IntPtr
-        Dim byfstSize As Integer
-        tbt = FileName
+        Dim ValuePtr As IntPtr
+        Dim ValueSize As Integer
         ' A nonzero return from Init gives an empty TagInfo.
-        If kzOgg_Vorbis_CommentInit(vc, tbt) Then Return Nothing
+        If kzOgg_Vorbis_CommentInit(vc, FileName) Then Return Nothing
         For a = 0 To vcn.GetUpperBound(0)
             ' A zero return means the field was found, and the buffer then holds "NAME=value"
             ' as UTF-8.
-            If kzOgg_Vorbis_CommentRead(vc, vcn(a), vcn(a).Length, var, byfstSize) = 0 Then
-                If byfstSize > 0 Then
-                    Dim Reto(byfstSize - 1) As Byte
-                    System.Runtime.InteropServices.Marshal.Copy(var, Reto, 0, byfstSize)
-                    vcn(a) = System.Text.Encoding.UTF8.GetString(Reto)
+            If kzOgg_Vorbis_CommentRead(vc, vcn(a), vcn(a).Length, ValuePtr, ValueSize) = 0 Then
+                If ValueSize > 0 Then
+                    Dim ValueBytes(ValueSize - 1) As Byte
+                    System.Runtime.InteropServices.Marshal.Copy(ValuePtr, ValueBytes, 0, ValueSize)
+                    vcn(a) = System.Text.Encoding.UTF8.GetString(ValueBytes)
                     vcn(a) = vcn(a).Split(CChar("="))(1)
                 Else
                     vcn(a) = ""
@@ -350,8 +345,7 @@ EndRead:
                 vcn(a) = ""
             End If
         Next
-        tbt = ""
-        kzOgg_Vorbis_CommentRead(vc, tbt, 0, var, byfstSize)
+        kzOgg_Vorbis_CommentRead(vc, "", 0, ValuePtr, ValueSize)
         kzOgg_Vorbis_CommentClose(vc)
         Dim RetVal As TagInfo
         RetVal.Album = vcn(0)
@@ -368,7 +362,7 @@ EndRead:
         Dim BR As New BinaryReader(New FileInfo(FileName).OpenRead)
         Dim tag As TagInfo
         Dim ChunkSize As Integer
-        Dim ChunkBuf As String
+        Dim ChunkID As String
         Dim Data As String
         Dim ListChunkPos As Int32
         If RiffHasListChunk(BR.BaseStream, ListChunkPos) = False Then
@@ -378,10 +372,10 @@ EndRead:
         ' Reads the LIST size, which bounds the entries, then the "INFO" form type.
         ChunkSize = BoundedChunkSize(BR.BaseStream, BR.ReadInt32)
         Dim ListEndPos As Long = BR.BaseStream.Position + ChunkSize
-        ChunkBuf = New String(BR.ReadChars(4))
+        ChunkID = New String(BR.ReadChars(4))
         ' Entries are read until fewer than 8 bytes (an ID plus a size) remain in the LIST.
         Do
-            ChunkBuf = New String(BR.ReadChars(4))
+            ChunkID = New String(BR.ReadChars(4))
             ChunkSize = BoundedChunkSize(BR.BaseStream, BR.ReadInt32)
             ' RIFF subchunks are padded to an even length, and reading the pad byte keeps the
             ' next ID aligned. Example: a 5-byte INAM is followed by one pad byte, so 6 bytes
@@ -390,7 +384,7 @@ EndRead:
                 ChunkSize += 1
             End If
             Data = NTrim(System.Text.Encoding.Default.GetString(BR.ReadBytes(ChunkSize)))
-            Select Case ChunkBuf
+            Select Case ChunkID
                 Case "ISBJ"
                     tag.Title = Data
                 ' An INAM that comes after ISBJ in the file overrides the title.
@@ -415,32 +409,32 @@ EndRead:
     Public Sub WriteListChunk(ByVal Tag As TagInfo)
         Dim BW As BinaryWriter
         Dim Dat As Byte()
-        Dim MemPos As Integer
+        Dim ListChunkPos As Integer
         ' Name and value pairs are read two at a time. The title goes into both ISBJ and INAM,
         ' and TrackNo has no entry, so it is never written to WAV.
         Dim TagText As String() = {"ISBJ", Tag.Title, "INAM", Tag.Title, "IART", Tag.Artist, "IPRD", Tag.Album, "IGNR", Tag.Genre, "ICRD", Tag.Year, "ICMT", Tag.Comment}
         Dim DataLen As Int32
         Dim Rest As Byte() = {}
         Dim CheckStream As Stream = New FileInfo(FileName).OpenRead
-        Dim RetSearch As Boolean = RiffHasListChunk(CheckStream, MemPos)
+        Dim RetSearch As Boolean = RiffHasListChunk(CheckStream, ListChunkPos)
         If RetSearch = True Then
             ' Every chunk after the old LIST (the audio too, when the LIST comes first) is kept
             ' and written again after the new one.
             Dim CheckReader As New BinaryReader(CheckStream)
-            CheckStream.Position = MemPos + 8 + BoundedChunkSize(CheckStream, CheckReader.ReadInt32)
+            CheckStream.Position = ListChunkPos + 8 + BoundedChunkSize(CheckStream, CheckReader.ReadInt32)
             Rest = CheckReader.ReadBytes(CInt(CheckStream.Length - CheckStream.Position))
         End If
         CheckStream.Close()
         If RetSearch = True Then
             BW = New BinaryWriter(New FileInfo(FileName).OpenWrite)
-            BW.BaseStream.Position = MemPos
+            BW.BaseStream.Position = ListChunkPos
             ' Truncating at the old LIST drops it and everything after it, so the new LIST
             ' takes its place and the rest follows.
             BW.BaseStream.SetLength(BW.BaseStream.Position)
         Else
             BW = New BinaryWriter(New FileInfo(FileName).OpenWrite)
             ' Without a LIST, writing starts after the last chunk.
-            BW.BaseStream.Position = MemPos
+            BW.BaseStream.Position = ListChunkPos
         End If
         ' With every field empty, the file is left without a LIST. If one existed, it has
         ' already been cut off above, and the RIFF size counts what is left.
@@ -454,7 +448,7 @@ EndRead:
             Exit Sub
         End If
         BW.Write("LIST".ToCharArray)
-        BW.Write(CType(0, Integer))
+        BW.Write(0)
         BW.Write("INFO".ToCharArray)
         For a = 0 To TagText.GetUpperBound(0) \ 2
             If TagText(a * 2 + 1) <> "" Then
@@ -477,8 +471,8 @@ EndRead:
         ' Example: a LIST at 1000 that ends at 1032 gets size 24.
         Dim ChunkEndPos As Integer = BW.BaseStream.Position
         BW.Write(Rest)
-        BW.BaseStream.Position = MemPos + 4
-        BW.Write(ChunkEndPos - MemPos - 8)
+        BW.BaseStream.Position = ListChunkPos + 4
+        BW.Write(ChunkEndPos - ListChunkPos - 8)
         BW.BaseStream.Position = 4
         BW.Write(CInt(BW.BaseStream.Length - 8))
         BW.Close()
@@ -516,14 +510,14 @@ EndRead:
         On Error Resume Next
         ' On Error Resume Next means a missing attribute or a failed call leaves that field
         ' unset, and reading carries on.
-        Dim Tag As New MetaEditor
+        Dim Meta As New MetaEditor
         Dim Editor As IWMMetadataEditor
         Dim BufStr As String
         Dim Editor3 As IWMHeaderInfo3
         MetaEditor.WMCreateEditor(Editor)
         Editor.Open(FileName)
         Editor3 = Editor
-        With Tag
+        With Meta
             ReadWMMetaData.Album = Me.NTrim(.GetStringAttributeByName(Editor3, 0, "WM/AlbumTitle", WMT_ATTR_DATATYPE.WMT_TYPE_STRING))
             ReadWMMetaData.Artist = Me.NTrim(.GetStringAttributeByName(Editor3, 0, "Author", WMT_ATTR_DATATYPE.WMT_TYPE_STRING))
             ReadWMMetaData.Comment = Me.NTrim(.GetStringAttributeByName(Editor3, 0, "Description", WMT_ATTR_DATATYPE.WMT_TYPE_STRING))
@@ -545,14 +539,13 @@ EndRead:
         End With
         Editor.Close()
         Editor = Nothing
-        Tag = Nothing
+        Meta = Nothing
         Editor3 = Nothing
     End Function
     Public Sub WriteWMMetaData(ByVal Tag As TagInfo)
         Dim Editor As IWMMetadataEditor
         Dim Editor3 As IWMHeaderInfo3
         Dim MetaBuff() As Byte
-        Dim Meta As New MetaEditor
         MetaEditor.WMCreateEditor(Editor)
         Editor.Open(FileName)
         Editor3 = Editor
@@ -653,26 +646,24 @@ EndRead:
     End Sub
     'ApeTag
     Public Function ReadApeTag() As TagInfo
-        Dim vc As IntPtr
+        Dim ApeHandle As IntPtr
         Dim vcn As String() = {"Album", "Artist", "Comment", "Genre", "Title", "Track", "Year"}
-        Dim tbt As String
-        Dim var As IntPtr
-        Dim byfstSize As Integer
+        Dim ValuePtr As IntPtr
+        Dim ValueSize As Integer
         Dim RetVal As TagInfo
-        tbt = FileName
         ' Finally frees the value pointer and closes the reader, even on the early return
         ' after a failed Init.
         Try
-            If kzAPE_TagReaderInit(vc, tbt) Then Return Nothing
+            If kzAPE_TagReaderInit(ApeHandle, FileName) Then Return Nothing
             For a = 0 To vcn.GetUpperBound(0)
-                If kzAPE_TagReaderReadTag(vc, vcn(a), var, byfstSize) = 0 Then
+                If kzAPE_TagReaderReadTag(ApeHandle, vcn(a), ValuePtr, ValueSize) = 0 Then
                     vcn(a) = ""
-                    If byfstSize > 0 Then
-                        Dim Reto(byfstSize - 1) As Byte
-                        System.Runtime.InteropServices.Marshal.Copy(var, Reto, 0, byfstSize)
+                    If ValueSize > 0 Then
+                        Dim ValueBytes(ValueSize - 1) As Byte
+                        System.Runtime.InteropServices.Marshal.Copy(ValuePtr, ValueBytes, 0, ValueSize)
                         ' APE values are decoded with the system ANSI code page, not with the
                         ' UTF-8 used for Vorbis and FLAC.
-                        vcn(a) = System.Text.Encoding.Default.GetString(Reto)
+                        vcn(a) = System.Text.Encoding.Default.GetString(ValueBytes)
                     End If
                 Else
                     vcn(a) = ""
@@ -687,27 +678,25 @@ EndRead:
             RetVal.TrackNo = vcn(5)
             RetVal.Year = vcn(6)
         Finally
-            kzAPE_FreePointer(var)
-            kzAPE_TagReaderClose(vc)
+            kzAPE_FreePointer(ValuePtr)
+            kzAPE_TagReaderClose(ApeHandle)
         End Try
         Return RetVal
     End Function
     Public Sub WriteApeTag(ByVal Tag As TagInfo)
-        Dim vc As IntPtr
-        Dim tbt As String
-        tbt = FileName
-        If kzAPE_TagReaderInit(vc, tbt) Then Exit Sub
+        Dim ApeHandle As IntPtr
+        If kzAPE_TagReaderInit(ApeHandle, FileName) Then Exit Sub
         ' Unlike the other writers, this adds every field, including empty ones.
-        kzAPE_TagReaderClearTag(vc)
-        kzAPE_TagReaderAddField(vc, "Album", Tag.Album)
-        kzAPE_TagReaderAddField(vc, "Artist", Tag.Artist)
-        kzAPE_TagReaderAddField(vc, "Comment", Tag.Comment)
-        kzAPE_TagReaderAddField(vc, "Genre", Tag.Genre)
-        kzAPE_TagReaderAddField(vc, "Title", Tag.Title)
-        kzAPE_TagReaderAddField(vc, "Track", Tag.TrackNo)
-        kzAPE_TagReaderAddField(vc, "Year", Tag.Year)
-        kzAPE_TagReaderSave(vc)
-        kzAPE_TagReaderClose(vc)
+        kzAPE_TagReaderClearTag(ApeHandle)
+        kzAPE_TagReaderAddField(ApeHandle, "Album", Tag.Album)
+        kzAPE_TagReaderAddField(ApeHandle, "Artist", Tag.Artist)
+        kzAPE_TagReaderAddField(ApeHandle, "Comment", Tag.Comment)
+        kzAPE_TagReaderAddField(ApeHandle, "Genre", Tag.Genre)
+        kzAPE_TagReaderAddField(ApeHandle, "Title", Tag.Title)
+        kzAPE_TagReaderAddField(ApeHandle, "Track", Tag.TrackNo)
+        kzAPE_TagReaderAddField(ApeHandle, "Year", Tag.Year)
+        kzAPE_TagReaderSave(ApeHandle)
+        kzAPE_TagReaderClose(ApeHandle)
     End Sub
     Public Function ReadMidiTag() As TagInfo
         Dim FI As New FileInfo(FileName)
@@ -729,7 +718,7 @@ EndRead:
         If ChunkHead > 0 AndAlso ChunkHead + 2 < ChunkData.Length Then
             ' The single byte after FF 03 is taken as the length, clamped to the bytes left.
             ' Example: FF 03 05 followed by five bytes gives a 5-character title.
-            Dim Len As Integer = Math.Min(CInt(ChunkData(ChunkHead + 2)), ChunkData.Length - ChunkHead - 3)
+            Dim Len As Integer = Math.Min(ChunkData(ChunkHead + 2), ChunkData.Length - ChunkHead - 3)
             RetTag.Title = NTrim(System.Text.Encoding.Default.GetString(ChunkData, ChunkHead + 3, Len))
         End If
         Return RetTag
@@ -821,7 +810,7 @@ EndRead:
         ' bytes left, a size of 5000 or -1 gives 100; at the end of the stream it gives 0.
         Dim Remaining As Long = Math.Max(0L, Stream.Length - Stream.Position)
         If Size < 0 OrElse Size > Remaining Then
-            Return CInt(Math.Min(Remaining, CLng(Integer.MaxValue - 1)))
+            Return CInt(Math.Min(Remaining, Integer.MaxValue - 1))
         End If
         Return Size
     End Function
