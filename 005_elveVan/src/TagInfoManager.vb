@@ -529,7 +529,7 @@ EndRead:
             If IsNumeric(BufStr) Then
                 ReadWMMetaData.TrackNo = BufStr
             Else
-                ' InternetExplorer Media Player 9
+                ' Windows Media Player 9
                 BufStr = Me.NTrim(.GetStringAttributeByName(Editor3, 0, "WM/TrackNumber", WMT_ATTR_DATATYPE.WMT_TYPE_STRING))
                 If IsNumeric(BufStr) Then
                     ReadWMMetaData.TrackNo = BufStr
@@ -575,7 +575,7 @@ EndRead:
             ' Only WM/TrackNumber is written, and WM/Track keeps its old value.
             If .TrackNo <> "" Then
                 MetaBuff = System.Text.Encoding.Unicode.GetBytes(.TrackNo)
-                ' InternetExplorer Media Player 9
+                ' Windows Media Player 9
                 Editor3.SetAttribute(0, "WM/TrackNumber", WMT_ATTR_DATATYPE.WMT_TYPE_STRING, MetaBuff, MetaBuff.Length)
             End If
             If .Year <> "" Then
