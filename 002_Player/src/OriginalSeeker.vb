@@ -119,10 +119,10 @@ Public Class OriginalSeeker
 
             ' Only the label moves during a drag; the thumb moves on release.
             lblSeeking.Left = X
-            Dim Value As Integer = GetValue(X)
-            If Value <> m_LastValue Then
-                RaiseEvent Seeking(Me, Value)
-                m_LastValue = Value
+            Dim NewValue As Integer = GetValue(X)
+            If NewValue <> m_LastValue Then
+                RaiseEvent Seeking(Me, NewValue)
+                m_LastValue = NewValue
             End If
 
         End If
@@ -238,31 +238,31 @@ Public Class OriginalSeeker
     ''' </summary>
     Private Sub DrawRange(ByVal g As Drawing.Graphics, Optional ByVal CX As Integer = -1)
         'setting
-        Dim v1 As Integer = m_RangeEnd
-        Dim v2 As Integer = GetPnlBasePosition(m_RangeStart)
+        Dim EndX As Integer = m_RangeEnd
+        Dim StartX As Integer = GetPnlBasePosition(m_RangeStart)
 
         ' While only the start is set, CX stands in as the end. With -1, as Paint passes, nothing
         ' is filled.
         If m_RangeEnd < 0 Then
-            v1 = CX
+            EndX = CX
         Else
-            v1 = GetPnlBasePosition(v1)
+            EndX = GetPnlBasePosition(EndX)
         End If
 
-        If v1 < v2 Then
-            Dim vt As Integer = v2
-            v2 = v1
-            v1 = vt
+        If EndX < StartX Then
+            Dim SwapX As Integer = StartX
+            StartX = EndX
+            EndX = SwapX
         End If
         'end
 
         If m_RangeStart < 0 And m_RangeEnd < 0 Then
             g.Clear(Me.BackColor)
         Else
-            If v1 >= 0 And v2 >= 0 Then
+            If EndX >= 0 And StartX >= 0 Then
                 g.Clear(Me.BackColor)
                 Using Brush As New SolidBrush(Me.ForeColor)
-                    g.FillRectangle(Brush, New Rectangle(v2, 0, v1 - v2, pnlBaseLine.Height))
+                    g.FillRectangle(Brush, New Rectangle(StartX, 0, EndX - StartX, pnlBaseLine.Height))
                 End Using
             End If
         End If

@@ -7,8 +7,8 @@ Public Module PublicModule
     Public Function FilepathToAudioformat(ByVal Path As String) As AudioFormatType
         ' Matching ignores case. With no dot, the whole path is taken as the extension. A dot only
         ' in a folder name yields text containing a separator.
-        Dim TempString As String = Path.Substring(Path.LastIndexOf(".") + 1).ToLower
-        Select Case TempString
+        Dim Extension As String = Path.Substring(Path.LastIndexOf(".") + 1).ToLower
+        Select Case Extension
             Case "wav"
                 Return AudioFormatType.Wave
             Case "mp3", "mp2", "mp1", "rmp"

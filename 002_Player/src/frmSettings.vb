@@ -14,32 +14,32 @@ Partial Public Class frmSettings
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
-        Dim fmyPlayer As frmPlayer
-        fmyPlayer = Me.Owner
-        fmyPlayer.TitleFormatString = txtTitleFormat.Text
-        fmyPlayer.waveOutBufferCount = Convert.ToInt32(upBufferCount.Value)
-        fmyPlayer.waveOutBufferLengthMS = Convert.ToInt32(upBufferLength.Value)
-        fmyPlayer.AutoShutdownMinute = Convert.ToInt32(udAutoShutdown.Value)
-        fmyPlayer.ShutdownAfterAllTrackPlayed = chkShutdownAfterAllPlayed.Checked
-        fmyPlayer.TopMost = chkTopMost.Checked
-        fmyPlayer.SetPriorityHigher = chkPriority.Checked
-        fmyPlayer.EnableSettings()
+        Dim fPlayer As frmPlayer
+        fPlayer = Me.Owner
+        fPlayer.TitleFormatString = txtTitleFormat.Text
+        fPlayer.waveOutBufferCount = Convert.ToInt32(upBufferCount.Value)
+        fPlayer.waveOutBufferLengthMS = Convert.ToInt32(upBufferLength.Value)
+        fPlayer.AutoShutdownMinute = Convert.ToInt32(udAutoShutdown.Value)
+        fPlayer.ShutdownAfterAllTrackPlayed = chkShutdownAfterAllPlayed.Checked
+        fPlayer.TopMost = chkTopMost.Checked
+        fPlayer.SetPriorityHigher = chkPriority.Checked
+        fPlayer.EnableSettings()
         Me.Close()
     End Sub
 
     Private Sub frmSettings_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim fmyPlayer As frmPlayer
+        Dim fPlayer As frmPlayer
         ' The dialog must be shown with a frmPlayer as its Owner.
-        fmyPlayer = Me.Owner
-        txtTitleFormat.Text = fmyPlayer.TitleFormatString
+        fPlayer = Me.Owner
+        txtTitleFormat.Text = fPlayer.TitleFormatString
         ' Setting Value outside the designer ranges (count 1–10, length 100–1000, shutdown 0–9999)
         ' throws, so the stored settings must stay inside them.
-        upBufferCount.Value = fmyPlayer.waveOutBufferCount
-        upBufferLength.Value = fmyPlayer.waveOutBufferLengthMS
-        udAutoShutdown.Value = fmyPlayer.AutoShutdownMinute
-        chkTopMost.Checked = fmyPlayer.TopMost
-        chkPriority.Checked = fmyPlayer.SetPriorityHigher
-        chkShutdownAfterAllPlayed.Checked = fmyPlayer.ShutdownAfterAllTrackPlayed
+        upBufferCount.Value = fPlayer.waveOutBufferCount
+        upBufferLength.Value = fPlayer.waveOutBufferLengthMS
+        udAutoShutdown.Value = fPlayer.AutoShutdownMinute
+        chkTopMost.Checked = fPlayer.TopMost
+        chkPriority.Checked = fPlayer.SetPriorityHigher
+        chkShutdownAfterAllPlayed.Checked = fPlayer.ShutdownAfterAllTrackPlayed
     End Sub
 
     Private Sub Updown_KeyPress(ByVal sender As Object, _

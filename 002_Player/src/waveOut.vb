@@ -265,7 +265,7 @@ Public Class waveOut
                     ByVal Channels As Short _
                     ) As Integer
         ' Raises the calling thread to ThreadPriority.Highest.
-        Thread.CurrentThread.Priority = 4
+        Thread.CurrentThread.Priority = ThreadPriority.Highest
         m_Format.nChannels = Channels
         m_Format.wBitsPerSample = Resolution
         m_Format.nSamplesPerSec = SamplingRate
@@ -337,41 +337,41 @@ Public Class waveOut
 
 
     Public Function GetWaveOutPosition() As Integer
-        Dim m_Time As MMTIME
+        Dim Position As MMTIME
 
-        m_Time.wType = TIME_BYTES
+        Position.wType = TIME_BYTES
 
         ' Returns 0 when no device is open.
         If IntPtr.Zero.Equals(m_DeviceHandle) Then
             Return 0
         End If
         Try
-            Call waveOutGetPosition(m_DeviceHandle, m_Time, Marshal.SizeOf(m_Time))
+            Call waveOutGetPosition(m_DeviceHandle, Position, Marshal.SizeOf(Position))
         Catch
             Return Nothing
         End Try
 
         ' This converts bytes played to milliseconds. For example, 176400 bytes with block align 4
         ' at 44100 Hz is 44100 frames, which is 1000 ms.
-        Return ((m_Time.u / m_Format.nBlockAlign) * 1000) / (m_Format.nSamplesPerSec)
+        Return ((Position.u / m_Format.nBlockAlign) * 1000) / (m_Format.nSamplesPerSec)
     End Function
 
 #End Region
 
 #Region ">> Required Method to Close The Device"
     Public Function Close()
-        Dim lngResult As Integer
+        Dim Result As Integer
 
         m_Playing = False
         StopPlaying()
         FreeBuffer()
-        lngResult = waveOutClose(m_DeviceHandle)
+        Result = waveOutClose(m_DeviceHandle)
         ' With a zero handle, GetWaveOutPosition returns 0 and Playing returns False without
         ' calling winmm.
         m_DeviceHandle = IntPtr.Zero
 
         System.Console.WriteLine("> WAVOUT CLOSE")
-        Return lngResult
+        Return Result
     End Function
 #End Region
 
@@ -398,15 +398,15 @@ Public Class waveOut
     Public ReadOnly Property Playing(
                     ) As Boolean
         Get
-            Dim m_Time As MMTIME
-            m_Time.wType = TIME_BYTES
+            Dim Position As MMTIME
+            Position.wType = TIME_BYTES
             If IntPtr.Zero.Equals(m_DeviceHandle) Then
                 Return False
             End If
 
             ' This is true whenever the position query succeeds on an open handle, including while
             ' paused.
-            Return (waveOutGetPosition(m_DeviceHandle, m_Time, Marshal.SizeOf(m_Time)) = 0)
+            Return (waveOutGetPosition(m_DeviceHandle, Position, Marshal.SizeOf(Position)) = 0)
         End Get
     End Property
 
@@ -415,7 +415,7 @@ Public Class waveOut
 #Region ">> Allocation Buffers"
     Private Sub AllocBuffer()
         Dim X As Integer
-        Dim lngResult As Integer
+        Dim Result As Integer
 
         ' This guard makes repeated calls harmless. FillBuffer and Reset depend on it.
         If m_Alloced = True Then Exit Sub
@@ -438,9 +438,9 @@ Public Class waveOut
             m_hdr(X).dwLoops = 0
 
 
-            lngResult = waveOutPrepareHeader(m_DeviceHandle, m_hdr(X), Marshal.SizeOf(m_hdr(X)))
+            Result = waveOutPrepareHeader(m_DeviceHandle, m_hdr(X), Marshal.SizeOf(m_hdr(X)))
 
-            If lngResult <> 0 Then
+            If Result <> 0 Then
                 ' What this call has allocated so far is freed before failing.
                 m_Alloced = True
                 FreeBuffer()
@@ -559,7 +559,7 @@ Public Class waveOut
                     End Try
 
                 Else
-                    System.Console.WriteLine("UnderBuffer:" & CStr(BufSpool.BufferLength))
+                    System.Console.WriteLine("UnderBuffer:" & BufSpool.BufferLength)
                     ' The header goes back to the device with a block of silence, so it comes back
                     ' and is filled again once the handler has data.
                     Marshal.Copy(New Byte(m_BufferSize - 1) {}, 0, New IntPtr(wavhdr.lpData), m_BufferSize)
