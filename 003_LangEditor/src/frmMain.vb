@@ -78,15 +78,15 @@ Public Class frmMain
 		' its slot, also for rows sharing a name.
 		Dim Rows As DataRowCollection = If(DSet.Tables.Item("section"), New DataTable()).Rows
 		Dim Row As DataRow
-		Dim Key As Integer
+		Dim Index As Integer
 
 		For Each Row In Rows
 
-			Key = Rows.IndexOf(Row)
+			Index = Rows.IndexOf(Row)
 
-			If (Key >= 0) Then
+			If (Index >= 0) Then
 
-				Row.Item("value") = LangTextAry.GetValue(Key)
+				Row.Item("value") = LangTextAry.GetValue(Index)
 
 			Else
 
@@ -187,27 +187,27 @@ Public Class frmMain
 	Private Sub tvElements_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles tvElements.AfterSelect
 
 		' Nodes were added in row order, so a node's index is its slot.
-		Dim Key As Integer = e.Node.Index
+		Dim Index As Integer = e.Node.Index
 
-		If (Key >= 0) Then
+		If (Index >= 0) Then
 			' Setting Text raises TextChanged, which writes the same text back for this node.
-			txtValue.Text = LangTextAry(Key)
+			txtValue.Text = LangTextAry(Index)
 		End If
 
 	End Sub
 
 	Private Sub txtValue_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtValue.TextChanged
 
-		Dim Key As Integer
+		Dim Index As Integer
 
 		' 変更があったときは、textArray を変更
 		If (Not tvElements.SelectedNode Is Nothing) Then
 
-			Key = tvElements.SelectedNode.Index
+			Index = tvElements.SelectedNode.Index
 
-			If (Key >= 0) Then
+			If (Index >= 0) Then
 
-				LangTextAry.SetValue(txtValue.Text, Key)
+				LangTextAry.SetValue(txtValue.Text, Index)
 
 			Else
 
@@ -220,15 +220,14 @@ Public Class frmMain
 	End Sub
 
 	Private Sub frmMain_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown, txtValue.KeyDown
-		Dim bvalue As Boolean = True
 		Try
-			If e.Alt = bvalue And e.KeyCode = Keys.Down Then
+			If e.Alt And e.KeyCode = Keys.Down Then
 				If Not tvElements.SelectedNode Is Nothing Then
 					' At the last node the index is out of range and the exception is swallowed
 					' below, so the selection stays put.
 					tvElements.SelectedNode = tvElements.Nodes.Item(tvElements.SelectedNode.Index + 1)
 				End If
-			ElseIf e.Alt = bvalue And e.KeyCode = Keys.Up Then
+			ElseIf e.Alt And e.KeyCode = Keys.Up Then
 				If Not tvElements.SelectedNode Is Nothing Then
 					' At the first node the index is -1; the same Catch leaves the selection
 					' unchanged.
