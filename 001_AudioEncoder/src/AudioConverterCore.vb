@@ -9,12 +9,12 @@ Public Class AudioConverterCore
 
     Public OutputFileName As String
     Private m_SourceFile As String
-    Private Delegate Sub ApeProgressCallBackDelegate(ByVal Percentage_donw As Integer)
+    Private Delegate Sub ApeProgressCallBackDelegate(ByVal Percentage_Done As Integer)
     ''' <summary>
     ''' This start value matches no percentage from 0 to 100, so the first progress report always
     ''' raises the event.
     ''' </summary>
-    Private iPercent As Integer = &HC8
+    Private iPercent As Integer = 200
     Private ApeKillFlag As Integer = 0
 #Region "Struct ConverterParameter"
     Public Structure ConverterParameter
@@ -70,7 +70,7 @@ Public Class AudioConverterCore
         Dim StrQty As String = Mid(Quality, InStr(Quality, "[") + 1)
         StrQty = Left(StrQty, Len(StrQty) - 1)
         Dim Effects() As String = Split(Effect, " ")
-        Dim Mixdown As String = ""
+        Dim FinalOutPath As String = ""
 
         ConvParam = New ConverterParameter
         Dim strErr As String = ""
@@ -113,11 +113,11 @@ Public Class AudioConverterCore
             GoTo ErrorHandling
         End If
         ' When the chosen name is the plain one, encoding goes to a ".ae.converting.temp" file,
-        ' and Mixdown keeps the final path. The temp file is moved into place only after a full
+        ' and FinalOutPath keeps the final path. The temp file is moved into place only after a full
         ' success, so the source stays readable even when the input and output are the same file.
         ' Numbered names never match, so they are written directly.
         If ConvParam.OutPath = OutPath & "." & FormattypeToExtension(ConvParam.OutputFormat) Then
-            Mixdown = ConvParam.OutPath
+            FinalOutPath = ConvParam.OutPath
             ConvParam.OutPath = OutPath & ".ae.converting.temp"
         End If
         Try
@@ -147,7 +147,6 @@ Public Class AudioConverterCore
         End Try
 
         ' Initialize Decoder and get source audioformat-----------------------
-        Dim tmpInPath As String = ConvParam.InPath
         Try
             ABDecoder = New kzDecoderCore.AudioBlockDecoder
             ABDecoder.LangReaderRead = AddressOf PublicModule.LangReaderRead
@@ -160,7 +159,6 @@ Public Class AudioConverterCore
             GoTo ErrorHandling
         End Try
         '---------------------------------------------------------------------
-        ConvParam.InPath = tmpInPath
 
         ' Output is always 16-bit unless the Wave setting picks 8-bit. Rate and channels follow
         ' the decoder's output, so no resampling happens here.
@@ -196,7 +194,6 @@ EffChk_Bypass:
         Next
         '--------------------------------------------------------------------
 
-        tmpInPath = ConvParam.OutPath
         Try
             ' Must run after EncFormat is set, because the TwinVQ, Ogg and LAME branches read its
             ' rate and channels. Must run before encoder Init, because it fills EncPara1-3,
@@ -216,7 +213,6 @@ EffChk_Bypass:
         End Try
 
         'Do PreProcessing(pass1) --------------------------------------------
-        ConvParam.OutPath = tmpInPath
         ' A first pass over the whole input is needed for a peak scan (normalize) or for a
         ' two-pass encoder. The decoder is reopened after each pass so the next one starts from
         ' the beginning.
@@ -363,11 +359,11 @@ ConvComp:
         FileDelete(strTempFile)
         ' The previous file at the final name is deleted before the move. If the move fails, the
         ' temp output is removed and an error is returned.
-        If Mixdown <> "" Then
+        If FinalOutPath <> "" Then
             Try
-                FileDelete(Mixdown)
-                File.Move(ConvParam.OutPath, Mixdown)
-                ConvParam.OutPath = Mixdown
+                FileDelete(FinalOutPath)
+                File.Move(ConvParam.OutPath, FinalOutPath)
+                ConvParam.OutPath = FinalOutPath
             Catch
                 FileDelete(ConvParam.OutPath)
                 Return LangReaderRead("Err.MoveTempfile")
@@ -733,12 +729,12 @@ ErrorHandling:
                 strErr = LangReaderRead("Err.Midi.FailedCapture")
                 GoTo ErrorHandling
             End If
-            returnValue = mciSendString("set capt samplespersec " & IniManager.ReadString("DATA", "MidiSamplingRate", CStr(44100)), "", 0, 0)
+            returnValue = mciSendString("set capt samplespersec " & IniManager.ReadString("DATA", "MidiSamplingRate", "44100"), "", 0, 0)
             If returnValue <> 0 Then
                 strErr = LangReaderRead("Err.Midi.NotSupportedRate")
                 GoTo ErrorHandling
             End If
-            returnValue = mciSendString("set capt bitspersample " & IniManager.ReadString("DATA", "MidiBitDepth", CStr(16)), "", 0, 0)
+            returnValue = mciSendString("set capt bitspersample " & IniManager.ReadString("DATA", "MidiBitDepth", "16"), "", 0, 0)
             If returnValue <> 0 Then
                 strErr = LangReaderRead("Err.Midi.NotSupportedBitDepth")
                 GoTo ErrorHandling
@@ -875,8 +871,8 @@ ErrorHandling:
 ReturnError:
         ' The worker's integer arrives here as text ("0" to "9" or "-1"). Unmatched values fall
         ' back to Err.Description.
-        Dim tmpKick1 As String = CType(ThreadArg(0), String)
-        Select Case tmpKick1
+        Dim ResultCode As String = CType(ThreadArg(0), String)
+        Select Case ResultCode
             Case "0"
                 Return ""
             Case "1"
@@ -905,15 +901,15 @@ ReturnError:
     Private Sub _RippingAVI()
         Dim strFile As String = CType(ThreadArg(0), String)
         Dim outFile As String = CType(ThreadArg(1), String)
-        Dim kick As Integer
+        Dim Result As Integer
         Try
-            kick = a2w_RipPcmWave(strFile, outFile)
+            Result = a2w_RipPcmWave(strFile, outFile)
         Catch
-            kick = -1
+            Result = -1
         End Try
         ' ReDim replaces the array, so element 0 now holds the result instead of the input path.
         ReDim ThreadArg(0)
-        ThreadArg(0) = kick
+        ThreadArg(0) = Result
     End Sub
 
     ''' <summary>
@@ -933,7 +929,7 @@ ReturnError:
         fs.Write("I"c)
         fs.Write("F"c)
         fs.Write("F"c)
-        fs.Write(CInt(FileTotalByte - 8))
+        fs.Write(FileTotalByte - 8)
         fs.Write("W"c)
         fs.Write("A"c)
         fs.Write("V"c)
@@ -942,18 +938,18 @@ ReturnError:
         fs.Write("m"c)
         fs.Write("t"c)
         fs.Write(" "c)
-        fs.Write(CInt(16))
+        fs.Write(16)
         fs.Write(CShort(1))
         fs.Write(CShort(Channels))
-        fs.Write(CInt(Samplingrate))
-        fs.Write(CInt(Samplingrate * Channels * (BitDepth \ 8)))
+        fs.Write(Samplingrate)
+        fs.Write(Samplingrate * Channels * (BitDepth \ 8))
         fs.Write(CShort(Channels * (BitDepth \ 8)))
         fs.Write(CShort(BitDepth))
         fs.Write("d"c)
         fs.Write("a"c)
         fs.Write("t"c)
         fs.Write("a"c)
-        fs.Write(CInt(FileTotalByte - 44))
+        fs.Write(FileTotalByte - 44)
         fs.Close()
         fs = Nothing
     End Sub
@@ -963,7 +959,7 @@ ReturnError:
     ''' </summary>
     Private Sub ApeProgressCallBack(ByVal Percentage_Done As Integer)
         On Error Resume Next
-        ChangeProgressSub(Percentage_Done \ 1000, &H64)
+        ChangeProgressSub(Percentage_Done \ 1000, 100)
     End Sub
     ''' <summary>
     ''' An unlisted type returns Nothing.
