@@ -421,113 +421,59 @@ ErrorHandling:
                 Dim PreDefineStruct As FLAC_ENCODER_PARAMETER
                 Select Case CInt(FLACPara)
                     Case 0
-                        Dim intLPC As Integer = 0
-                        Dim intBlockSize As Integer = 1152
-                        Dim shoMidSide As Integer = 0
-                        Dim shoModelSearch As Integer = 0
-                        Dim intRiceOrder As Integer = 2
-
-                        PreDefineStruct.BlockSize = intBlockSize
-                        PreDefineStruct.LPC = intLPC
-                        PreDefineStruct.MidSide = shoMidSide
-                        PreDefineStruct.ModelSearch = shoModelSearch
-                        PreDefineStruct.RiceOrder = intRiceOrder
+                        PreDefineStruct.BlockSize = 1152
+                        PreDefineStruct.LPC = 0
+                        PreDefineStruct.MidSide = 0
+                        PreDefineStruct.ModelSearch = 0
+                        PreDefineStruct.RiceOrder = 2
                     Case 1
-                        Dim intLPC As Integer = 0
-                        Dim intBlockSize As Integer = 1152
-                        Dim shoMidSide As Integer = 1
-                        Dim shoModelSearch As Integer = 0
-                        Dim intRiceOrder As Integer = 2
-
-                        PreDefineStruct.BlockSize = intBlockSize
-                        PreDefineStruct.LPC = intLPC
-                        PreDefineStruct.MidSide = shoMidSide
-                        PreDefineStruct.ModelSearch = shoModelSearch
-                        PreDefineStruct.RiceOrder = intRiceOrder
+                        PreDefineStruct.BlockSize = 1152
+                        PreDefineStruct.LPC = 0
+                        PreDefineStruct.MidSide = 1
+                        PreDefineStruct.ModelSearch = 0
+                        PreDefineStruct.RiceOrder = 2
                     Case 2
-                        Dim intLPC As Integer = 0
-                        Dim intBlockSize As Integer = 1152
-                        Dim shoMidSide As Integer = 1
-                        Dim shoModelSearch As Integer = 0
-                        Dim intRiceOrder As Integer = 3
-
-                        PreDefineStruct.BlockSize = intBlockSize
-                        PreDefineStruct.LPC = intLPC
-                        PreDefineStruct.MidSide = shoMidSide
-                        PreDefineStruct.ModelSearch = shoModelSearch
-                        PreDefineStruct.RiceOrder = intRiceOrder
+                        PreDefineStruct.BlockSize = 1152
+                        PreDefineStruct.LPC = 0
+                        PreDefineStruct.MidSide = 1
+                        PreDefineStruct.ModelSearch = 0
+                        PreDefineStruct.RiceOrder = 3
                     Case 3
-                        Dim intLPC As Integer = 6
-                        Dim intBlockSize As Integer = 4608
-                        Dim shoMidSide As Integer = 1
-                        Dim shoModelSearch As Integer = 0
-                        Dim intRiceOrder As Integer = 3
-
-                        PreDefineStruct.BlockSize = intBlockSize
-                        PreDefineStruct.LPC = intLPC
-                        PreDefineStruct.MidSide = shoMidSide
-                        PreDefineStruct.ModelSearch = shoModelSearch
-                        PreDefineStruct.RiceOrder = intRiceOrder
+                        PreDefineStruct.BlockSize = 4608
+                        PreDefineStruct.LPC = 6
+                        PreDefineStruct.MidSide = 1
+                        PreDefineStruct.ModelSearch = 0
+                        PreDefineStruct.RiceOrder = 3
                     Case 4
-                        Dim intLPC As Integer = 8
-                        Dim intBlockSize As Integer = 4608
-                        Dim shoMidSide As Integer = 1
-                        Dim shoModelSearch As Integer = 0
-                        Dim intRiceOrder As Integer = 3
-
-                        PreDefineStruct.BlockSize = intBlockSize
-                        PreDefineStruct.LPC = intLPC
-                        PreDefineStruct.MidSide = shoMidSide
-                        PreDefineStruct.ModelSearch = shoModelSearch
-                        PreDefineStruct.RiceOrder = intRiceOrder
+                        PreDefineStruct.BlockSize = 4608
+                        PreDefineStruct.LPC = 8
+                        PreDefineStruct.MidSide = 1
+                        PreDefineStruct.ModelSearch = 0
+                        PreDefineStruct.RiceOrder = 3
                     Case 5
-                        Dim intLPC As Integer = 8
-                        Dim intBlockSize As Integer = 4608
-                        Dim shoMidSide As Integer = 1
-                        Dim shoModelSearch As Integer = 0
-                        Dim intRiceOrder As Integer = 3
-
-                        PreDefineStruct.BlockSize = intBlockSize
-                        PreDefineStruct.LPC = intLPC
-                        PreDefineStruct.MidSide = shoMidSide
-                        PreDefineStruct.ModelSearch = shoModelSearch
-                        PreDefineStruct.RiceOrder = intRiceOrder
+                        PreDefineStruct.BlockSize = 4608
+                        PreDefineStruct.LPC = 8
+                        PreDefineStruct.MidSide = 1
+                        PreDefineStruct.ModelSearch = 0
+                        PreDefineStruct.RiceOrder = 3
                     Case 6
-                        Dim intLPC As Integer = 8
-                        Dim intBlockSize As Integer = 4608
-                        Dim shoMidSide As Integer = 1
-                        Dim shoModelSearch As Integer = 0
-                        Dim intRiceOrder As Integer = 4
-
-                        PreDefineStruct.BlockSize = intBlockSize
-                        PreDefineStruct.LPC = intLPC
-                        PreDefineStruct.MidSide = shoMidSide
-                        PreDefineStruct.ModelSearch = shoModelSearch
-                        PreDefineStruct.RiceOrder = intRiceOrder
+                        PreDefineStruct.BlockSize = 4608
+                        PreDefineStruct.LPC = 8
+                        PreDefineStruct.MidSide = 1
+                        PreDefineStruct.ModelSearch = 0
+                        PreDefineStruct.RiceOrder = 4
                     Case 7
-                        Dim intLPC As Integer = 8
-                        Dim intBlockSize As Integer = 4608
-                        Dim shoMidSide As Integer = 1
-                        Dim shoModelSearch As Integer = 1
-                        Dim intRiceOrder As Integer = 6
-
-                        PreDefineStruct.BlockSize = intBlockSize
-                        PreDefineStruct.LPC = intLPC
-                        PreDefineStruct.MidSide = shoMidSide
-                        PreDefineStruct.ModelSearch = shoModelSearch
-                        PreDefineStruct.RiceOrder = intRiceOrder
+                        PreDefineStruct.BlockSize = 4608
+                        PreDefineStruct.LPC = 8
+                        PreDefineStruct.MidSide = 1
+                        PreDefineStruct.ModelSearch = 1
+                        PreDefineStruct.RiceOrder = 6
                     Case 8
-                        Dim intLPC As Integer = 12
-                        Dim intBlockSize As Integer = 4608
-                        Dim shoMidSide As Integer = 1
-                        Dim shoModelSearch As Integer = 1
-                        Dim intRiceOrder As Integer = 6
-
-                        PreDefineStruct.BlockSize = intBlockSize
-                        PreDefineStruct.LPC = intLPC
-                        PreDefineStruct.MidSide = shoMidSide
-                        PreDefineStruct.ModelSearch = shoModelSearch
-                        PreDefineStruct.RiceOrder = intRiceOrder
+                        PreDefineStruct.BlockSize = 4608
+                        PreDefineStruct.LPC = 12
+                        PreDefineStruct.MidSide = 1
+                        PreDefineStruct.ModelSearch = 1
+                        PreDefineStruct.RiceOrder = 6
                 End Select
                 ConvParam.EncParaObj = PreDefineStruct
 
