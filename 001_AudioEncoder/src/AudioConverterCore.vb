@@ -558,13 +558,13 @@ ErrorHandling:
                 ' An unmatched label leaves EncPara1 at 0.
                 Select Case Qty
                     Case LangReaderRead("AudioFormatSetting.ApeLevel:1")
-                        ConvParam.EncPara1 = 1000
+                        ConvParam.EncPara1 = COMPRESSION_LEVEL_FAST
                     Case LangReaderRead("AudioFormatSetting.ApeLevel:2")
-                        ConvParam.EncPara1 = 2000
+                        ConvParam.EncPara1 = COMPRESSION_LEVEL_NORMAL
                     Case LangReaderRead("AudioFormatSetting.ApeLevel:3")
-                        ConvParam.EncPara1 = 3000
+                        ConvParam.EncPara1 = COMPRESSION_LEVEL_HIGH
                     Case LangReaderRead("AudioFormatSetting.ApeLevel:4")
-                        ConvParam.EncPara1 = 4000
+                        ConvParam.EncPara1 = COMPRESSION_LEVEL_EXTRA_HIGH
                 End Select
 
             Case AudioFormatType.WindowsMedia
@@ -617,12 +617,12 @@ ErrorHandling:
                 LameStruct.bStrictIso = IniManager.ReadBoolean("DATA", "LameISO", False)
                 LameStruct.dwEmphasis = IniManager.ReadInteger("DATA", "LameEmphasis", 0)
                 LameStruct.dwPsyModel = IniManager.ReadInteger("DATA", "LamePsyModel", 0)
-                ' Non-stereo output forces nMode 3; stereo takes the ini choice, which defaults to
-                ' 1.
+                ' Non-stereo output forces BE_MP3_MODE_MONO; stereo takes the ini choice, which
+                ' defaults to BE_MP3_MODE_JSTEREO.
                 If ConvParam.EncFormat.Channels = 2 Then
-                    LameStruct.nMode = IniManager.ReadInteger("DATA", "LameStereo", 1)
+                    LameStruct.nMode = IniManager.ReadInteger("DATA", "LameStereo", BE_MP3_MODE_JSTEREO)
                 Else
-                    LameStruct.nMode = 3
+                    LameStruct.nMode = BE_MP3_MODE_MONO
                 End If
                 LameStruct.nQuality = IniManager.ReadInteger("DATA", "LameQuality", 2)
                 LameStruct.nVBRQuality = IniManager.ReadInteger("DATA", "LameVBRQuality", 4)
