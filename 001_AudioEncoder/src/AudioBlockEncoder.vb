@@ -60,15 +60,15 @@ Public Class AudioBlockEncoder
                     BufSpooler.Create()
 
                     MPGE_initializeWork()
-                    MPGE_setConfigureLong(1, 2, GogoUserSetting)
-                    MPGE_setConfigureStrings(2, 0, OutPath)
+                    MPGE_setConfigureLong(MC_INPUTFILE, MC_INPDEV_USERFUNC, GogoUserSetting)
+                    MPGE_setConfigureStrings(MC_OUTPUTFILE, MC_OUTDEV_FILE, OutPath)
                     MPGE_detectConfigure()
 
                 Case AudioFormatType.MpegAudio
                     ' LAME
-                    Dim extra_para As lame_config
-                    extra_para = EncParaObj
-                    Ret = LameEncoderInit(p_ClassHandle, OutPath, extra_para)
+                    Dim LameConfig As lame_config
+                    LameConfig = EncParaObj
+                    Ret = LameEncoderInit(p_ClassHandle, OutPath, LameConfig)
                     If Ret < 0 Then Return LangReaderRead("Err.InitLame")
 
                 Case AudioFormatType.OggVorbis
@@ -286,9 +286,7 @@ Public Class AudioBlockEncoder
     End Function
 
     Private Function EncodeBlockLAME(ByVal pBuffer() As Short) As Integer
-        Dim Ret As Integer
-        Ret = LameEncoderEncode(p_ClassHandle, pBuffer, pBuffer.Length)
-        Return Ret
+        Return LameEncoderEncode(p_ClassHandle, pBuffer, pBuffer.Length)
     End Function
 
     Private Function EncodeBlockAPE(ByRef pBuffer() As Short) As Integer
@@ -327,18 +325,18 @@ Public Class AudioBlockEncoder
     ''' <summary>
     ''' Handshake flag, set before each MPGE_processFrame call and cleared by Gogo_Callback.
     ''' </summary>
-    Private p_Flag As Boolean = False 'True Req データ待ち/False Enc処理中
+    Private p_WaitingForData As Boolean = False 'True Req データ待ち/False Enc処理中
     Private GogoUserSetting As MCP_INPDEV_USERFUNC
     Private Function EncodeBlockGOGO(ByVal pBuffer() As Short) As Integer
         Dim BufLen As Integer
         BufSpooler.AddBuffer(pBuffer)
         Do  'Loop until Add -> Enc_Progress end
             BufLen = BufSpooler.BufferLength
-            p_Flag = True
+            p_WaitingForData = True
             MPGE_processFrame()
-            ' Waits until Gogo_Callback clears p_Flag, so MPGE_processFrame has to run the
+            ' Waits until Gogo_Callback clears p_WaitingForData, so MPGE_processFrame has to run the
             ' callback for this loop to end.
-            Do While p_Flag : Loop
+            Do While p_WaitingForData : Loop
             ' BufLen becomes the samples the callback took in this frame. The loop stops when none
             ' were taken or the rest is smaller than that, e.g. 3000 spooled at 1152 per frame:
             ' 1848 left, go on; 696 left, stop and wait for the next block.
@@ -351,13 +349,13 @@ Public Class AudioBlockEncoder
     ''' 0 after copying. BufLength is in bytes, so half of it is requested as Short samples.
     ''' </summary>
     Private Function Gogo_Callback(ByVal Buf As IntPtr, ByVal BufLength As Integer) As Integer
-        If BufSpooler.BufferLength = 0 Then p_Flag = False : Return 1
+        If BufSpooler.BufferLength = 0 Then p_WaitingForData = False : Return 1
 
         'データが用意されたのでコピー
         Dim pBuffer() As Short
         BufSpooler.GetBuffer(pBuffer, BufLength / 2)
         System.Runtime.InteropServices.Marshal.Copy(pBuffer, 0, Buf, pBuffer.Length)
-        p_Flag = False
+        p_WaitingForData = False
         Return 0
     End Function
 End Class
