@@ -268,7 +268,7 @@ Public Class AudioPlayerCore
     ''' message.
     ''' </summary>
     Protected Function Play() As String
-        Dim dwResult, err As Integer
+        Dim dwResult As Integer
         Dim ErrorMessage As String
         Try
             If m_Playing Then
@@ -466,8 +466,7 @@ Public Class AudioPlayerCore
     ''' </summary>
     Private Sub WaveCallBack(ByVal hwo As Integer, ByVal uMsg As Integer, ByVal dwInstance As Integer, ByRef wavhdr As WAVEHDR, ByVal dwParam2 As Integer)
         Dim result As Integer
-        Dim sngSpooler() As Short
-        Dim Temp As Integer
+        Dim Samples() As Short
         Try
             If uMsg = MM_WOM_DONE Then
                 ' StopPlay and the Position setter wait on this flag before resetting the
@@ -481,7 +480,7 @@ Public Class AudioPlayerCore
                     If BufSpool.BufferLength < (m_BufferSize) \ 2 Then
 
                         Do
-                            result = Decoder.DecodeBlock(sngSpooler, PlayerParam.BlockSize, 0)
+                            result = Decoder.DecodeBlock(Samples, PlayerParam.BlockSize, 0)
                             ' A nonzero result is treated as end of stream. Playback stops taking
                             ' new buffers, and result is reset so the samples still spooled are
                             ' written.
@@ -491,7 +490,7 @@ Public Class AudioPlayerCore
                                 result = 0
                                 Exit Do
                             Else
-                                BufSpool.AddBuffer(sngSpooler)
+                                BufSpool.AddBuffer(Samples)
                             End If
 
                         Loop While BufSpool.BufferLength < ((m_BufferSize) \ 2)
@@ -500,12 +499,12 @@ Public Class AudioPlayerCore
                     If result = 0 Or BufSpool.BufferLength > 0 Then
 
                         ' The last buffer at end of stream can be shorter than requested.
-                        BufSpool.GetBuffer(sngSpooler, (m_BufferSize) \ 2)
-                        Marshal.Copy(sngSpooler, 0, New System.IntPtr(wavhdr.lpData), (sngSpooler.Length))
+                        BufSpool.GetBuffer(Samples, (m_BufferSize) \ 2)
+                        Marshal.Copy(Samples, 0, New System.IntPtr(wavhdr.lpData), (Samples.Length))
                         ' The length is set to the actual byte count (Shorts * 2), so a short
                         ' final buffer plays without stale data.
-                        wavhdr.dwBufferLength = sngSpooler.Length * 2
-                        Temp = waveOutWrite(WaveOutHandle, wavhdr, Len(wavhdr))
+                        wavhdr.dwBufferLength = Samples.Length * 2
+                        waveOutWrite(WaveOutHandle, wavhdr, Len(wavhdr))
 
                     End If
                 End If
