@@ -136,7 +136,7 @@ Public Module PublicModule
       Dim ToolButton As ToolBarButton = Tbar.Buttons(Count)
       ' Keys are "FormName.ToolBarName:N" with N counted from 1. A missing key blanks the button
       ' text.
-      ToolButton.Text = LangReaderRead(FormName & "." & DirectCast(Tbar, Control).Name & ":" & CStr(Count + 1))
+      ToolButton.Text = LangReaderRead(FormName & "." & Tbar.Name & ":" & CStr(Count + 1))
     Next
   End Sub
 
@@ -215,7 +215,6 @@ Public Module PublicModule
   End Sub
 
   Public Sub FileDelete(ByVal Path As String)
-    Dim TimeoutCnt As Integer = 0
     If Not File.Exists(Path) Then Exit Sub
     Try
       ' set the file attributes to normal
