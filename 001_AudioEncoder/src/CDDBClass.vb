@@ -32,7 +32,7 @@ Public Class CDDBClass
     Private p_Tcp As TcpClient = Nothing
     Private p_Stream As NetworkStream
     Private p_CDInfo As CDDetailedInfo
-    Private Const CrLf As String = Chr(&HD) & Chr(&HA)
+    Private Const CrLf As String = ControlChars.CrLf
 
 #End Region
 
@@ -78,9 +78,9 @@ Public Class CDDBClass
                     ' On a little-endian machine the four bytes become one UInt32. It is widened
                     ' to Int64 so "x8" prints it unsigned, in lowercase hex padded to the 8 digits
                     ' of a disc ID. Bytes 0C 0B 0E 8A give "8a0e0b0c", 03 06 00 0A "0a000603".
-                    Dim d As Int64 = Convert.ToInt64(BitConverter.ToUInt32(readArray, 0))
+                    Dim DiscIDValue As Int64 = Convert.ToInt64(BitConverter.ToUInt32(readArray, 0))
 
-                    p_CDInfo.DiscID = d.ToString("x8")
+                    p_CDInfo.DiscID = DiscIDValue.ToString("x8")
                     Dim TotalTracks As Integer = ConverterModule.kzAkRip_GetTrackNum(hCD)
                     If 0 < TotalTracks Then
                         p_CDInfo.TotalTracks = TotalTracks
@@ -138,7 +138,7 @@ Public Class CDDBClass
             Return -1000
         End Try
 
-        Dim v As String
+        Dim Reply As String
 
         Try
             RaiseEvent ChangeStatus("Connecting...")
@@ -152,10 +152,10 @@ Public Class CDDBClass
 
         'Success Code
         Try
-            v = ReceiveDataToString()
-            If v = "" Then Throw New Exception
+            Reply = ReceiveDataToString()
+            If Reply = "" Then Throw New Exception
             ' Success replies begin with code 20x.
-            If v.Substring(0, 2) <> "20" Then Throw New Exception
+            If Reply.Substring(0, 2) <> "20" Then Throw New Exception
             RaiseEvent ChangeStatus("Connected")
         Catch
             Return -3
@@ -172,9 +172,9 @@ Public Class CDDBClass
 
         'Success Code
         Try
-            v = ReceiveDataToString()
-            If v = "" Then Throw New Exception
-            If v.Substring(0, 2) <> "20" Then Throw New Exception
+            Reply = ReceiveDataToString()
+            If Reply = "" Then Throw New Exception
+            If Reply.Substring(0, 2) <> "20" Then Throw New Exception
             RaiseEvent ChangeStatus("Handshake successful")
         Catch
             Return -4
@@ -215,11 +215,11 @@ Public Class CDDBClass
             ' Reading stops on any code but 210 to 219, a one-line reply (errors such as 401 or 500
             ' too), or on a code from 210 to 219 once CR LF followed by "." has arrived, which ends
             ' a multi-line reply.
-            Select Case strBuffer.TrimEnd(Chr(&HD)).Length > 2
+            Select Case strBuffer.TrimEnd(ControlChars.Cr).Length > 2
                 Case True
-                    Dim strValue As String = strBuffer.TrimEnd(Chr(&HD))
+                    Dim strValue As String = strBuffer.TrimEnd(ControlChars.Cr)
                     ' Takes the first three characters; CInt throws when they are not digits.
-                    Dim MsgNum As Integer = CInt(strValue.Substring(0, strValue.Length - (strValue.Length - 3)))
+                    Dim MsgNum As Integer = CInt(strValue.Substring(0, 3))
                     Select Case True
                         Case Not (209 < MsgNum And MsgNum < 220) OrElse _
                                     (209 < MsgNum And MsgNum < 220 AndAlso strValue.LastIndexOf(".") >= 2 AndAlso strValue.Substring(strValue.LastIndexOf(".") - 2, 3) = CrLf & ".")
@@ -256,21 +256,21 @@ Public Class CDDBClass
         '200 success
         '202 no match for disc ID
         Dim CDIndex As Integer
-        Dim newDATA As String
+        Dim Reply As String
 
-        Dim SDData As String
+        Dim QueryCommand As String
 
 
         Try
 
             ' Builds "cddb query <id> <count> <offsets> <seconds>", e.g. "cddb query 8a0e0b0c 2
             ' 150 20000 2998".
-            SDData = "cddb query " & p_CDInfo.DiscID & " " & p_CDInfo.TotalTracks & " "
+            QueryCommand = "cddb query " & p_CDInfo.DiscID & " " & p_CDInfo.TotalTracks & " "
             For I As Integer = 1 To p_CDInfo.TotalTracks
-                SDData = SDData & CStr(p_CDInfo.OffsetOfTracks(I - 1)) & " "
+                QueryCommand = QueryCommand & CStr(p_CDInfo.OffsetOfTracks(I - 1)) & " "
             Next
 
-            SDData = SDData & CStr(p_CDInfo.TotalPlayingLength) & CrLf
+            QueryCommand = QueryCommand & CStr(p_CDInfo.TotalPlayingLength) & CrLf
 
         Catch
             Return -1
@@ -279,22 +279,22 @@ Public Class CDDBClass
         Try
             RaiseEvent ChangeStatus("cddb query")
 
-            SendStringData(SDData)
+            SendStringData(QueryCommand)
         Catch
             Return -2
         End Try
 
         'Success Code
         Try
-            newDATA = ReceiveDataToString()
-            If newDATA = "" Then Throw New Exception
+            Reply = ReceiveDataToString()
+            If Reply = "" Then Throw New Exception
 
-            Dim MSG As String
-            MSG = newDATA.Substring(0, 3)
-            Select Case MSG
+            Dim ReplyCode As String
+            ReplyCode = Reply.Substring(0, 3)
+            Select Case ReplyCode
                 Case "200"
                     ReDim p_CDInfo.QueryLists(0)
-                    p_CDInfo.QueryLists(0) = CStr(newDATA.Split(Chr(&HD)).GetValue(0)).Substring(4)
+                    p_CDInfo.QueryLists(0) = CStr(Reply.Split(ControlChars.Cr).GetValue(0)).Substring(4)
                 Case "202"
 
                     Return -4
@@ -302,11 +302,11 @@ Public Class CDDBClass
                     ' A 211 reply splits on CR into the header, one segment per match, the "."
                     ' line and an empty tail, so Length - 4 is the last match index. Example: 3
                     ' matches give 6 segments and an upper bound of 2.
-                    ReDim p_CDInfo.QueryLists((newDATA.Split(Chr(&HD)).Length - 4))
+                    ReDim p_CDInfo.QueryLists((Reply.Split(ControlChars.Cr).Length - 4))
 
                     For CDIndex = 0 To UBound(p_CDInfo.QueryLists)
                         ' Each segment after a CR still begins with its LF, hence Substring(1).
-                        p_CDInfo.QueryLists(CDIndex) = CStr(newDATA.Split(Chr(&HD)).GetValue(CDIndex + 1)).Substring(1)
+                        p_CDInfo.QueryLists(CDIndex) = CStr(Reply.Split(ControlChars.Cr).GetValue(CDIndex + 1)).Substring(1)
                     Next
                 Case Else
                     Throw New Exception
@@ -335,7 +335,7 @@ Public Class CDDBClass
         If p_CDInfo.QueryLists.Length - 1 < index Then Return -1000
 
         Dim Msg As String
-        Dim A() As String
+        Dim Lines() As String
         Dim lngCounter As Integer
         Try
 
@@ -360,34 +360,34 @@ Public Class CDDBClass
 
 
         Try
-            A = Msg.Split(Chr(&HD))
+            Lines = Msg.Split(ControlChars.Cr)
 
             lngCounter = 0
             ReDim p_CDInfo.TrackTitles(p_CDInfo.TotalTracks - 1)
-            For lngIndex As Integer = 0 To A.Length - 1
+            For lngIndex As Integer = 0 To Lines.Length - 1
                 ' Lines of 7 or fewer characters, counting the leading LF, are skipped; longer
                 ' ones still hold 6 characters once the LF is removed.
-                If A(lngIndex).Length > 7 Then
+                If Lines(lngIndex).Length > 7 Then
 
-                    A(lngIndex) = A(lngIndex).Substring(1)
+                    Lines(lngIndex) = Lines(lngIndex).Substring(1)
 
-                    If A(lngIndex).Substring(0, 6).ToUpper = "TTITLE" Then
+                    If Lines(lngIndex).Substring(0, 6).ToUpper = "TTITLE" Then
                         ' Titles are stored by the number in the key; a title continued over
                         ' several lines with the same key is joined. A number past the tracks
                         ' overflows the array and returns -3.
-                        Dim lngTrack As Integer = CInt(A(lngIndex).Substring(6, A(lngIndex).IndexOf("=") - 6))
-                        p_CDInfo.TrackTitles(lngTrack) = p_CDInfo.TrackTitles(lngTrack) & A(lngIndex).Substring(A(lngIndex).IndexOf("=") + 1)
+                        Dim lngTrack As Integer = CInt(Lines(lngIndex).Substring(6, Lines(lngIndex).IndexOf("=") - 6))
+                        p_CDInfo.TrackTitles(lngTrack) = p_CDInfo.TrackTitles(lngTrack) & Lines(lngIndex).Substring(Lines(lngIndex).IndexOf("=") + 1)
                         lngCounter = lngCounter + 1
-                    ElseIf A(lngIndex).Substring(0, 6).ToUpper = "DTITLE" Then
-                        Dim strA0 As String = A(lngIndex).Substring(A(lngIndex).IndexOf("=") + 1)
+                    ElseIf Lines(lngIndex).Substring(0, 6).ToUpper = "DTITLE" Then
+                        Dim DTitleValue As String = Lines(lngIndex).Substring(Lines(lngIndex).IndexOf("=") + 1)
                         ' Splits at the first " / ": "A / B / C" gives artist "A" and title "B /
                         ' C".
-                        If strA0.IndexOf(" / ") >= 0 Then
-                            p_CDInfo.DiscAuther = strA0.Substring(0, strA0.IndexOf(" / "))
-                            p_CDInfo.DiscTitle = strA0.Substring(strA0.IndexOf(" / ") + 3)
+                        If DTitleValue.IndexOf(" / ") >= 0 Then
+                            p_CDInfo.DiscAuther = DTitleValue.Substring(0, DTitleValue.IndexOf(" / "))
+                            p_CDInfo.DiscTitle = DTitleValue.Substring(DTitleValue.IndexOf(" / ") + 3)
                         Else
                             p_CDInfo.DiscAuther = ""
-                            p_CDInfo.DiscTitle = strA0
+                            p_CDInfo.DiscTitle = DTitleValue
                         End If
 
                     End If
