@@ -512,38 +512,38 @@ ErrorHandling:
                 ConvParam.EncPara3 = IniManager.ReadInteger("DATA", "TwinVQ_N_CAN", 32)
 
             Case AudioFormatType.OggVorbis
-                Dim uudOgg As New encode_info
-                uudOgg.OutputFile = ConvParam.OutPath
+                Dim OggInfo As New encode_info
+                OggInfo.OutputFile = ConvParam.OutPath
                 Dim strArrOpt() As String = Split(AOptionToArray("OggVorbis", Qty), ",")
                 Select Case strArrOpt(0)
                     Case "CBR"
-                        uudOgg.ManagementMode = 2
+                        OggInfo.ManagementMode = 2
                         ' Bitrate settings are in kbps and the encoder takes bps, so 128 becomes
                         ' 128000.
-                        uudOgg.NomBitrate = CInt(strArrOpt(1)) * 1000
-                        uudOgg.MinBitrate = -1
-                        uudOgg.MaxBitrate = -1
+                        OggInfo.NomBitrate = CInt(strArrOpt(1)) * 1000
+                        OggInfo.MinBitrate = -1
+                        OggInfo.MaxBitrate = -1
                     Case "ABR"
-                        uudOgg.ManagementMode = 1
-                        uudOgg.MinBitrate = CInt(strArrOpt(1)) * 1000
-                        uudOgg.NomBitrate = CInt(strArrOpt(2)) * 1000
-                        uudOgg.MaxBitrate = CInt(strArrOpt(3)) * 1000
+                        OggInfo.ManagementMode = 1
+                        OggInfo.MinBitrate = CInt(strArrOpt(1)) * 1000
+                        OggInfo.NomBitrate = CInt(strArrOpt(2)) * 1000
+                        OggInfo.MaxBitrate = CInt(strArrOpt(3)) * 1000
                     ' This localized label must match the text AOptionToArray writes as the first
                     ' element.
                     Case LangReaderRead("AudioFormatSetting.OggQuality")
-                        uudOgg.ManagementMode = 0
+                        OggInfo.ManagementMode = 0
                         ' The quality setting is divided by ten, so 5 becomes 0.5.
-                        uudOgg.Quality = CSng(strArrOpt(1)) / 10
+                        OggInfo.Quality = CSng(strArrOpt(1)) / 10
                 End Select
-                Dim uudWAV As New in_wave_info()
-                uudWAV.BitPerSample = ConvParam.EncFormat.BitDepth
-                uudWAV.Channels = ConvParam.EncFormat.Channels
-                uudWAV.SamplesPerSec = ConvParam.EncFormat.SamplingRate
+                Dim WaveInfo As New in_wave_info()
+                WaveInfo.BitPerSample = ConvParam.EncFormat.BitDepth
+                WaveInfo.Channels = ConvParam.EncFormat.Channels
+                WaveInfo.SamplesPerSec = ConvParam.EncFormat.SamplingRate
                 ' Slot 2 of the three-element array is left Nothing.
-                Dim tmpUudOgg As Array = Array.CreateInstance(GetType(System.Object), 3)
-                tmpUudOgg.SetValue(uudOgg, 0)
-                tmpUudOgg.SetValue(uudWAV, 1)
-                ConvParam.EncParaObj = tmpUudOgg
+                Dim OggParams As Array = Array.CreateInstance(GetType(System.Object), 3)
+                OggParams.SetValue(OggInfo, 0)
+                OggParams.SetValue(WaveInfo, 1)
+                ConvParam.EncParaObj = OggParams
 
             Case AudioFormatType.Wave
                 Select Case Qty
