@@ -14,17 +14,17 @@ Public Class AudioBlockEffector
 
         Dim outPos As Integer = 0
         Dim LoopLen As Integer = Buffer.GetUpperBound(0)
-        Dim Step_ As Integer
+        Dim SampleStep As Integer
         Dim VolValue As Integer
         If EnableMixDownToMono Then
-            Step_ = 2
+            SampleStep = 2
             LoopLen -= 1
         Else
-            Step_ = 1
+            SampleStep = 1
         End If
 
         Dim I As Integer
-        For I = 0 To LoopLen Step Step_
+        For I = 0 To LoopLen Step SampleStep
             ' Mixed samples go back to the front of the same array; outPos is half of I, so no
             ' unread pair is overwritten. Summing as Integer keeps 32767+32767 from overflowing
             ' Short.
