@@ -9,12 +9,12 @@ Public Class AudioConverterCore
 
     Public OutputFileName As String
     Private m_SourceFile As String
-    Private Delegate Sub ApeProgressCallBackDelegate(ByVal Percentage_donw As Integer)
+    Private Delegate Sub ApeProgressCallBackDelegate(ByVal Percentage_Done As Integer)
     ''' <summary>
     ''' This start value matches no percentage from 0 to 100, so the first progress report always
     ''' raises the event.
     ''' </summary>
-    Private iPercent As Integer = &HC8
+    Private iPercent As Integer = 200
     Private ApeKillFlag As Integer = 0
 #Region "Struct ConverterParameter"
     Public Structure ConverterParameter
@@ -70,7 +70,7 @@ Public Class AudioConverterCore
         Dim StrQty As String = Mid(Quality, InStr(Quality, "[") + 1)
         StrQty = Left(StrQty, Len(StrQty) - 1)
         Dim Effects() As String = Split(Effect, " ")
-        Dim Mixdown As String = ""
+        Dim FinalOutPath As String = ""
 
         ConvParam = New ConverterParameter
         Dim strErr As String = ""
@@ -113,11 +113,11 @@ Public Class AudioConverterCore
             GoTo ErrorHandling
         End If
         ' When the chosen name is the plain one, encoding goes to a ".ae.converting.temp" file,
-        ' and Mixdown keeps the final path. The temp file is moved into place only after a full
+        ' and FinalOutPath keeps the final path. The temp file is moved into place only after a full
         ' success, so the source stays readable even when the input and output are the same file.
         ' Numbered names never match, so they are written directly.
         If ConvParam.OutPath = OutPath & "." & FormattypeToExtension(ConvParam.OutputFormat) Then
-            Mixdown = ConvParam.OutPath
+            FinalOutPath = ConvParam.OutPath
             ConvParam.OutPath = OutPath & ".ae.converting.temp"
         End If
         Try
@@ -147,7 +147,6 @@ Public Class AudioConverterCore
         End Try
 
         ' Initialize Decoder and get source audioformat-----------------------
-        Dim tmpInPath As String = ConvParam.InPath
         Try
             ABDecoder = New kzDecoderCore.AudioBlockDecoder
             ABDecoder.LangReaderRead = AddressOf PublicModule.LangReaderRead
@@ -160,7 +159,6 @@ Public Class AudioConverterCore
             GoTo ErrorHandling
         End Try
         '---------------------------------------------------------------------
-        ConvParam.InPath = tmpInPath
 
         ' Output is always 16-bit unless the Wave setting picks 8-bit. Rate and channels follow
         ' the decoder's output, so no resampling happens here.
@@ -196,7 +194,6 @@ EffChk_Bypass:
         Next
         '--------------------------------------------------------------------
 
-        tmpInPath = ConvParam.OutPath
         Try
             ' Must run after EncFormat is set, because the TwinVQ, Ogg and LAME branches read its
             ' rate and channels. Must run before encoder Init, because it fills EncPara1-3,
@@ -216,7 +213,6 @@ EffChk_Bypass:
         End Try
 
         'Do PreProcessing(pass1) --------------------------------------------
-        ConvParam.OutPath = tmpInPath
         ' A first pass over the whole input is needed for a peak scan (normalize) or for a
         ' two-pass encoder. The decoder is reopened after each pass so the next one starts from
         ' the beginning.
@@ -363,11 +359,11 @@ ConvComp:
         FileDelete(strTempFile)
         ' The previous file at the final name is deleted before the move. If the move fails, the
         ' temp output is removed and an error is returned.
-        If Mixdown <> "" Then
+        If FinalOutPath <> "" Then
             Try
-                FileDelete(Mixdown)
-                File.Move(ConvParam.OutPath, Mixdown)
-                ConvParam.OutPath = Mixdown
+                FileDelete(FinalOutPath)
+                File.Move(ConvParam.OutPath, FinalOutPath)
+                ConvParam.OutPath = FinalOutPath
             Catch
                 FileDelete(ConvParam.OutPath)
                 Return LangReaderRead("Err.MoveTempfile")
@@ -425,113 +421,59 @@ ErrorHandling:
                 Dim PreDefineStruct As FLAC_ENCODER_PARAMETER
                 Select Case CInt(FLACPara)
                     Case 0
-                        Dim intLPC As Integer = 0
-                        Dim intBlockSize As Integer = 1152
-                        Dim shoMidSide As Integer = 0
-                        Dim shoModelSearch As Integer = 0
-                        Dim intRiceOrder As Integer = 2
-
-                        PreDefineStruct.BlockSize = intBlockSize
-                        PreDefineStruct.LPC = intLPC
-                        PreDefineStruct.MidSide = shoMidSide
-                        PreDefineStruct.ModelSearch = shoModelSearch
-                        PreDefineStruct.RiceOrder = intRiceOrder
+                        PreDefineStruct.BlockSize = 1152
+                        PreDefineStruct.LPC = 0
+                        PreDefineStruct.MidSide = 0
+                        PreDefineStruct.ModelSearch = 0
+                        PreDefineStruct.RiceOrder = 2
                     Case 1
-                        Dim intLPC As Integer = 0
-                        Dim intBlockSize As Integer = 1152
-                        Dim shoMidSide As Integer = 1
-                        Dim shoModelSearch As Integer = 0
-                        Dim intRiceOrder As Integer = 2
-
-                        PreDefineStruct.BlockSize = intBlockSize
-                        PreDefineStruct.LPC = intLPC
-                        PreDefineStruct.MidSide = shoMidSide
-                        PreDefineStruct.ModelSearch = shoModelSearch
-                        PreDefineStruct.RiceOrder = intRiceOrder
+                        PreDefineStruct.BlockSize = 1152
+                        PreDefineStruct.LPC = 0
+                        PreDefineStruct.MidSide = 1
+                        PreDefineStruct.ModelSearch = 0
+                        PreDefineStruct.RiceOrder = 2
                     Case 2
-                        Dim intLPC As Integer = 0
-                        Dim intBlockSize As Integer = 1152
-                        Dim shoMidSide As Integer = 1
-                        Dim shoModelSearch As Integer = 0
-                        Dim intRiceOrder As Integer = 3
-
-                        PreDefineStruct.BlockSize = intBlockSize
-                        PreDefineStruct.LPC = intLPC
-                        PreDefineStruct.MidSide = shoMidSide
-                        PreDefineStruct.ModelSearch = shoModelSearch
-                        PreDefineStruct.RiceOrder = intRiceOrder
+                        PreDefineStruct.BlockSize = 1152
+                        PreDefineStruct.LPC = 0
+                        PreDefineStruct.MidSide = 1
+                        PreDefineStruct.ModelSearch = 0
+                        PreDefineStruct.RiceOrder = 3
                     Case 3
-                        Dim intLPC As Integer = 6
-                        Dim intBlockSize As Integer = 4608
-                        Dim shoMidSide As Integer = 1
-                        Dim shoModelSearch As Integer = 0
-                        Dim intRiceOrder As Integer = 3
-
-                        PreDefineStruct.BlockSize = intBlockSize
-                        PreDefineStruct.LPC = intLPC
-                        PreDefineStruct.MidSide = shoMidSide
-                        PreDefineStruct.ModelSearch = shoModelSearch
-                        PreDefineStruct.RiceOrder = intRiceOrder
+                        PreDefineStruct.BlockSize = 4608
+                        PreDefineStruct.LPC = 6
+                        PreDefineStruct.MidSide = 1
+                        PreDefineStruct.ModelSearch = 0
+                        PreDefineStruct.RiceOrder = 3
                     Case 4
-                        Dim intLPC As Integer = 8
-                        Dim intBlockSize As Integer = 4608
-                        Dim shoMidSide As Integer = 1
-                        Dim shoModelSearch As Integer = 0
-                        Dim intRiceOrder As Integer = 3
-
-                        PreDefineStruct.BlockSize = intBlockSize
-                        PreDefineStruct.LPC = intLPC
-                        PreDefineStruct.MidSide = shoMidSide
-                        PreDefineStruct.ModelSearch = shoModelSearch
-                        PreDefineStruct.RiceOrder = intRiceOrder
+                        PreDefineStruct.BlockSize = 4608
+                        PreDefineStruct.LPC = 8
+                        PreDefineStruct.MidSide = 1
+                        PreDefineStruct.ModelSearch = 0
+                        PreDefineStruct.RiceOrder = 3
                     Case 5
-                        Dim intLPC As Integer = 8
-                        Dim intBlockSize As Integer = 4608
-                        Dim shoMidSide As Integer = 1
-                        Dim shoModelSearch As Integer = 0
-                        Dim intRiceOrder As Integer = 3
-
-                        PreDefineStruct.BlockSize = intBlockSize
-                        PreDefineStruct.LPC = intLPC
-                        PreDefineStruct.MidSide = shoMidSide
-                        PreDefineStruct.ModelSearch = shoModelSearch
-                        PreDefineStruct.RiceOrder = intRiceOrder
+                        PreDefineStruct.BlockSize = 4608
+                        PreDefineStruct.LPC = 8
+                        PreDefineStruct.MidSide = 1
+                        PreDefineStruct.ModelSearch = 0
+                        PreDefineStruct.RiceOrder = 3
                     Case 6
-                        Dim intLPC As Integer = 8
-                        Dim intBlockSize As Integer = 4608
-                        Dim shoMidSide As Integer = 1
-                        Dim shoModelSearch As Integer = 0
-                        Dim intRiceOrder As Integer = 4
-
-                        PreDefineStruct.BlockSize = intBlockSize
-                        PreDefineStruct.LPC = intLPC
-                        PreDefineStruct.MidSide = shoMidSide
-                        PreDefineStruct.ModelSearch = shoModelSearch
-                        PreDefineStruct.RiceOrder = intRiceOrder
+                        PreDefineStruct.BlockSize = 4608
+                        PreDefineStruct.LPC = 8
+                        PreDefineStruct.MidSide = 1
+                        PreDefineStruct.ModelSearch = 0
+                        PreDefineStruct.RiceOrder = 4
                     Case 7
-                        Dim intLPC As Integer = 8
-                        Dim intBlockSize As Integer = 4608
-                        Dim shoMidSide As Integer = 1
-                        Dim shoModelSearch As Integer = 1
-                        Dim intRiceOrder As Integer = 6
-
-                        PreDefineStruct.BlockSize = intBlockSize
-                        PreDefineStruct.LPC = intLPC
-                        PreDefineStruct.MidSide = shoMidSide
-                        PreDefineStruct.ModelSearch = shoModelSearch
-                        PreDefineStruct.RiceOrder = intRiceOrder
+                        PreDefineStruct.BlockSize = 4608
+                        PreDefineStruct.LPC = 8
+                        PreDefineStruct.MidSide = 1
+                        PreDefineStruct.ModelSearch = 1
+                        PreDefineStruct.RiceOrder = 6
                     Case 8
-                        Dim intLPC As Integer = 12
-                        Dim intBlockSize As Integer = 4608
-                        Dim shoMidSide As Integer = 1
-                        Dim shoModelSearch As Integer = 1
-                        Dim intRiceOrder As Integer = 6
-
-                        PreDefineStruct.BlockSize = intBlockSize
-                        PreDefineStruct.LPC = intLPC
-                        PreDefineStruct.MidSide = shoMidSide
-                        PreDefineStruct.ModelSearch = shoModelSearch
-                        PreDefineStruct.RiceOrder = intRiceOrder
+                        PreDefineStruct.BlockSize = 4608
+                        PreDefineStruct.LPC = 12
+                        PreDefineStruct.MidSide = 1
+                        PreDefineStruct.ModelSearch = 1
+                        PreDefineStruct.RiceOrder = 6
                 End Select
                 ConvParam.EncParaObj = PreDefineStruct
 
@@ -570,38 +512,38 @@ ErrorHandling:
                 ConvParam.EncPara3 = IniManager.ReadInteger("DATA", "TwinVQ_N_CAN", 32)
 
             Case AudioFormatType.OggVorbis
-                Dim uudOgg As New encode_info
-                uudOgg.OutputFile = ConvParam.OutPath
+                Dim OggInfo As New encode_info
+                OggInfo.OutputFile = ConvParam.OutPath
                 Dim strArrOpt() As String = Split(AOptionToArray("OggVorbis", Qty), ",")
                 Select Case strArrOpt(0)
                     Case "CBR"
-                        uudOgg.ManagementMode = 2
+                        OggInfo.ManagementMode = 2
                         ' Bitrate settings are in kbps and the encoder takes bps, so 128 becomes
                         ' 128000.
-                        uudOgg.NomBitrate = CInt(strArrOpt(1)) * 1000
-                        uudOgg.MinBitrate = -1
-                        uudOgg.MaxBitrate = -1
+                        OggInfo.NomBitrate = CInt(strArrOpt(1)) * 1000
+                        OggInfo.MinBitrate = -1
+                        OggInfo.MaxBitrate = -1
                     Case "ABR"
-                        uudOgg.ManagementMode = 1
-                        uudOgg.MinBitrate = CInt(strArrOpt(1)) * 1000
-                        uudOgg.NomBitrate = CInt(strArrOpt(2)) * 1000
-                        uudOgg.MaxBitrate = CInt(strArrOpt(3)) * 1000
+                        OggInfo.ManagementMode = 1
+                        OggInfo.MinBitrate = CInt(strArrOpt(1)) * 1000
+                        OggInfo.NomBitrate = CInt(strArrOpt(2)) * 1000
+                        OggInfo.MaxBitrate = CInt(strArrOpt(3)) * 1000
                     ' This localized label must match the text AOptionToArray writes as the first
                     ' element.
                     Case LangReaderRead("AudioFormatSetting.OggQuality")
-                        uudOgg.ManagementMode = 0
+                        OggInfo.ManagementMode = 0
                         ' The quality setting is divided by ten, so 5 becomes 0.5.
-                        uudOgg.Quality = CSng(strArrOpt(1)) / 10
+                        OggInfo.Quality = CSng(strArrOpt(1)) / 10
                 End Select
-                Dim uudWAV As New in_wave_info()
-                uudWAV.BitPerSample = ConvParam.EncFormat.BitDepth
-                uudWAV.Channels = ConvParam.EncFormat.Channels
-                uudWAV.SamplesPerSec = ConvParam.EncFormat.SamplingRate
+                Dim WaveInfo As New in_wave_info()
+                WaveInfo.BitPerSample = ConvParam.EncFormat.BitDepth
+                WaveInfo.Channels = ConvParam.EncFormat.Channels
+                WaveInfo.SamplesPerSec = ConvParam.EncFormat.SamplingRate
                 ' Slot 2 of the three-element array is left Nothing.
-                Dim tmpUudOgg As Array = Array.CreateInstance(GetType(System.Object), 3)
-                tmpUudOgg.SetValue(uudOgg, 0)
-                tmpUudOgg.SetValue(uudWAV, 1)
-                ConvParam.EncParaObj = tmpUudOgg
+                Dim OggParams As Array = Array.CreateInstance(GetType(System.Object), 3)
+                OggParams.SetValue(OggInfo, 0)
+                OggParams.SetValue(WaveInfo, 1)
+                ConvParam.EncParaObj = OggParams
 
             Case AudioFormatType.Wave
                 Select Case Qty
@@ -616,13 +558,13 @@ ErrorHandling:
                 ' An unmatched label leaves EncPara1 at 0.
                 Select Case Qty
                     Case LangReaderRead("AudioFormatSetting.ApeLevel:1")
-                        ConvParam.EncPara1 = 1000
+                        ConvParam.EncPara1 = COMPRESSION_LEVEL_FAST
                     Case LangReaderRead("AudioFormatSetting.ApeLevel:2")
-                        ConvParam.EncPara1 = 2000
+                        ConvParam.EncPara1 = COMPRESSION_LEVEL_NORMAL
                     Case LangReaderRead("AudioFormatSetting.ApeLevel:3")
-                        ConvParam.EncPara1 = 3000
+                        ConvParam.EncPara1 = COMPRESSION_LEVEL_HIGH
                     Case LangReaderRead("AudioFormatSetting.ApeLevel:4")
-                        ConvParam.EncPara1 = 4000
+                        ConvParam.EncPara1 = COMPRESSION_LEVEL_EXTRA_HIGH
                 End Select
 
             Case AudioFormatType.WindowsMedia
@@ -675,12 +617,12 @@ ErrorHandling:
                 LameStruct.bStrictIso = IniManager.ReadBoolean("DATA", "LameISO", False)
                 LameStruct.dwEmphasis = IniManager.ReadInteger("DATA", "LameEmphasis", 0)
                 LameStruct.dwPsyModel = IniManager.ReadInteger("DATA", "LamePsyModel", 0)
-                ' Non-stereo output forces nMode 3; stereo takes the ini choice, which defaults to
-                ' 1.
+                ' Non-stereo output forces BE_MP3_MODE_MONO; stereo takes the ini choice, which
+                ' defaults to BE_MP3_MODE_JSTEREO.
                 If ConvParam.EncFormat.Channels = 2 Then
-                    LameStruct.nMode = IniManager.ReadInteger("DATA", "LameStereo", 1)
+                    LameStruct.nMode = IniManager.ReadInteger("DATA", "LameStereo", BE_MP3_MODE_JSTEREO)
                 Else
-                    LameStruct.nMode = 3
+                    LameStruct.nMode = BE_MP3_MODE_MONO
                 End If
                 LameStruct.nQuality = IniManager.ReadInteger("DATA", "LameQuality", 2)
                 LameStruct.nVBRQuality = IniManager.ReadInteger("DATA", "LameVBRQuality", 4)
@@ -733,12 +675,12 @@ ErrorHandling:
                 strErr = LangReaderRead("Err.Midi.FailedCapture")
                 GoTo ErrorHandling
             End If
-            returnValue = mciSendString("set capt samplespersec " & IniManager.ReadString("DATA", "MidiSamplingRate", CStr(44100)), "", 0, 0)
+            returnValue = mciSendString("set capt samplespersec " & IniManager.ReadString("DATA", "MidiSamplingRate", "44100"), "", 0, 0)
             If returnValue <> 0 Then
                 strErr = LangReaderRead("Err.Midi.NotSupportedRate")
                 GoTo ErrorHandling
             End If
-            returnValue = mciSendString("set capt bitspersample " & IniManager.ReadString("DATA", "MidiBitDepth", CStr(16)), "", 0, 0)
+            returnValue = mciSendString("set capt bitspersample " & IniManager.ReadString("DATA", "MidiBitDepth", "16"), "", 0, 0)
             If returnValue <> 0 Then
                 strErr = LangReaderRead("Err.Midi.NotSupportedBitDepth")
                 GoTo ErrorHandling
@@ -875,8 +817,8 @@ ErrorHandling:
 ReturnError:
         ' The worker's integer arrives here as text ("0" to "9" or "-1"). Unmatched values fall
         ' back to Err.Description.
-        Dim tmpKick1 As String = CType(ThreadArg(0), String)
-        Select Case tmpKick1
+        Dim ResultCode As String = CType(ThreadArg(0), String)
+        Select Case ResultCode
             Case "0"
                 Return ""
             Case "1"
@@ -905,15 +847,15 @@ ReturnError:
     Private Sub _RippingAVI()
         Dim strFile As String = CType(ThreadArg(0), String)
         Dim outFile As String = CType(ThreadArg(1), String)
-        Dim kick As Integer
+        Dim Result As Integer
         Try
-            kick = a2w_RipPcmWave(strFile, outFile)
+            Result = a2w_RipPcmWave(strFile, outFile)
         Catch
-            kick = -1
+            Result = -1
         End Try
         ' ReDim replaces the array, so element 0 now holds the result instead of the input path.
         ReDim ThreadArg(0)
-        ThreadArg(0) = kick
+        ThreadArg(0) = Result
     End Sub
 
     ''' <summary>
@@ -933,7 +875,7 @@ ReturnError:
         fs.Write("I"c)
         fs.Write("F"c)
         fs.Write("F"c)
-        fs.Write(CInt(FileTotalByte - 8))
+        fs.Write(FileTotalByte - 8)
         fs.Write("W"c)
         fs.Write("A"c)
         fs.Write("V"c)
@@ -942,18 +884,18 @@ ReturnError:
         fs.Write("m"c)
         fs.Write("t"c)
         fs.Write(" "c)
-        fs.Write(CInt(16))
+        fs.Write(16)
         fs.Write(CShort(1))
         fs.Write(CShort(Channels))
-        fs.Write(CInt(Samplingrate))
-        fs.Write(CInt(Samplingrate * Channels * (BitDepth \ 8)))
+        fs.Write(Samplingrate)
+        fs.Write(Samplingrate * Channels * (BitDepth \ 8))
         fs.Write(CShort(Channels * (BitDepth \ 8)))
         fs.Write(CShort(BitDepth))
         fs.Write("d"c)
         fs.Write("a"c)
         fs.Write("t"c)
         fs.Write("a"c)
-        fs.Write(CInt(FileTotalByte - 44))
+        fs.Write(FileTotalByte - 44)
         fs.Close()
         fs = Nothing
     End Sub
@@ -963,7 +905,7 @@ ReturnError:
     ''' </summary>
     Private Sub ApeProgressCallBack(ByVal Percentage_Done As Integer)
         On Error Resume Next
-        ChangeProgressSub(Percentage_Done \ 1000, &H64)
+        ChangeProgressSub(Percentage_Done \ 1000, 100)
     End Sub
     ''' <summary>
     ''' An unlisted type returns Nothing.
