@@ -14,7 +14,7 @@ Imports elveVan
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-#Region "Variables 6/9"
+#Region "Variables"
     Private WithEvents AudioConv As AudioConverterCore
     Private WithEvents AudioPlayer As AudioPlayerCore
 #End Region
