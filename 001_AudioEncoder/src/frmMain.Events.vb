@@ -1,6 +1,5 @@
 Imports System.Runtime.InteropServices
 Imports Microsoft.Win32
-Imports AudioEncoder.RCTag
 Imports System.Text
 
 

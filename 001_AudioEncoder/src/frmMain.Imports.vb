@@ -7,7 +7,7 @@ Imports System.ComponentModel
 Imports System.Windows.Forms
 Imports Microsoft.Win32
 Imports System.Threading
-Imports kzTagLib
+Imports elveVan
 Imports System.Threading.Thread
 Imports System.Timers
 Imports System.Data.SqlClient

@@ -1,5 +1,5 @@
 Imports kzDecoderCore
-Imports kzTagLib
+Imports elveVan
 
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
