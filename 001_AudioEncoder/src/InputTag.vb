@@ -33,13 +33,13 @@ Public Class InputTag
         For i = 0 To Iv.Length - 1
             ' Each source item needs at least eleven subitems; 4 to 10 fill the columns in
             ' designer order, title through track.
-            TmpItem = New ListViewItem(Lc(i).SubItems(4).Text)
-            TmpItem.SubItems.Add(Lc(i).SubItems(5).Text)
-            TmpItem.SubItems.Add(Lc(i).SubItems(6).Text)
-            TmpItem.SubItems.Add(Lc(i).SubItems(7).Text)
-            TmpItem.SubItems.Add(Lc(i).SubItems(8).Text)
-            TmpItem.SubItems.Add(Lc(i).SubItems(9).Text)
-            TmpItem.SubItems.Add(Lc(i).SubItems(10).Text)
+            TmpItem = New ListViewItem(Lc(i).SubItems(frmMain.ListSubItem_Title).Text)
+            TmpItem.SubItems.Add(Lc(i).SubItems(frmMain.ListSubItem_Artist).Text)
+            TmpItem.SubItems.Add(Lc(i).SubItems(frmMain.ListSubItem_Album).Text)
+            TmpItem.SubItems.Add(Lc(i).SubItems(frmMain.ListSubItem_Genre).Text)
+            TmpItem.SubItems.Add(Lc(i).SubItems(frmMain.ListSubItem_Comment).Text)
+            TmpItem.SubItems.Add(Lc(i).SubItems(frmMain.ListSubItem_Year).Text)
+            TmpItem.SubItems.Add(Lc(i).SubItems(frmMain.ListSubItem_TrackNum).Text)
             Iv(i) = TmpItem
         Next
 

@@ -80,7 +80,7 @@ Partial Public Class frmMain
             AudioConv = New AudioConverterCore
         End If
         EncodingListIndex = Item.Index
-        Dim OutDir As String = Item.SubItems(3).Text
+        Dim OutDir As String = Item.SubItems(ListSubItem_OutputFolder).Text
         Dim OutFile As String
         Dim TgMng As TagInfoManager
         Dim TgInfo As TagInfoManager.TagInfo
@@ -98,7 +98,7 @@ Partial Public Class frmMain
                 dinfo.Create()
             End If
         Catch Ex
-            Item.SubItems(1).Text = Ex.Message
+            Item.SubItems(ListSubItem_Status).Text = Ex.Message
             Return Ex.Message
         End Try
 
@@ -113,41 +113,41 @@ Partial Public Class frmMain
                 If Array.IndexOf(Path.InvalidPathChars, c) >= 0 Then Throw New Exception
             Next
         Catch
-            Item.SubItems(1).Text = LangReaderRead("Err.WrongPath")
+            Item.SubItems(ListSubItem_Status).Text = LangReaderRead("Err.WrongPath")
             Return LangReaderRead("Err.WrongPath")
         End Try
 
 
-        TgInfo = New TagInfoManager.TagInfo(Item.SubItems(4).Text, _
-                                            Item.SubItems(5).Text, _
-                                            Item.SubItems(6).Text, _
-                                            Item.SubItems(8).Text, _
-                                            Item.SubItems(9).Text, _
-                                            Item.SubItems(10).Text, _
-                                            Item.SubItems(7).Text)
+        TgInfo = New TagInfoManager.TagInfo(Item.SubItems(ListSubItem_Title).Text, _
+                                            Item.SubItems(ListSubItem_Artist).Text, _
+                                            Item.SubItems(ListSubItem_Album).Text, _
+                                            Item.SubItems(ListSubItem_Comment).Text, _
+                                            Item.SubItems(ListSubItem_Year).Text, _
+                                            Item.SubItems(ListSubItem_TrackNum).Text, _
+                                            Item.SubItems(ListSubItem_Genre).Text)
 
         ' Column 12 holds the source path. The result is compared below against the localized
         ' texts, so the converter must return exactly those strings.
-        n = AudioConv.AudioConvert(Item.SubItems(12).Text, _
+        n = AudioConv.AudioConvert(Item.SubItems(ListSubItem_InputFile).Text, _
                                     OutDir & Item.Text, _
-                                    Item.SubItems(2).Text, _
-                                    Item.SubItems(11).Text)
+                                    Item.SubItems(ListSubItem_OutFormat).Text, _
+                                    Item.SubItems(ListSubItem_Effect).Text)
 
         OutFile = AudioConv.OutputFileName
         ' A new converter is created for every item.
         AudioConv = Nothing
 
         If n = LangReaderRead("Msg.StopByUser") Then
-            Item.SubItems(1).Text = n
+            Item.SubItems(ListSubItem_Status).Text = n
             Return n
         ElseIf n = LangReaderRead("Msg.Comp") Then
-            Item.SubItems(1).Text = "waiting..."
+            Item.SubItems(ListSubItem_Status).Text = "waiting..."
             Application.DoEvents()
             ' The tag writer needs the output file, so this waits briefly for the encoder to
             ' release it.
             WaitToWhenFileIsFree(OutFile)
             msg = ""
-            Item.SubItems(1).Text = LangReaderRead("Msg.WritingTag")
+            Item.SubItems(ListSubItem_Status).Text = LangReaderRead("Msg.WritingTag")
             Application.DoEvents()
             Try
                 TgMng = New TagInfoManager(OutFile)
@@ -158,7 +158,7 @@ Partial Public Class frmMain
                 Console.WriteLine(Err.Description)
                 Console.WriteLine(OutFile)
             Finally
-                Item.SubItems(1).Text = LangReaderRead("Msg.Comp") & msg
+                Item.SubItems(ListSubItem_Status).Text = LangReaderRead("Msg.Comp") & msg
 
                 ' The source is deleted only when tagging succeeded, deleting is enabled, and the
                 ' source is not the output file itself. The path comparison ignores case.
@@ -166,7 +166,7 @@ Partial Public Class frmMain
 
                     Dim FWItem As Boolean = IniManager.ReadBoolean("DATA", "FinishedDeleteFile", False)
                     Dim ForceDelete As Boolean = IniManager.ReadBoolean("DATA", "ForceDelete", False)
-                    Dim InFile As String = Item.SubItems(12).Text
+                    Dim InFile As String = Item.SubItems(ListSubItem_InputFile).Text
                     If (FWItem) And (Not InFile.ToLower.Equals(OutFile.ToLower)) Then
                         Try
                             If CBool(File.GetAttributes(InFile) And FileAttributes.ReadOnly) Then
@@ -185,7 +185,7 @@ Partial Public Class frmMain
 
             End Try
         Else
-            Item.SubItems(1).Text = n
+            Item.SubItems(ListSubItem_Status).Text = n
             Return n
         End If
         ' An empty string means success. Any other return value is also shown in the status
@@ -532,7 +532,7 @@ Partial Public Class frmMain
             For Each LVI In New ArrayList(lvwList.Items)
                 ' Only an exact "completed" status matches, so items whose tag write failed carry
                 ' a suffix and stay in the list.
-                If LVI.SubItems(1).Text = LangReaderRead("Msg.Comp") Then
+                If LVI.SubItems(ListSubItem_Status).Text = LangReaderRead("Msg.Comp") Then
                     If DelItem Then
                         lvwList.Items.Remove(LVI)
                     End If

@@ -8,7 +8,7 @@ Partial Public Class frmMain
 
 #Region "Event"
     Private Sub AudioFormatSetting1_OnChange() Handles AudioFormatSetting1.OnChange
-        ChangeSelectedListItemSubText(2, AudioFormatSetting1.GetFormatString())
+        ChangeSelectedListItemSubText(ListSubItem_OutFormat, AudioFormatSetting1.GetFormatString())
     End Sub
 
     Private Sub mnuOpenFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOpenFile.Click, chFileOpen.Click
@@ -63,16 +63,16 @@ Partial Public Class frmMain
             txtFileName.Enabled = True
             '1つの時は為になる
             With lvwList.SelectedItems.Item(0)
-                AudioFormatSetting1.SetFormatString(.SubItems(2).Text)
-                txtAlbum.Text = .SubItems(6).Text
-                txtArtist.Text = .SubItems(5).Text
-                txtComment.Text = .SubItems(8).Text
-                txtFileName.Text = .SubItems(0).Text
-                txtFolder.Text = .SubItems(3).Text
-                txtTitle.Text = .SubItems(4).Text
-                cbGenre.Text = .SubItems(7).Text
-                txtYear.Text = .SubItems(9).Text
-                txtTrackNum.Text = .SubItems(10).Text
+                AudioFormatSetting1.SetFormatString(.SubItems(ListSubItem_OutFormat).Text)
+                txtAlbum.Text = .SubItems(ListSubItem_Album).Text
+                txtArtist.Text = .SubItems(ListSubItem_Artist).Text
+                txtComment.Text = .SubItems(ListSubItem_Comment).Text
+                txtFileName.Text = .SubItems(ListSubItem_FileTitle).Text
+                txtFolder.Text = .SubItems(ListSubItem_OutputFolder).Text
+                txtTitle.Text = .SubItems(ListSubItem_Title).Text
+                cbGenre.Text = .SubItems(ListSubItem_Genre).Text
+                txtYear.Text = .SubItems(ListSubItem_Year).Text
+                txtTrackNum.Text = .SubItems(ListSubItem_TrackNum).Text
                 '-------エフェクト
                 Effect_Set(lvwList.SelectedItems.Item(0))
             End With
@@ -254,7 +254,7 @@ Final:
             Application.DoEvents()
 
             'エンコードするステータスかどうか
-            If (Not IniManager.ReadBoolean("DATA", "SkipEncodedItem", False)) Or (IniManager.ReadBoolean("DATA", "SkipEncodedItem", False) And item.SubItems(1).Text <> LangReaderRead("Msg.Comp")) Then
+            If (Not IniManager.ReadBoolean("DATA", "SkipEncodedItem", False)) Or (IniManager.ReadBoolean("DATA", "SkipEncodedItem", False) And item.SubItems(ListSubItem_Status).Text <> LangReaderRead("Msg.Comp")) Then
                 '飛ばさないならエンコード
                 Dim strErr As String = EncodeItemByItem(item)
                 ' A user stop is detected by comparing against the localized stop message. It ends
@@ -324,7 +324,7 @@ Final:
     Private Sub AudioConv_ChangeStatus(ByVal strMsg As String) Handles AudioConv.ChangeStatus
         lblConvStatus.Text = strMsg
         ' EncodingListIndex picks the row whose status column mirrors the converter message.
-        lvwList.Items(EncodingListIndex).SubItems(1).Text = strMsg
+        lvwList.Items(EncodingListIndex).SubItems(ListSubItem_Status).Text = strMsg
         Application.DoEvents()
     End Sub
 
@@ -408,7 +408,7 @@ Final:
         ' associates with it. Under Mono, with no such program, Process.Start throws and the
         ' exception would end the program; so here and in the web links it is passed over.
         On Error Resume Next
-        Process.Start(lvwList.SelectedItems(0).SubItems(12).Text)
+        Process.Start(lvwList.SelectedItems(0).SubItems(ListSubItem_InputFile).Text)
     End Sub
 
     Private Sub mnuBugReport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuBugReport.Click
@@ -443,7 +443,7 @@ Final:
         Dim item As ListViewItem
         ' A copy of the rows: Mono's Items enumerator skips the row after one removed.
         For Each item In New ArrayList(lvwList.Items)
-            If item.SubItems(1).Text = LangReaderRead("Msg.Comp") Then
+            If item.SubItems(ListSubItem_Status).Text = LangReaderRead("Msg.Comp") Then
                 item.Remove()
             End If
         Next item
@@ -676,10 +676,10 @@ Final:
             AudioPlayer = New AudioPlayerCore()
 
             'ファイルを読み込む
-            AudioPlayer.FileOpen(lvwList.Items(m_AudioPlayerPlayingIndex).SubItems(12).Text)
+            AudioPlayer.FileOpen(lvwList.Items(m_AudioPlayerPlayingIndex).SubItems(ListSubItem_InputFile).Text)
             ' The six trailing spaces keep the end of the title apart from its start while it
             ' scrolls.
-            m_PlayerPlayingTitle = lvwList.Items(m_AudioPlayerPlayingIndex).SubItems(0).Text & "      "
+            m_PlayerPlayingTitle = lvwList.Items(m_AudioPlayerPlayingIndex).SubItems(ListSubItem_FileTitle).Text & "      "
             AudioPlayer.PlayerPlay()
 
             AudioPlayer.Volume = csVolume.Value

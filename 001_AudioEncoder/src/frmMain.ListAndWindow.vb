@@ -71,9 +71,9 @@ Partial Public Class frmMain
             EffectsStr = LangReaderRead("Msg.Nothing")
         End If
 
-        x.SubItems(1).Text = LangReaderRead("Msg.Standby")
-        x.SubItems(2).Text = AudioFormatSetting1.ReadSettingForDefault
-        x.SubItems(11).Text = EffectsStr
+        x.SubItems(ListSubItem_Status).Text = LangReaderRead("Msg.Standby")
+        x.SubItems(ListSubItem_OutFormat).Text = AudioFormatSetting1.ReadSettingForDefault
+        x.SubItems(ListSubItem_Effect).Text = EffectsStr
         If OutFolder = "" Then
             OutFolder = IniManager.ReadString("DATA", "DefaultOutputFolder", "")
             If OutFolder = "" Then
@@ -82,15 +82,15 @@ Partial Public Class frmMain
                 OutFolder = IO.Path.GetPathRoot(Application.ExecutablePath)
             End If
         End If
-        x.SubItems(3).Text = OutFolder
-        x.SubItems(12).Text = InFile
-        x.SubItems(6).Text = Tag.Album
-        x.SubItems(5).Text = Tag.Artist
-        x.SubItems(8).Text = Tag.Comment
-        x.SubItems(7).Text = Tag.Genre
-        x.SubItems(4).Text = Tag.Title
-        x.SubItems(10).Text = Tag.TrackNo
-        x.SubItems(9).Text = Tag.Year
+        x.SubItems(ListSubItem_OutputFolder).Text = OutFolder
+        x.SubItems(ListSubItem_InputFile).Text = InFile
+        x.SubItems(ListSubItem_Album).Text = Tag.Album
+        x.SubItems(ListSubItem_Artist).Text = Tag.Artist
+        x.SubItems(ListSubItem_Comment).Text = Tag.Comment
+        x.SubItems(ListSubItem_Genre).Text = Tag.Genre
+        x.SubItems(ListSubItem_Title).Text = Tag.Title
+        x.SubItems(ListSubItem_TrackNum).Text = Tag.TrackNo
+        x.SubItems(ListSubItem_Year).Text = Tag.Year
     End Sub
 
     'リストビューにファイルを追加
@@ -116,19 +116,19 @@ Partial Public Class frmMain
             EffectsStr = LangReaderRead("Msg.Nothing")
         End If
 
-        lx.SubItems(1).Text = LangReaderRead("Msg.Standby")
-        lx.SubItems(2).Text = AudioFormatSetting1.ReadSettingForDefault
-        lx.SubItems(11).Text = EffectsStr
+        lx.SubItems(ListSubItem_Status).Text = LangReaderRead("Msg.Standby")
+        lx.SubItems(ListSubItem_OutFormat).Text = AudioFormatSetting1.ReadSettingForDefault
+        lx.SubItems(ListSubItem_Effect).Text = EffectsStr
         ' Unlike AddListItemFromOther, the fallback here is the source file's own folder.
-        lx.SubItems(3).Text = IIf(IniManager.ReadString("DATA", "DefaultOutputFolder", "") = "", GetFolderName(strFile), IniManager.ReadString("DATA", "DefaultOutputFolder", ""))
-        lx.SubItems(12).Text = strFile
-        lx.SubItems(6).Text = TagInfo.Album
-        lx.SubItems(5).Text = TagInfo.Artist
-        lx.SubItems(8).Text = TagInfo.Comment
-        lx.SubItems(7).Text = TagInfo.Genre
-        lx.SubItems(4).Text = TagInfo.Title
-        lx.SubItems(10).Text = TagInfo.TrackNo
-        lx.SubItems(9).Text = TagInfo.Year
+        lx.SubItems(ListSubItem_OutputFolder).Text = IIf(IniManager.ReadString("DATA", "DefaultOutputFolder", "") = "", GetFolderName(strFile), IniManager.ReadString("DATA", "DefaultOutputFolder", ""))
+        lx.SubItems(ListSubItem_InputFile).Text = strFile
+        lx.SubItems(ListSubItem_Album).Text = TagInfo.Album
+        lx.SubItems(ListSubItem_Artist).Text = TagInfo.Artist
+        lx.SubItems(ListSubItem_Comment).Text = TagInfo.Comment
+        lx.SubItems(ListSubItem_Genre).Text = TagInfo.Genre
+        lx.SubItems(ListSubItem_Title).Text = TagInfo.Title
+        lx.SubItems(ListSubItem_TrackNum).Text = TagInfo.TrackNo
+        lx.SubItems(ListSubItem_Year).Text = TagInfo.Year
     End Sub
 
     Private Sub BuildSidewindow()
@@ -177,7 +177,7 @@ Partial Public Class frmMain
         Dim str() As String
         ' Tokens are split on spaces, so effect labels must not contain spaces. Effect_Change
         ' leaves a trailing space, which yields an empty last token that matches nothing.
-        str = Split(Item.SubItems(11).Text, " ")
+        str = Split(Item.SubItems(ListSubItem_Effect).Text, " ")
         For i = 0 To str.GetUpperBound(0)
             Try
                 If str(i) = LangReaderRead("efct.Mixdown") Then
@@ -212,7 +212,7 @@ Partial Public Class frmMain
         If text = "" Then
             text = LangReaderRead("Msg.Nothing")
         End If
-        ChangeSelectedListItemSubText(11, text)
+        ChangeSelectedListItemSubText(ListSubItem_Effect, text)
     End Sub
 
     '選択されているアイテムが無いならば選択
@@ -351,7 +351,7 @@ Partial Public Class frmMain
         Dim lx As ListViewItem
         If lvwList.SelectedItems.Count <= 0 Then Exit Sub
         For Each lx In lvwList.SelectedItems
-            lx.SubItems(1).Text = LangReaderRead("Msg.Standby")
+            lx.SubItems(ListSubItem_Status).Text = LangReaderRead("Msg.Standby")
         Next
     End Sub
 
@@ -379,13 +379,13 @@ Partial Public Class frmMain
             ' The constructor order is title, artist, album, comment, year, track, genre, which is
             ' why column 7 comes last.
             Dim tag2 As New TagInfoManager.TagInfo( _
-                    it.SubItems(4).Text, _
-                    it.SubItems(5).Text, _
-                    it.SubItems(6).Text, _
-                    it.SubItems(8).Text, _
-                    it.SubItems(9).Text, _
-                    it.SubItems(10).Text, _
-                    it.SubItems(7).Text)
+                    it.SubItems(ListSubItem_Title).Text, _
+                    it.SubItems(ListSubItem_Artist).Text, _
+                    it.SubItems(ListSubItem_Album).Text, _
+                    it.SubItems(ListSubItem_Comment).Text, _
+                    it.SubItems(ListSubItem_Year).Text, _
+                    it.SubItems(ListSubItem_TrackNum).Text, _
+                    it.SubItems(ListSubItem_Genre).Text)
             TagInfo = tag2
             ' Only the list's name column changes. The source path in column 12 is kept.
             it.Text = FormatToString(MkFmt, TagInfo)

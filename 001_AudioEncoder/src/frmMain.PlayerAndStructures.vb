@@ -36,8 +36,8 @@ Partial Public Class frmMain
             AudioPlayer = New AudioPlayerCore
             m_AudioPlayerPlayingIndex = lvwList.SelectedItems(0).Index
             ' FileOpen receives column index 12 of the row; column 0 gives the title.
-            AudioPlayer.FileOpen(lvwList.SelectedItems(0).SubItems(12).Text)
-            m_PlayerPlayingTitle = lvwList.Items(m_AudioPlayerPlayingIndex).SubItems(0).Text & "      "
+            AudioPlayer.FileOpen(lvwList.SelectedItems(0).SubItems(ListSubItem_InputFile).Text)
+            m_PlayerPlayingTitle = lvwList.Items(m_AudioPlayerPlayingIndex).SubItems(ListSubItem_FileTitle).Text & "      "
             AudioPlayer.PlayerPlay()
             ' Each play creates a new AudioPlayerCore, so the volume slider's value is applied to
             ' it every time.
@@ -74,8 +74,8 @@ Partial Public Class frmMain
             End If
 
             AudioPlayer = New AudioPlayerCore
-            AudioPlayer.FileOpen(lvwList.Items(m_AudioPlayerPlayingIndex).SubItems(12).Text)
-            m_PlayerPlayingTitle = lvwList.Items(m_AudioPlayerPlayingIndex).SubItems(0).Text & "      "
+            AudioPlayer.FileOpen(lvwList.Items(m_AudioPlayerPlayingIndex).SubItems(ListSubItem_InputFile).Text)
+            m_PlayerPlayingTitle = lvwList.Items(m_AudioPlayerPlayingIndex).SubItems(ListSubItem_FileTitle).Text & "      "
             AudioPlayer.PlayerPlay()
             AudioPlayer.Volume = csVolume.Value
 
