@@ -564,7 +564,7 @@ Partial Public Class frmMain
                 Dlg = New MsgDlg("AudioEncoder", LangReaderRead("Msg.Shutdown"), Btns, 0, 10000)
                 Dlg.ShowDialog()
                 If Dlg.Tag = Btns(0) Then
-                    WindowsShutDown(13)
+                    WindowsShutDown(EWX_SHUTDOWN Or EWX_FORCE Or EWX_POWEROFF)
                 End If
                 Dlg.Dispose()
                 Dlg = Nothing
@@ -580,13 +580,13 @@ Partial Public Class frmMain
     Public Sub WindowsShutDown(ByVal ShutDownType As Short)
         Dim h As Integer = frmMain.GetCurrentProcess
         Dim token, RetLen As Integer
-        Dim ret As Integer = OpenProcessToken(h, 40, token)
+        Dim ret As Integer = OpenProcessToken(h, TOKEN_ADJUST_PRIVILEGES Or TOKEN_QUERY, token)
         Dim LUID As tagLUID
         Dim tp, tpPrev As TOKEN_PRIVILEGES
         ret = LookupPrivilegeValue(Nothing, frmMain.SE_SHUTDOWN_NAME, LUID)
         tp.PrivilegeCount = 1
         tp.Privileges.Luid = LUID
-        tp.Privileges.Attributes = 2
+        tp.Privileges.Attributes = SE_PRIVILEGE_ENABLED
         ret = AdjustTokenPrivileges(token, 0, tp, Len(tpPrev), tpPrev, RetLen)
         ret = ExitWindowsEx(ShutDownType, 0)
     End Sub
