@@ -24,7 +24,7 @@ Public Class CDDBDialog
 
 #Region " Form Events"
 
-    Private Sub QueryList_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub CDDBDialog_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Me.Show()
         Application.DoEvents()
