@@ -155,7 +155,7 @@ Public Class CDDBDialog
     End Sub
 
     Private Sub ListBox1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles ListBox1.KeyDown
-        If e.KeyCode = Keys.Enter Or e.KeyCode = Keys.Enter Then
+        If e.KeyCode = Keys.Enter Then
             btnOK_Click(Me.btnOK, Nothing)
         End If
     End Sub
