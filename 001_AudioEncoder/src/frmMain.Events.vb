@@ -194,7 +194,7 @@ Final:
             Dim strSelected As String = dlg.Selected.ToString
             dlg = Nothing
             ReDim strAllFiles(0)
-            ScanDirectly(strSelected, bolSubDir, strAllFiles)
+            ScanDirectory(strSelected, bolSubDir, strAllFiles)
             Me.Text = strOldTitle
 
             OpenFileNames(strAllFiles)
@@ -359,15 +359,15 @@ Final:
                         'フォルダの中にまだフォルダがあれば確認用
                         If DirInfo.GetDirectories.Length = 0 Then
                             '全てのファイル！
-                            ScanDirectly(fil, False, strTmpArray)
+                            ScanDirectory(fil, False, strTmpArray)
                         Else
                             'フォルダがある
                             'サブフォルダも追加するかどうか
                             If MessageBox.Show(LangReaderRead("Msg.SearchSubDir") & " (" & fil & ")", "", MessageBoxButtons.YesNo, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1, MessageBoxOptions.ServiceNotification) = Windows.Forms.DialogResult.Yes Then
                                 'サブフォルダも追加する場合
-                                ScanDirectly(fil, True, strTmpArray)
+                                ScanDirectory(fil, True, strTmpArray)
                             Else
-                                ScanDirectly(fil, False, strTmpArray)
+                                ScanDirectory(fil, False, strTmpArray)
                             End If
                         End If
                     End If

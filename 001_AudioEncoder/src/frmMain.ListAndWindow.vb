@@ -10,7 +10,7 @@ Partial Public Class frmMain
 #Region "Code Modules"
 
     'フォルダのパスからファイルを集める
-    Private Sub ScanDirectly(ByVal DirPath As String, ByVal ScanSubDir As Boolean, ByRef aryFiles() As String)
+    Private Sub ScanDirectory(ByVal DirPath As String, ByVal ScanSubDir As Boolean, ByRef aryFiles() As String)
         ' Extensions in SupportFileExt are space-separated and matched against the lowercased text
         ' after the last dot.
         Dim x = Split(SupportFileExt, " ")
@@ -34,7 +34,7 @@ Partial Public Class frmMain
             End If
             If ScanSubDir Then
                 For i = 0 To di.GetDirectories.GetUpperBound(0)
-                    ScanDirectly(DirectCast(di.GetDirectories.GetValue(i), System.IO.DirectoryInfo).FullName, ScanSubDir, aryFiles)
+                    ScanDirectory(DirectCast(di.GetDirectories.GetValue(i), System.IO.DirectoryInfo).FullName, ScanSubDir, aryFiles)
                 Next i
             End If
         Catch
