@@ -156,7 +156,7 @@ Public Class Options
 
         ' Runs after every write so the owner reloads the values just saved. The owner must be a
         ' frmMain.
-        CType(Owner, frmMain).IniDataRoad()
+        CType(Owner, frmMain).IniDataLoad()
 
     End Sub
 

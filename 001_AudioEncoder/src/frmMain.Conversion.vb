@@ -423,7 +423,7 @@ Partial Public Class frmMain
         Return String.Join("", SplitsReplaced)
     End Function
 
-    Public Sub IniDataRoad()
+    Public Sub IniDataLoad()
         lvwList.BackColor = Color.FromArgb(IniManager.ReadInteger("DATA", "ListBgColor", Color.White.ToArgb))
         lvwList.ForeColor = Color.FromArgb(IniManager.ReadInteger("DATA", "ListForeColor", Color.Black.ToArgb))
         pnlBody.BackColor = Color.FromArgb(IniManager.ReadInteger("DATA", "SideBgColor", -7091713))

@@ -448,7 +448,7 @@ Partial Public Class frmMain
             .Add(LangReaderRead("frmMain.lvwList.Source"), IniManager.ReadInteger("MainWindow", "ListColums12", 60), HorizontalAlignment.Left)
         End With
 
-        IniDataRoad()
+        IniDataLoad()
         Dim Fi As New System.IO.FileInfo(GetFolderName(Application.ExecutablePath) & "EncodeList.dat")
         ' If this file exists at startup, the last run did not remove it. It is offered for
         ' restore and then deleted either way.

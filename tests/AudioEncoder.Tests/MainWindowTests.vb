@@ -28,7 +28,7 @@ Public Class MainWindowTests
     Public Sub SavedOptionsAreAppliedToTheList()
         Dim f As frmMain = AppSetup.MainForm()
         IniManager.Write("DATA", "ListBgColor", Color.Yellow.ToArgb())
-        f.IniDataRoad()
+        f.IniDataLoad()
         Assert.Equal(Color.Yellow.ToArgb(), f.lvwList.BackColor.ToArgb())
         IniManager.Write("DATA", "ListBgColor", Color.White.ToArgb())
     End Sub
