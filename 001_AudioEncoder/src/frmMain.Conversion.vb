@@ -326,10 +326,9 @@ Partial Public Class frmMain
             FilePut(n, System.Text.Encoding.Default.GetBytes(s), LOF(n) + 1)
         Next
 
-        Dim s2() As Integer = {n}
         ' The VB file handle must be closed before the FileStream reopens the file to hash and
         ' append to it.
-        FileClose(s2)
+        FileClose(n)
 
         Dim SHA1 As New SHA1Managed
 
@@ -456,9 +455,7 @@ Partial Public Class frmMain
             Try
                 FileOpen(n, Path, OpenMode.Binary, OpenAccess.ReadWrite, OpenShare.LockReadWrite)
             Catch
-                Dim s(0) As Integer
-                s(0) = n
-                FileClose(s)
+                FileClose(n)
                 n = -1
             End Try
             If n >= 0 Then Exit Do
@@ -467,9 +464,7 @@ Partial Public Class frmMain
             i += 1
         Loop While i <= 10
         If n >= 0 Then
-            Dim s(0) As Integer
-            s(0) = n
-            FileClose(s)
+            FileClose(n)
         End If
     End Sub
 

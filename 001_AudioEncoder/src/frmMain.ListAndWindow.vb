@@ -378,7 +378,7 @@ Partial Public Class frmMain
         For Each it In lvwList.SelectedItems
             ' The constructor order is title, artist, album, comment, year, track, genre, which is
             ' why column 7 comes last.
-            Dim tag2 As New TagInfoManager.TagInfo( _
+            TagInfo = New TagInfoManager.TagInfo( _
                     it.SubItems(ListSubItem_Title).Text, _
                     it.SubItems(ListSubItem_Artist).Text, _
                     it.SubItems(ListSubItem_Album).Text, _
@@ -386,7 +386,6 @@ Partial Public Class frmMain
                     it.SubItems(ListSubItem_Year).Text, _
                     it.SubItems(ListSubItem_TrackNum).Text, _
                     it.SubItems(ListSubItem_Genre).Text)
-            TagInfo = tag2
             ' Only the list's name column changes. The source path in column 12 is kept.
             it.Text = FormatToString(MkFmt, TagInfo)
         Next
