@@ -145,7 +145,7 @@ Public Class CD
             kzAkRip_GetDiskID(p_handle, diskID(0), diskID(1), diskID(2), diskID(3))
             ' The four ID bytes are read in host byte order, e.g. 01 02 03 04 on x86 gives
             ' "04030201" (hex, padded to the 8 digits of a disc ID).
-            p_DiskID = Convert.ToInt64(BitConverter.ToUInt32(diskID, 0)).ToString("X8")
+            p_DiskID = BitConverter.ToUInt32(diskID, 0).ToString("X8")
 
             Dim c As Integer = kzAkRip_GetTrackNum(p_handle)
             If c > 0 Then
@@ -160,7 +160,7 @@ Public Class CD
                     time2 = (kzAkRip_GetTrackAdrs(p_handle, i) - kzAkRip_GetTrackAdrs(p_handle, i - 1)) \ 75
                     time1 = time2 \ 60
                     time2 = time2 Mod 60
-                    item.SubItems.Add(time1 & ":" & CInt(time2).ToString.PadLeft(2, "0"))
+                    item.SubItems.Add(time1 & ":" & time2.ToString.PadLeft(2, "0"))
                     TrackList.Items.Add(item)
                 Next i
             Else
@@ -272,8 +272,7 @@ Public Class CD
                             TrackList.Items. _
                             Item(i).Text = cdinfo.TrackTitles(i)
                         Next i
-                        Dim emptyCDDBInfo As New CDDBClass.CDDetailedInfo
-                        cdinfo = emptyCDDBInfo
+                        cdinfo = New CDDBClass.CDDetailedInfo
 
                     End If
                 Finally
