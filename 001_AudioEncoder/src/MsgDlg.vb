@@ -36,7 +36,7 @@ Public Class MsgDlg
             Panel1.Controls.Add(btn)
             btn.Text = Button(i)
             Dim g As Graphics = Me.CreateGraphics
-            btn.Width = CSng(g.MeasureString(Button(i), Me.Font).Width + 16)
+            btn.Width = g.MeasureString(Button(i), Me.Font).Width + 16
             g.Dispose()
             btn.Height = Me.FontHeight + 16
             btn.Top = 0
@@ -58,7 +58,7 @@ Public Class MsgDlg
 
         ' The message wraps within 600 pixels; the width adds 20 and is never under 320.
         Dim g As Graphics = Me.CreateGraphics
-        Dim w As Integer = CSng(g.MeasureString(mMsg, Me.Font, New System.Drawing.SizeF(600, 480)).Width + 20)
+        Dim w As Integer = g.MeasureString(mMsg, Me.Font, New System.Drawing.SizeF(600, 480)).Width + 20
         g.Dispose()
 
         If w < 320 Then

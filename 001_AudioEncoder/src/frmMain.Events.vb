@@ -279,7 +279,7 @@ Final:
         ' event.
         On Error Resume Next
         '今何パーセント?
-        intNow = Int(CDbl(intValue / intMax) * 100)
+        intNow = Int(intValue / intMax * 100)
         '表示
         lblConvStatus.Text = AudioConv.ConvertingStatus & " (" & intNow.ToString & "%)"
         pbConvProg.Value = intNow
