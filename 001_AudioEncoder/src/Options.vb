@@ -213,7 +213,7 @@ Public Class Options
     ''' Not joined to TextChanged: under Mono, reading Value while digits are typed re-validates the
     ''' box and scrambles the typing.
     ''' </summary>
-    Private Sub nupMidiStartWait_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nupMidiStartWait.ValueChanged, nupNormalize.ValueChanged, nupMidiEndWait.ValueChanged, _
+    Private Sub NumericUpDown_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nupMidiStartWait.ValueChanged, nupNormalize.ValueChanged, nupMidiEndWait.ValueChanged, _
                                             nupAlignment.ValueChanged, nupFrames.ValueChanged
         Dim nup As NumericUpDown = CType(sender, NumericUpDown)
 
