@@ -123,7 +123,7 @@ Final:
     ''' This handles TextChanged, so typed digits update the effect before the control commits its
     ''' value.
     ''' </summary>
-    Private Sub udNormalize_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles udNormalize.TextChanged
+    Private Sub udNormalize_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles udNormalize.TextChanged
         Effect_Change()
     End Sub
 
