@@ -24,7 +24,7 @@ Public Class CDDBDialog
 
 #Region " Form Events"
 
-    Private Sub QueryList_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub CDDBDialog_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Me.Show()
         Application.DoEvents()
@@ -155,7 +155,7 @@ Public Class CDDBDialog
     End Sub
 
     Private Sub ListBox1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles ListBox1.KeyDown
-        If e.KeyCode = Keys.Enter Or e.KeyCode = Keys.Enter Then
+        If e.KeyCode = Keys.Enter Then
             btnOK_Click(Me.btnOK, Nothing)
         End If
     End Sub

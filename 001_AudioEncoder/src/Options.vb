@@ -156,16 +156,16 @@ Public Class Options
 
         ' Runs after every write so the owner reloads the values just saved. The owner must be a
         ' frmMain.
-        CType(Owner, frmMain).IniDataRoad()
+        CType(Owner, frmMain).IniDataLoad()
 
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click
+    Private Sub btnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click
         Me.Close()
 
     End Sub
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBrowse2.Click
+    Private Sub btnBrowse2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBrowse2.Click
         Dim OpenFileDialog As New OpenFileDialog
         OpenFileDialog.Filter = "Application (*.exe)|*.exe"
 
@@ -194,7 +194,7 @@ Public Class Options
 
     End Sub
 
-    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBrowse.Click
+    Private Sub btnBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBrowse.Click
         Dim DirDlg As New DirectoryDialog
 
         If DirDlg.ShowDialog(Me) = DialogResult.OK Then
@@ -213,7 +213,7 @@ Public Class Options
     ''' Not joined to TextChanged: under Mono, reading Value while digits are typed re-validates the
     ''' box and scrambles the typing.
     ''' </summary>
-    Private Sub nupMidiStartWait_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nupMidiStartWait.ValueChanged, nupNormalize.ValueChanged, nupMidiEndWait.ValueChanged, _
+    Private Sub NumericUpDown_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nupMidiStartWait.ValueChanged, nupNormalize.ValueChanged, nupMidiEndWait.ValueChanged, _
                                             nupAlignment.ValueChanged, nupFrames.ValueChanged
         Dim nup As NumericUpDown = CType(sender, NumericUpDown)
 
