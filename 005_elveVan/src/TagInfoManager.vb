@@ -647,7 +647,7 @@ EndRead:
     'ApeTag
     Public Function ReadApeTag() As TagInfo
         Dim ApeHandle As IntPtr
-        Dim vcn As String() = {"Album", "Artist", "Comment", "Genre", "Title", "Track", "Year"}
+        Dim ApeFields As String() = {"Album", "Artist", "Comment", "Genre", "Title", "Track", "Year"}
         Dim ValuePtr As IntPtr
         Dim ValueSize As Integer
         Dim RetVal As TagInfo
@@ -655,28 +655,28 @@ EndRead:
         ' after a failed Init.
         Try
             If kzAPE_TagReaderInit(ApeHandle, FileName) Then Return Nothing
-            For a = 0 To vcn.GetUpperBound(0)
-                If kzAPE_TagReaderReadTag(ApeHandle, vcn(a), ValuePtr, ValueSize) = 0 Then
-                    vcn(a) = ""
+            For a = 0 To ApeFields.GetUpperBound(0)
+                If kzAPE_TagReaderReadTag(ApeHandle, ApeFields(a), ValuePtr, ValueSize) = 0 Then
+                    ApeFields(a) = ""
                     If ValueSize > 0 Then
                         Dim ValueBytes(ValueSize - 1) As Byte
                         System.Runtime.InteropServices.Marshal.Copy(ValuePtr, ValueBytes, 0, ValueSize)
                         ' APE values are decoded with the system ANSI code page, not with the
                         ' UTF-8 used for Vorbis and FLAC.
-                        vcn(a) = System.Text.Encoding.Default.GetString(ValueBytes)
+                        ApeFields(a) = System.Text.Encoding.Default.GetString(ValueBytes)
                     End If
                 Else
-                    vcn(a) = ""
+                    ApeFields(a) = ""
                 End If
             Next
 
-            RetVal.Album = vcn(0)
-            RetVal.Artist = vcn(1)
-            RetVal.Comment = vcn(2)
-            RetVal.Genre = vcn(3)
-            RetVal.Title = vcn(4)
-            RetVal.TrackNo = vcn(5)
-            RetVal.Year = vcn(6)
+            RetVal.Album = ApeFields(0)
+            RetVal.Artist = ApeFields(1)
+            RetVal.Comment = ApeFields(2)
+            RetVal.Genre = ApeFields(3)
+            RetVal.Title = ApeFields(4)
+            RetVal.TrackNo = ApeFields(5)
+            RetVal.Year = ApeFields(6)
         Finally
             kzAPE_FreePointer(ValuePtr)
             kzAPE_TagReaderClose(ApeHandle)
@@ -703,7 +703,7 @@ EndRead:
         Dim Reader As New BinaryReader(FI.OpenRead)
         Dim ChunkData() As Byte
         ' FF 03 is the MIDI meta event for a sequence or track name.
-        Dim TitleLenArray() As Byte = {&HFF, &H3}
+        Dim TrackNameEvent() As Byte = {&HFF, &H3}
         ChunkData = Reader.ReadBytes(Reader.BaseStream.Length)
         Reader.Close()
         Reader = Nothing
@@ -712,7 +712,7 @@ EndRead:
         Dim MTrkPoint As Integer = ByteArraySearch(ChunkData, System.Text.Encoding.Default.GetBytes("MTrk"), 0)
         Dim ChunkHead As Integer = -1
         If MTrkPoint >= 0 Then
-            ChunkHead = ByteArraySearch(ChunkData, TitleLenArray, MTrkPoint)
+            ChunkHead = ByteArraySearch(ChunkData, TrackNameEvent, MTrkPoint)
         End If
         Dim RetTag As TagInfo
         If ChunkHead > 0 AndAlso ChunkHead + 2 < ChunkData.Length Then
