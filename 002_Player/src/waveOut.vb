@@ -162,7 +162,7 @@ Public Class waveOut
     ''' <summary>
     ''' The default of -1 equals WAVE_MAPPER.
     ''' </summary>
-    Public DeviceID As Integer = -1
+    Public DeviceID As Integer = WAVE_MAPPER
 
 
     Private m_DeviceHandle As IntPtr
@@ -406,7 +406,7 @@ Public Class waveOut
 
             ' This is true whenever the position query succeeds on an open handle, including while
             ' paused.
-            Return (waveOutGetPosition(m_DeviceHandle, Position, Marshal.SizeOf(Position)) = 0)
+            Return (waveOutGetPosition(m_DeviceHandle, Position, Marshal.SizeOf(Position)) = MMSYSERR_NOERROR)
         End Get
     End Property
 
@@ -440,7 +440,7 @@ Public Class waveOut
 
             Result = waveOutPrepareHeader(m_DeviceHandle, m_hdr(X), Marshal.SizeOf(m_hdr(X)))
 
-            If Result <> 0 Then
+            If Result <> MMSYSERR_NOERROR Then
                 ' What this call has allocated so far is freed before failing.
                 m_Alloced = True
                 FreeBuffer()
