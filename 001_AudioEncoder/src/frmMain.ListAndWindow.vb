@@ -13,7 +13,7 @@ Partial Public Class frmMain
     Private Sub ScanDirectory(ByVal DirPath As String, ByVal ScanSubDir As Boolean, ByRef aryFiles() As String)
         ' Extensions in SupportFileExt are space-separated and matched against the lowercased text
         ' after the last dot.
-        Dim x = Split(SupportFileExt, " ")
+        Dim Extensions = Split(SupportFileExt, " ")
         Dim di As New System.IO.DirectoryInfo(DirPath)
         ' A failure in one folder ends that folder's scan only. Each recursive call has its own
         ' Catch, so a bad subfolder does not stop its parent.
@@ -23,7 +23,7 @@ Partial Public Class frmMain
             If di.GetFiles.GetLength(0) > 0 Then
                 For i = 0 To di.GetFiles.GetUpperBound(0)
                     FileName = DirectCast(di.GetFiles.GetValue(i), System.IO.FileInfo).FullName
-                    If Array.IndexOf(x, LCase(Mid(FileName, InStrRev(FileName, ".") + 1))) >= 0 Then
+                    If Array.IndexOf(Extensions, LCase(Mid(FileName, InStrRev(FileName, ".") + 1))) >= 0 Then
                         ' The array grows by one per match and is passed ByRef so the caller sees
                         ' it. The caller must pass an allocated array; Nothing throws, is caught,
                         ' and nothing is added.
