@@ -413,12 +413,12 @@ Partial Public Class frmMain
 
     Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Mutex が多重起動を制御
-        Dim isNewDocument As Boolean = True
+        Dim createdNew As Boolean = True
 
         ' Only a second instance started with arguments ends here. One started without arguments
         ' keeps running.
-        AppMutex = New System.Threading.Mutex(True, Application.ProductName, isNewDocument)
-        If Not isNewDocument And Environment.GetCommandLineArgs.Length > 1 Then
+        AppMutex = New System.Threading.Mutex(True, Application.ProductName, createdNew)
+        If Not createdNew And Environment.GetCommandLineArgs.Length > 1 Then
             AppMutex.Close()
             AppMutex = Nothing
             End
