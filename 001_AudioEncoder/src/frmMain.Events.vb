@@ -480,8 +480,8 @@ Final:
         Dim item As ListViewItem
         For Each item In lvwList.SelectedItems
             'エンコード
-            Dim tmp As String = EncodeItemByItem(item)
-            If tmp = LangReaderRead("Msg.StopByUser") Then
+            Dim strErr As String = EncodeItemByItem(item)
+            If strErr = LangReaderRead("Msg.StopByUser") Then
                 Exit For
             End If
         Next item
