@@ -84,8 +84,8 @@ Public Class Options
         nupFrames.Value = IniManager.ReadInteger("DATA", "CDReadFrames", 26)
         ' Stored as 1 or 0 rather than a boolean. Any value other than 1 reads as off.
         chkJitter.Checked = IniManager.ReadInteger("DATA", "JitterOn", 1) = 1
-        cbMidiSamplingRate.SelectedItem = IniManager.ReadString("DATA", "MidiSamplingRate", CStr(44100))
-        cbMidiBitDepth.SelectedItem = IniManager.ReadString("DATA", "MidiBitDepth", CStr(16))
+        cbMidiSamplingRate.SelectedItem = IniManager.ReadString("DATA", "MidiSamplingRate", "44100")
+        cbMidiBitDepth.SelectedItem = IniManager.ReadString("DATA", "MidiBitDepth", "16")
         ' Channels are stored as 1 or 2, while the list index is 0 or 1. The default of 2 selects
         ' "Stereo".
         cbMidiChannels.SelectedIndex = IniManager.ReadInteger("DATA", "MidiChannels", 2) - 1
